@@ -1,0 +1,21 @@
+Imports System.Runtime.InteropServices
+
+Namespace Registros
+''' <summary>
+''' ComClass generates the COM interface, so the automatic class interface is switched off.
+''' </summary>
+<ClassInterface(ClassInterfaceType.None)>
+<ComClass()>
+Public Class RegC110
+    Public Property CodNf() As String
+    Public ReadOnly Property REG() As String
+        Get
+            Return "C110"
+        End Get
+    End Property
+    Public Property COD_INF() As String
+    Public Property TXT_COMPL() As String
+    Public Sub New()
+    End Sub
+End Class
+End Namespace

@@ -1,0 +1,115 @@
+Imports PisCofins.PisCofins
+Imports System.IO
+Imports PisCofins.PisCofins.Dados
+Imports PisCofins.PisCofins.Registros
+Partial Public Class SpedPisCofins
+
+    ''' <summary>
+    ''' One row per record type and its line count, used to build the block totals.
+    ''' </summary>
+    Private RsTemp As DataTable = New DataTable("Registros")
+
+    ''' <summary>
+    ''' Line counts per block; Clear sets them back to zero before a new file.
+    ''' </summary>
+    Private ContadorRegistro0 As Integer = 0
+    Private ContadorRegistroA As Integer = 0
+    Private ContadorRegistroC As Integer = 0
+    Private ContadorRegistroD As Integer = 0
+    Private ContadorRegistroF As Integer = 0
+    Private ContadorRegistroM As Integer = 0
+    Private ContadorRegistro1 As Integer = 0
+    Private ContadorRegistro9 As Integer = 0
+
+    Public Sub New()
+        RsTemp.Dispose()
+        With RsTemp
+            .Columns.Add("Reg", System.Type.GetType("System.String")).MaxLength = 4
+            .Columns.Add("REG_BLC", System.Type.GetType("System.String")).MaxLength = 20
+            .Columns.Add("QTD_REG_BLC", System.Type.GetType("System.Single"))
+        End With
+    End Sub
+
+    ''' <summary>
+    ''' Util.arquivo must already be opened by CriaArquivo, because it is flushed here.
+    ''' </summary>
+    Private Sub SalvarArquivo(ByVal Texto As String)
+
+        Dim Arquivo As System.IO.StreamWriter
+        Dim DtInicio As String = ""
+
+        DtInicio = FRM_PISCOFINS.MSK_DT_FIM.Text
+
+        If System.IO.Directory.Exists("c:" & "\SpedPisCofins") = False Then
+            System.IO.Directory.CreateDirectory("c:" & "\SpedPisCofins")
+        End If
+        Dim CaminhoLocal As String = "C:" & "\SpedPisCofins\SpedPisCofins "
+        ' Month is padded to two digits and year to four, so month 3 yields "03".
+        Dim Arquivo_teste As String = CaminhoLocal & DateTime.Parse(DtInicio).Month.ToString("00") & DateTime.Parse(DtInicio).Year.ToString("0000") & ".txt"
+
+        ' Deleted first because the writer below appends, so the file holds only this text.
+        If Microsoft.VisualBasic.FileSystem.Dir(Arquivo_teste, FileAttribute.Archive) <> "" Then
+            Microsoft.VisualBasic.FileSystem.Kill(Arquivo_teste)
+        End If
+
+        ' ASCII encoding writes any non-ASCII character as "?".
+        Arquivo = New System.IO.StreamWriter(Arquivo_teste, True, System.Text.Encoding.ASCII)
+
+        Util.arquivo.Flush()
+        Arquivo.Write(Texto)
+        Arquivo.Close()
+
+    End Sub
+
+    ''' <summary>
+    ''' Call between exports so rows and counts from an earlier file do not carry over.
+    ''' </summary>
+    Public Sub Clear()
+        RsTemp.Clear()
+        ContadorRegistro0 = 0
+        ContadorRegistroA = 0
+        ContadorRegistroC = 0
+        ContadorRegistroD = 0
+        ContadorRegistroF = 0
+        ContadorRegistroM = 0
+        ContadorRegistro1 = 0
+        ContadorRegistro9 = 0
+    End Sub
+
+End Class
+
+Namespace Global.PisCofins
+    Public Class Util
+        Private Shared Arq As StreamWriter
+        Shared Sub CriaArquivo(ByVal Data As String, ByVal StrFilial As String)
+
+            If System.IO.Directory.Exists("C:" & "\SpedPisCofins") = False Then
+                System.IO.Directory.CreateDirectory("C:" & "\SpedPisCofins")
+            End If
+
+            ' Branch name is lowercased, and the next line strips slashes, so "SP/01" becomes
+            ' "sp01".
+            Dim LocalArquivo As String = "C:\SpedPisCofins\SpedContribuicoes_" & LCase(StrFilial) & "_" & DateTime.Parse(Data).Month.ToString("00") & "_" & DateTime.Parse(Data).Year.ToString("0000") & ".txt"
+            LocalArquivo = LocalArquivo.Replace("/", "")
+
+            ' Removed so the appending writer starts from an empty file.
+            If Microsoft.VisualBasic.FileSystem.Dir(LocalArquivo, FileAttribute.Archive) <> "" Then
+                Microsoft.VisualBasic.FileSystem.Kill(LocalArquivo)
+            End If
+
+            ' Left open; callers write through the arquivo property and must close it.
+            Arq = New StreamWriter(LocalArquivo, True, System.Text.Encoding.ASCII)
+
+
+        End Sub
+
+        Public Shared Property arquivo() As StreamWriter
+            Get
+                Return Arq
+            End Get
+            Set(ByVal value As StreamWriter)
+                Arq = value
+            End Set
+        End Property
+    End Class
+End Namespace
