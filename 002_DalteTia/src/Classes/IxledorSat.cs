@@ -1,6 +1,6 @@
 using DalteTia.Basicos;
 using Unimake.SAT.Abstract;
-using Unimake.SAT.Enums;
+using Unimake.SAT.Enuns;
 
 namespace DalteTia.Classes {
     /// <summary>
