@@ -294,6 +294,7 @@ namespace DalteTia
 
             converter.ConverterNFCeXml(strArqXML, emp, strDirXmlLote);
             converter.ConverterSAT(versao);
+            _ixledorSAT = new IxledorSat((IxledorFabricante)this.FabricanteSAT, CodigoAtivacao);
         }
         #region GetNumeroSessao
         /// <summary>

@@ -134,9 +134,9 @@ static char *autoriza(const char *dados, const char *cnpjEmit, double total, con
              "<dEmi>%.8s</dEmi><hEmi>%.6s</hEmi><cDV>%d</cDV><tpAmb>2</tpAmb>", cUFAtivo, cNF, SERIE, ultimoCFe, ts, ts + 8, dv);
     x = troca(x, o, 0, ins);
     snprintf(ins, sizeof ins, "<vCFe>%.2f</vCFe>", total);
-    if ((p = strstr(x, "<total/>"))) {
+    if ((p = strstr(x, "<total/>")) || (p = strstr(x, "<total />"))) {
         o = p - x;
-        x = troca(troca(x, o, 8, "<total></total>"), o + 7, 0, ins);
+        x = troca(troca(x, o, p[6] == '/' ? 8 : 9, "<total></total>"), o + 7, 0, ins);
     } else if ((p = strstr(x, "</total>"))) {
         o = p - x;
         x = troca(x, o, 0, ins);
