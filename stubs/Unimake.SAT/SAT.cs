@@ -14,11 +14,9 @@ namespace Unimake.SAT.Abstract
 
         protected SATBase(Fabricante fabricante, string codigoAtivacao)
         {
-            Fabricante = fabricante;
             CodigoAtivacao = codigoAtivacao;
         }
 
-        public Fabricante Fabricante { get; }
         public string CodigoAtivacao { get; }
 
         /// <summary>A new session number for each command.</summary>

@@ -11,11 +11,6 @@ namespace DalteTia.Classes {
         private static int _sessao = new Random().Next(999999);
 
         /// <summary>
-        /// Fabricante do SAT
-        /// </summary>
-        protected IxledorFabricante Fabricante { get; }
-
-        /// <summary>
         /// Código de ativação do SAT
         /// </summary>
         protected string CodigoAtivacao { get; }
@@ -31,7 +26,6 @@ namespace DalteTia.Classes {
         /// <param name="fabricante">Fabricante do SAT</param>
         /// <param name="codigoAtivacao">Código de ativação do SAT</param>
         protected IxledorSATBase(IxledorFabricante fabricante, string codigoAtivacao) {
-            this.Fabricante = fabricante;
             this.CodigoAtivacao = codigoAtivacao;
             clsFuncoes.LoadResource(fabricante, Environment.Is64BitProcess);
         }
