@@ -9,8 +9,8 @@ Partial Public Class SpedPisCofins
     ''' Writes block C for the given bookkeeping object to arquivo, one pipe-delimited line per
     ''' record. Parent lines are followed directly by their children.
     ''' </summary>
-    Public Sub GerarArquivoTexto_Bloco_C(ByVal _moEPCD As Escrituracao_PisCofins_Digital, ByVal StrFilial As String, ByVal FinalArquivo As Integer, ByVal QtdeFiliais_C As Integer, ByVal QtdeReg150 As Long, ByVal QtdeReg200 As Long, ByVal QtdeReg400 As Long, ByVal QtdeFiliais_A As Integer,
-                                                  ByVal QtdeRegC491 As Long, ByVal QtdeRegC495 As Long, ByVal CodigoVersao As Integer)
+    Public Sub GerarArquivoTexto_Bloco_C(ByVal _moEPCD As Escrituracao_PisCofins_Digital, Optional ByVal StrFilial As String = "", Optional ByVal FinalArquivo As Integer = 0, Optional ByVal QtdeFiliais_C As Integer = 0, Optional ByVal QtdeReg150 As Long = 0, Optional ByVal QtdeReg200 As Long = 0, Optional ByVal QtdeReg400 As Long = 0, Optional ByVal QtdeFiliais_A As Integer = 0,
+                                                  Optional ByVal QtdeRegC491 As Long = 0, Optional ByVal QtdeRegC495 As Long = 0, Optional ByVal CodigoVersao As Integer = 0)
         ' drow is shared by every lookup in this method and is reassigned by Select before each
         ' use. Its value never carries from one record type to the next.
         Dim drow As DataRow()

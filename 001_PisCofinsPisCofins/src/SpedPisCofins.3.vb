@@ -10,7 +10,7 @@ Partial Public Class SpedPisCofins
     ''' with its D501 and then D505 lines. D990 comes last. Each register type's count is also
     ''' recorded in RsTemp.
     ''' </summary>
-    Sub GerarArquivoTexto_Bloco_D(_moEPCD As Escrituracao_PisCofins_Digital, StrFilial As String, FinalArquivo As Integer, QtdeFiliais_D As Integer, QtdeReg150 As Long, QtdeReg200 As Long, QtdeReg400 As Long, QtdeFiliais_A As Integer)
+    Sub GerarArquivoTexto_Bloco_D(_moEPCD As Escrituracao_PisCofins_Digital, Optional StrFilial As String = "", Optional FinalArquivo As Integer = 0, Optional QtdeFiliais_D As Integer = 0, Optional QtdeReg150 As Long = 0, Optional QtdeReg200 As Long = 0, Optional QtdeReg400 As Long = 0, Optional QtdeFiliais_A As Integer = 0)
         Dim VarLinha As New StringBuilder
         Dim ContadorReg As Integer
         Dim VarPeriodo As String = ""

@@ -12,10 +12,10 @@ Partial Public Class SpedPisCofins
     ''' and F120 records and the single records F111 through F800, and finally F990 with the line
     ''' count. The order of the F010 list decides the order of the branches in the file.
     ''' </summary>
-    Public Sub GerarArquivoTexto_Bloco_F(ByVal _moEPCD As Escrituracao_PisCofins_Digital, ByVal StrFilial As String,
-                           ByVal FinalArquivo As Integer, ByVal QtdeFiliais_F As Integer,
-                           ByVal QtdeReg150 As Long, ByVal QtdeReg200 As Long,
-                           ByVal QtdeReg400 As Long, ByVal QtdeFiliais_A As Integer)
+    Public Sub GerarArquivoTexto_Bloco_F(ByVal _moEPCD As Escrituracao_PisCofins_Digital, Optional ByVal StrFilial As String = "",
+                           Optional ByVal FinalArquivo As Integer = 0, Optional ByVal QtdeFiliais_F As Integer = 0,
+                           Optional ByVal QtdeReg150 As Long = 0, Optional ByVal QtdeReg200 As Long = 0,
+                           Optional ByVal QtdeReg400 As Long = 0, Optional ByVal QtdeFiliais_A As Integer = 0)
 
         Dim dr() As DataRow
         Dim drF01 As DataRow

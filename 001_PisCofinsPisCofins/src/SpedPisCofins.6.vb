@@ -218,7 +218,7 @@ Partial Public Class SpedPisCofins
     ''' RsTemp, followed by 9990 and 9999. It must run after every other block, since the 9900
     ''' lines and the 9999 total read the rows and counters those blocks left.
     ''' </summary>
-    Public Sub GerarArquivoTexto_Bloco_9(_moEPCD As Escrituracao_PisCofins_Digital, StrFilial As String, FinalArquivo As Integer, QtdeFiliais_C As Integer, QtdeReg150 As Long, QtdeReg200 As Long, QtdeReg400 As Long, QtdeFiliais_A As Integer)
+    Public Sub GerarArquivoTexto_Bloco_9(_moEPCD As Escrituracao_PisCofins_Digital, Optional StrFilial As String = "", Optional FinalArquivo As Integer = 0, Optional QtdeFiliais_C As Integer = 0, Optional QtdeReg150 As Long = 0, Optional QtdeReg200 As Long = 0, Optional QtdeReg400 As Long = 0, Optional QtdeFiliais_A As Integer = 0)
 
         'Registro tipo 9001 - Abertura do Bloco 9
         Dim linha As New StringBuilder

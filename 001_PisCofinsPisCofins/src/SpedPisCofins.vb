@@ -13,7 +13,7 @@ Partial Public Class SpedPisCofins
     ''' check, so they must be at least empty collections. Every field read with .Trim must be
     ''' non-Nothing, or the call throws before that record is written.
     ''' </summary>
-    Sub GerarArquivoTexto_Bloco_0(ByVal _moEPCD As Escrituracao_PisCofins_Digital, ByVal StrFilial As String, ByVal FinalArquivo As Integer, ByVal QtdeFiliais_C As Integer, ByVal QtdeReg150 As Long, ByVal QtdeReg200 As Long, ByVal QtdeReg400 As Long, ByVal QtdeReg500 As Long, ByVal QtdeFiliais_A As Integer)
+    Sub GerarArquivoTexto_Bloco_0(ByVal _moEPCD As Escrituracao_PisCofins_Digital, Optional ByVal StrFilial As String = "", Optional ByVal FinalArquivo As Integer = 0, Optional ByVal QtdeFiliais_C As Integer = 0, Optional ByVal QtdeReg150 As Long = 0, Optional ByVal QtdeReg200 As Long = 0, Optional ByVal QtdeReg400 As Long = 0, Optional ByVal QtdeReg500 As Long = 0, Optional ByVal QtdeFiliais_A As Integer = 0)
         Dim Sql As String
         Dim Row As DataRow
         Dim AuxRows() As DataRow
@@ -448,7 +448,7 @@ Partial Public Class SpedPisCofins
     ''' A100 and each A100's A170 are enumerated without a Nothing check, so they must be at least
     ''' empty collections.
     ''' </summary>
-    Sub GerarArquivoTexto_Bloco_A(ByVal _moEPCD As Escrituracao_PisCofins_Digital, ByVal StrFilial As String, ByVal FinalArquivo As Integer, ByVal QtdeFiliais_C As Integer, ByVal QtdeReg150 As Long, ByVal QtdeReg200 As Long, ByVal QtdeReg400 As Long, ByVal QtdeFiliais_A As Integer)
+    Sub GerarArquivoTexto_Bloco_A(ByVal _moEPCD As Escrituracao_PisCofins_Digital, Optional ByVal StrFilial As String = "", Optional ByVal FinalArquivo As Integer = 0, Optional ByVal QtdeFiliais_C As Integer = 0, Optional ByVal QtdeReg150 As Long = 0, Optional ByVal QtdeReg200 As Long = 0, Optional ByVal QtdeReg400 As Long = 0, Optional ByVal QtdeFiliais_A As Integer = 0)
         Dim Sql As String
         Dim Row As DataRow
         Dim AuxRows() As DataRow

@@ -177,6 +177,7 @@ Module Conexao
             Cnn = New SqlConnection(strConexao)
 
             strConexaoAtiva = strConexao
+            Variaveis.Nomebanco = NomeBanco
 
             If Cnn.State = ConnectionState.Closed Then
                 Cnn.Open()

@@ -85,7 +85,7 @@ Module Variaveis
 
 
         Dim Char1 As String
-        For Loc = 1 To Len(Text)
+        For Loc As Integer = 1 To Len(Text)
             Char1 = Asc(Mid(Text, Loc, 1))
             Select Case Char1
                 Case 130 : Char1 = 130

@@ -1,10 +1,6 @@
 Imports System.Runtime.InteropServices
 
 Namespace Registros
-''' <summary>
-''' ComClass generates the COM interface, so the automatic class interface is switched off.
-''' </summary>
-<ClassInterface(ClassInterfaceType.None)>
 <ComClass()>
 Public Class RegC110
     Public Property CodNf() As String

@@ -1,6 +1,5 @@
 Imports System.Runtime.InteropServices
 Namespace Registros
-<ClassInterface(ClassInterfaceType.None)>
 <ComClass()>
 Public Class RegC111
 

@@ -6,7 +6,6 @@ Namespace Registros
 ''' Adding, removing or reordering members changes the COM interface ComClass generates, which
 ''' existing COM clients rely on.
 ''' </summary>
-<ClassInterface(ClassInterfaceType.None)>
 <ComClass()>
 Public Class RegC170
 

@@ -5,7 +5,6 @@ Namespace Registros
 ''' No constructor is declared; the implicit public parameterless one is what COM needs to create
 ''' instances.
 ''' </summary>
-<ClassInterface(ClassInterfaceType.None)>
 <ComClass()>
 Public Class RegC175
 

@@ -46,12 +46,12 @@ Namespace Registros
         ''' Holds the PIS item children of this document. The constructor creates it empty, so a
         ''' document with no items has zero entries rather than Nothing.
         ''' </summary>
-        Public Property D501() As System.Collections.Generic.List(Of PisCofins.PisCofins.Registros.RegD501)
+        Public Property D501() As System.Collections.Generic.List(Of Registros.RegD501)
         ''' <summary>
         ''' COFINS counterpart of D501. It also starts as an empty list, but its public setter can
         ''' still replace it, even with Nothing.
         ''' </summary>
-        Public Property D505() As System.Collections.Generic.List(Of PisCofins.PisCofins.Registros.RegD505)
+        Public Property D505() As System.Collections.Generic.List(Of Registros.RegD505)
 
         ' A creatable COM class must have a Public Sub New() 
         ' with no parameters, otherwise, the class will not be 

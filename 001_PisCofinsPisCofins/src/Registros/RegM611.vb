@@ -7,7 +7,6 @@ Namespace Registros
     ''' COM-visible record; REG is read-only, so callers cannot change the type code.
     ''' </summary>
     <Microsoft.VisualBasic.ComClass()> _
-    <System.Runtime.InteropServices.ClassInterface(System.Runtime.InteropServices.ClassInterfaceType.None)> _
     Public Class RegM611
 
         Public ReadOnly Property REG() As String

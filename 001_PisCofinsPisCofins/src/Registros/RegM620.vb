@@ -4,7 +4,6 @@ Option Strict On
 Namespace Registros
 
     <Microsoft.VisualBasic.ComClass()> _
-    <System.Runtime.InteropServices.ClassInterface(System.Runtime.InteropServices.ClassInterfaceType.None)> _
     Public Class RegM620
 
         ''' <summary>

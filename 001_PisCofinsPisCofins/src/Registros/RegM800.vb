@@ -5,7 +5,6 @@ Namespace Registros
 
 
     <Microsoft.VisualBasic.ComClass()> _
-    <System.Runtime.InteropServices.ClassInterface(System.Runtime.InteropServices.ClassInterfaceType.None)> _
     Public Class RegM800
 
         ''' <summary>

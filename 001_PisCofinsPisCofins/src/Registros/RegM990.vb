@@ -6,7 +6,6 @@ Imports Microsoft.VisualBasic
 
 Namespace Registros
 
-    <System.Runtime.InteropServices.ClassInterface(System.Runtime.InteropServices.ClassInterfaceType.None)> _
     <ComClass()> Public Class RegM990
 
         Public ReadOnly Property REG() As String
