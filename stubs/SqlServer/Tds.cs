@@ -18,7 +18,7 @@ sealed class TdsConnection
     }
 
     readonly TcpClient client;
-    readonly Stream stream;
+    readonly Stream stream, output;
     readonly Engine engine;
     readonly Dictionary<int, Session> sessions = new();
     int packetSize = 4096;
@@ -28,6 +28,7 @@ sealed class TdsConnection
     {
         this.client = client;
         stream = new BufferedStream(client.GetStream(), 65536);
+        output = new BufferedStream(client.GetStream(), 65536);
         this.engine = engine;
     }
 
@@ -224,7 +225,7 @@ sealed class TdsConnection
             BinaryPrimitives.WriteUInt16BigEndian(p.AsSpan(4), 51);
             p[6] = ++packetId;
             Array.Copy(data, off, p, 8, n);
-            if (ss.Id < 0) stream.Write(p); else SendSmp(ss, SmpData, p, 0, p.Length);
+            if (ss.Id < 0) output.Write(p); else SendSmp(ss, SmpData, p, 0, p.Length);
             off += n;
         } while (off < data.Length);
         Flush();
@@ -240,11 +241,11 @@ sealed class TdsConnection
         BinaryPrimitives.WriteInt32LittleEndian(h.AsSpan(4), 16 + n);
         BinaryPrimitives.WriteUInt32LittleEndian(h.AsSpan(8), flags == SmpData ? ++ss.SentSeq : ss.SentSeq);
         BinaryPrimitives.WriteUInt32LittleEndian(h.AsSpan(12), ss.LastRecv + 8);
-        stream.Write(h);
-        if (n > 0) stream.Write(data, off, n);
+        output.Write(h);
+        if (n > 0) output.Write(data, off, n);
     }
 
-    void Flush() => stream.Flush();
+    void Flush() => output.Flush();
 
     /// <summary>Reads RPC parameter values (TYPE_INFO followed by the value).</summary>
     sealed class Reader
@@ -342,6 +343,17 @@ sealed class TdsConnection
                         if (raw == null) return null;
                         if (!text) return raw;
                         return type is 0xE7 or 0xEF ? Encoding.Unicode.GetString(raw) : Ansi.GetString(raw);
+                    }
+                case 0x23:
+                case 0x63:
+                case 0x22:
+                    {
+                        I32();
+                        if (type != 0x22) Take(5);
+                        len = I32();
+                        if (len == -1) return null;
+                        var raw = Take(len);
+                        return type == 0x63 ? Encoding.Unicode.GetString(raw) : type == 0x23 ? Ansi.GetString(raw) : raw;
                     }
                 default: throw new SqlError($"Parameter type 0x{type:X2} is not supported.");
             }
