@@ -1,0 +1,77 @@
+''' <summary>Blocks M and 1: the data functions as CMD_GERAR_Click calls them, written by the block writers.</summary>
+<Collection("Form")>
+Public Class BlocoM1Tests
+    Private Const Periodo As String = "01/03/2024"
+    Private Const Fim As String = "31/03/2024"
+
+    Shared Sub New()
+        AbreForm()
+    End Sub
+
+    ' Branch 71 (non-cumulative) of group 7, with a taxed exit (CST 01), an entry with credit
+    ' (CST 50), an exit not taxed (CST 06) and a hand-entered M400/M800 row.
+    Private Shared Sub DadosM()
+        Exec("DELETE FROM PRC_FILIAL WHERE CD_FILIAL = 71; DELETE FROM GLB_MOV_OP WHERE CD_MOV_OP = 71;" &
+             "DELETE FROM EST_NF_SAI WHERE CD_FILIAL = 71; DELETE FROM EST_NF_SAI_IT WHERE CD_FILIAL = 71;" &
+             "DELETE FROM EST_NF_ENT WHERE CD_FILIAL = 71; DELETE FROM EST_NF_ENT_IT WHERE CD_FILIAL = 71;" &
+             "DELETE FROM CTB_PIS_COFINS_M400_M800 WHERE CD_FILIAL = 71;" &
+             "INSERT INTO PRC_FILIAL (CD_EMP, CD_FILIAL, NM_FILIAL, STS_FILIAL, TP_REGIME_APURAC_PIS_COFINS) VALUES (1,71,'LOJA M',0,0);" &
+             "INSERT INTO GLB_MOV_OP (CD_MOV_OP, TP_MOV, FLAG_NAO_GERAR_ARQ_SPED) VALUES (71,1,0);" &
+             "INSERT INTO EST_NF_SAI (CD_EMP, CD_FILIAL, CD_NF, CD_NT_MOV, DT_EMI_NF, STS_NF) VALUES (1,71,1,71,'2024-03-10',0);" &
+             "INSERT INTO EST_NF_SAI_IT (CD_EMP, CD_FILIAL, CD_NF, CD_IT, VLR_TOT_IT, CST_PIS, VLR_BASE_PIS, CST_COFINS, VLR_BASE_COFINS) VALUES (1,71,1,1,1000,'01',1000,'01',1000);" &
+             "INSERT INTO EST_NF_SAI_IT (CD_EMP, CD_FILIAL, CD_NF, CD_IT, VLR_TOT_IT, CST_PIS, VLR_BASE_PIS, CST_COFINS, VLR_BASE_COFINS) VALUES (1,71,1,2,300,'06',0,'06',0);" &
+             "INSERT INTO EST_NF_SAI (CD_EMP, CD_FILIAL, CD_NF, CD_NT_MOV, DT_EMI_NF, STS_NF) VALUES (1,71,2,71,'2024-04-01',0);" &
+             "INSERT INTO EST_NF_SAI_IT (CD_EMP, CD_FILIAL, CD_NF, CD_IT, VLR_TOT_IT, CST_PIS, VLR_BASE_PIS, CST_COFINS, VLR_BASE_COFINS) VALUES (1,71,2,1,5000,'01',5000,'01',5000);" &
+             "INSERT INTO EST_NF_ENT (CD_EMP, CD_FILIAL, CD_NF, CD_NT_MOV, DT_ENT) VALUES (1,71,1,71,'2024-03-05');" &
+             "INSERT INTO EST_NF_ENT_IT (CD_EMP, CD_FILIAL, CD_NF, CD_IT, VLR_TOT_IT, NAT_BC_CRED, CST_PIS, VLR_BASE_PIS, CST_COFINS, VLR_BASE_COFINS) VALUES (1,71,1,1,400,'01','50',400,'50',400);" &
+             "INSERT INTO EST_NF_ENT_IT (CD_EMP, CD_FILIAL, CD_NF, CD_IT, VLR_TOT_IT, NAT_BC_CRED, CST_PIS, VLR_BASE_PIS, CST_COFINS, VLR_BASE_COFINS) VALUES (1,71,1,2,90,'01','70',90,'70',90);" &
+             "INSERT INTO CTB_PIS_COFINS_M400_M800 VALUES (1,71,2024,3,'06','06','999',200)")
+    End Sub
+
+    ''' <summary>Runs Gera on the UI thread with a fresh writer and file, and returns the written lines.</summary>
+    Private Shared Function Escreve(ByVal Gera As Action(Of SpedPisCofins)) As String()
+        Dim Caminho = IO.Path.GetTempFileName()
+        UI(Sub()
+               Form.MSK_FT_INI.Text = Periodo : Form.MSK_DT_FIM.Text = Fim
+               AliqPis = 1.65 : AliqCofins = 7.6
+               Util.arquivo = New IO.StreamWriter(Caminho, False, Text.Encoding.ASCII)
+               RegSped = New Escrituracao_PisCofins_Digital()
+               ContadorM200 = 0 : Contador1100 = 0 : Contador1500 = 0
+               Gera(New SpedPisCofins())
+               Util.arquivo.Close()
+           End Sub)
+        Return IO.File.ReadAllLines(Caminho)
+    End Function
+
+    <Fact>
+    Public Sub BlocoM_credito_da_entrada_desconta_a_contribuicao_da_saida()
+        DadosM()
+        Dim Linhas = Escreve(Sub(Sped)
+                                 RegSped.M001 = New Registros.RegM001 With {.IND_MOV = 0}
+                                 RegistrosM100_M500("71", CDate(Periodo), CDate(Fim))
+                                 RegistroM200("71", CDate(Periodo), CDate(Fim))
+                                 RegistroM400("71", CDate(Periodo), CDate(Fim))
+                                 RegistroM600("71", CDate(Periodo), CDate(Fim))
+                                 RegistroM800("71", CDate(Periodo), CDate(Fim))
+                                 RegSped.M990 = New Registros.RegM990
+                                 Sped.GerarArquivoTexto_Bloco_M(RegSped, ContadorM200)
+                             End Sub)
+        ' PIS: credit 400 x 1,65% = 6,60 against 1000 x 1,65% = 16,50 due; COFINS at 7,6%: 30,40 and 76,00.
+        Assert.Equal({"|M001|0|",
+                      "|M100|101|0|400,00|1,6500|||6,60|0,00|0,00|0,00|6,60|0|6,60|0,00|",
+                      "|M105|01|50|400,00||400,00|400,00||||",
+                      "|M200|16,50|6,60|0,00|9,90|0,00|0,00|9,90|0,00|0,00|0,00|0,00|9,90|",
+                      "|M205|08|691201|9,90|",
+                      "|M210|01|1000,00|1000,00|0,00|0,00|1000,00|1,6500|||16,50|0,00|0,00|0,00|0,00|16,50|",
+                      "|M400|06|500,00|||",
+                      "|M410|999|500,00|||",
+                      "|M500|101|0|400,00|7,6000|||30,40|0,00|0,00|0,00|30,40|0|30,40|0,00|",
+                      "|M505|01|50|400,00||400,00|400,00||||",
+                      "|M600|76,00|30,40|0,00|45,60|0,00|0,00|45,60|0,00|0,00|0,00|0,00|45,60|",
+                      "|M605|08|585601|45,60|",
+                      "|M610|01|1000,00|1000,00|0,00|0,00|1000,00|7,6000|||76,00|0,00|0,00|0,00|0,00|76,00|",
+                      "|M800|06|500,00|||",
+                      "|M810|999|500,00|||",
+                      "|M990|16|"}, Linhas)
+    End Sub
+End Class
