@@ -83,14 +83,17 @@ Namespace Global.PisCofins
         Private Shared Arq As StreamWriter
         Shared Sub CriaArquivo(ByVal Data As String, ByVal StrFilial As String)
 
-            If System.IO.Directory.Exists("C:" & "\SpedPisCofins") = False Then
-                System.IO.Directory.CreateDirectory("C:" & "\SpedPisCofins")
+            ' Off Windows "\" is no separator: there the path becomes the folder C:/SpedPisCofins of the
+            ' working directory.
+            Dim Pasta As String = ("C:" & "\SpedPisCofins").Replace("\"c, Path.DirectorySeparatorChar)
+            If System.IO.Directory.Exists(Pasta) = False Then
+                System.IO.Directory.CreateDirectory(Pasta)
             End If
 
             ' Branch name is lowercased, and the next line strips slashes, so "SP/01" becomes
             ' "sp01".
             Dim LocalArquivo As String = "C:\SpedPisCofins\SpedContribuicoes_" & LCase(StrFilial) & "_" & DateTime.Parse(Data).Month.ToString("00") & "_" & DateTime.Parse(Data).Year.ToString("0000") & ".txt"
-            LocalArquivo = LocalArquivo.Replace("/", "")
+            LocalArquivo = LocalArquivo.Replace("/", "").Replace("\"c, Path.DirectorySeparatorChar)
 
             ' Removed so the appending writer starts from an empty file.
             If Microsoft.VisualBasic.FileSystem.Dir(LocalArquivo, FileAttribute.Archive) <> "" Then
