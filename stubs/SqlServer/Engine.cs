@@ -27,7 +27,7 @@ sealed class Engine : IDisposable
 
     public Engine(string path)
     {
-        cn = new SqliteConnection("Data Source=" + path);
+        cn = new SqliteConnection("Data Source=" + path + ";Pooling=False");
         cn.Open();
         raw.sqlite3_busy_timeout(cn.Handle, 30000);
         TSql.Register(cn);

@@ -145,6 +145,7 @@ static class TSql
                 continue;
             }
             if (K(n) != '(') continue;
+            if (u == "IN" && K(Next(n)) == ')') throw new SqlError("Incorrect syntax near ')'.");
             switch (u)
             {
                 case "ISNULL": k.T = "IFNULL"; break;
