@@ -74,4 +74,22 @@ Public Class BlocoM1Tests
                       "|M810|999|500,00|||",
                       "|M990|16|"}, Linhas)
     End Sub
+
+    <Fact>
+    Public Sub Bloco1_saldos_de_credito_do_grupo_no_mes()
+        Exec("DELETE FROM CTB_APURA_PIS_COFINS_SALDO_CRED WHERE CD_GRP_ECON IN (7,8);" &
+             "INSERT INTO CTB_APURA_PIS_COFINS_SALDO_CRED VALUES (1,7,3,2024,1,2024,'101',100,40,460,184);" &
+             "INSERT INTO CTB_APURA_PIS_COFINS_SALDO_CRED VALUES (1,7,3,2024,2,2024,'101',50,0,230,0);" &
+             "INSERT INTO CTB_APURA_PIS_COFINS_SALDO_CRED VALUES (1,7,2,2024,1,2024,'101',100,70,460,322);" &
+             "INSERT INTO CTB_APURA_PIS_COFINS_SALDO_CRED VALUES (1,8,3,2024,1,2024,'101',10,10,46,46)")
+        Dim Linhas = Escreve(Sub(Sped)
+                                 RegSped.R1990 = New Registros.Reg1990
+                                 Registro1100(7, CDate(Periodo), CDate(Fim))
+                                 Registro1500(7, CDate(Periodo), CDate(Fim))
+                                 Sped.GerarArquivoTexto_Bloco_1(RegSped, Contador1100, Contador1500)
+                             End Sub)
+        Assert.Equal({"|1100|012024|01||101|100,00|0,00|100,00|60,00|0,00|0,00|40,00|0,00|0,00|0,00|0,00|0,00|40,00|",
+                      "|1500|012024|01||101|460,00|0,00|460,00|276,00|0,00|0,00|184,00|0,00|0,00|0,00|0,00|0,00|184,00|",
+                      "|1990|3|"}, Linhas)
+    End Sub
 End Class
