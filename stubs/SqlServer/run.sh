@@ -14,8 +14,15 @@ schema="$root/001_PisCofinsPisCofins/db/schema.sql"
 if [[ " $* " != *" --schema "* && -f "$schema" ]]; then args+=(--schema "$schema"); fi
 log="${SQLSERVER_LOG:-$here/sqlserver.log}"
 pidf="${SQLSERVER_PID:-$here/sqlserver.pid}"
-out="$(dotnet build "$here/SqlServer.csproj" -c Release -o "$here/bin/out" -nologo 2>&1)" || { echo "$out" >&2; exit 1; }
-dotnet "$here/bin/out/SqlServer.dll" --port "$port" "${args[@]}" >"$log" 2>&1 &
+dll="$here/bin/out/SqlServer.dll"
+# One build at a time, and only when a source is newer than the last build.
+exec 9>"$here/.build.lock"
+flock 9
+if [[ ! -f "$dll" || -n "$(find "$here" -maxdepth 1 -newer "$dll" \( -name '*.cs' -o -name '*.csproj' \))" ]]; then
+  out="$(dotnet build "$here/SqlServer.csproj" -c Release -o "$here/bin/out" -nologo 2>&1)" || { echo "$out" >&2; exit 1; }
+fi
+flock -u 9
+dotnet "$dll" --port "$port" "${args[@]}" >"$log" 2>&1 &
 pid=$!
 echo "$pid" >"$pidf"
 for _ in $(seq 1 150); do
