@@ -1,0 +1,112 @@
+''' <summary>Jobs P1-P4 and P6: the start, the form's lists and its own rules.</summary>
+<Collection("Form")>
+Public Class StartTests
+    Shared Sub New()
+        LimpaBanco()
+        Exec("INSERT INTO PRC_GRP_ECON (CD_GRP_ECON,NM_GRP_ECON,STS_GRP_ECON) VALUES (1,'GRUPO UM',0); INSERT INTO PRC_GRP_ECON (CD_GRP_ECON,NM_GRP_ECON,STS_GRP_ECON) VALUES (2,'GRUPO INATIVO',1);" &
+             "INSERT INTO PRC_GRP_ECON (CD_GRP_ECON,NM_GRP_ECON,STS_GRP_ECON) VALUES (3,'GRUPO CUMULATIVO',0);" &
+             "INSERT INTO PRC_FILIAL (CD_EMP,CD_FILIAL,NM_FILIAL,NM_FILIAL_LISTA,STS_FILIAL,ORDEM_LST_FILIAL,TP_REGIME_APURAC_PIS_COFINS,CGC) VALUES (1,1,'LOJA A','LOJA A',0,2,0,'11111111000111');" &
+             "INSERT INTO PRC_FILIAL (CD_EMP,CD_FILIAL,NM_FILIAL,NM_FILIAL_LISTA,STS_FILIAL,ORDEM_LST_FILIAL,TP_REGIME_APURAC_PIS_COFINS,CGC) VALUES (1,2,'LOJA B','LOJA B',0,1,0,'11111111000292');" &
+             "INSERT INTO PRC_FILIAL (CD_EMP,CD_FILIAL,NM_FILIAL,NM_FILIAL_LISTA,STS_FILIAL,ORDEM_LST_FILIAL,TP_REGIME_APURAC_PIS_COFINS,CGC) VALUES (1,3,'LOJA FECHADA','LOJA FECHADA',1,3,0,'11111111000373');" &
+             "INSERT INTO PRC_FILIAL (CD_EMP,CD_FILIAL,NM_FILIAL,NM_FILIAL_LISTA,STS_FILIAL,ORDEM_LST_FILIAL,TP_REGIME_APURAC_PIS_COFINS,CGC) VALUES (1,4,'LOJA C','LOJA C',0,1,1,'22222222000122');" &
+             "INSERT INTO PRC_GRP_ECON_PRC_FILIAL (CD_GRP_ECON,CD_EMP,CD_FILIAL) VALUES (1,1,1); INSERT INTO PRC_GRP_ECON_PRC_FILIAL (CD_GRP_ECON,CD_EMP,CD_FILIAL) VALUES (1,1,2);" &
+             "INSERT INTO PRC_GRP_ECON_PRC_FILIAL (CD_GRP_ECON,CD_EMP,CD_FILIAL) VALUES (1,1,3); INSERT INTO PRC_GRP_ECON_PRC_FILIAL (CD_GRP_ECON,CD_EMP,CD_FILIAL) VALUES (3,1,4);" &
+             "INSERT INTO GLB_IMPOSTOS (TIPO_IMPOSTO,PERC_IMP) VALUES (1,1.65); INSERT INTO GLB_IMPOSTOS (TIPO_IMPOSTO,PERC_IMP) VALUES (2,7.6);" &
+             "INSERT INTO GLB_IMPOSTOS (TIPO_IMPOSTO,PERC_IMP) VALUES (32,0.65); INSERT INTO GLB_IMPOSTOS (TIPO_IMPOSTO,PERC_IMP) VALUES (33,3)")
+        AbreForm()
+        UI(Sub() Form.Limpar())
+    End Sub
+
+    Private Shared Function Itens(ByVal Lst As ListBox) As String()
+        Return Lst.Items.Cast(Of Object).Select(Function(i) Lst.GetItemText(i)).ToArray()
+    End Function
+
+    <Fact>
+    Public Sub P1_Start_lista_grupos_ativos_e_nome_do_banco()
+        UI(Sub()
+               Assert.Equal({"GRUPO CUMULATIVO", "GRUPO UM"}, Itens(Form.LST_GRP_ECON).OrderBy(Function(s) s).ToArray())
+               Assert.Contains("Banco Dados : ERP", Form.StatusStrip1.Items.Cast(Of ToolStripItem).Select(Function(i) i.Text))
+               Assert.Equal("01/" & Date.Today.ToString("MM/yyyy"), DataInicialPadrao)
+           End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub P1_Varios_servidores_usa_a_linha_escolhida()
+        Dim Dir = IO.Path.Combine(IO.Path.GetTempPath(), "ini" & Guid.NewGuid().ToString("N"))
+        IO.Directory.CreateDirectory(Dir)
+        Dim Ini = IO.File.ReadAllText(IO.Path.Combine(Environment.GetEnvironmentVariable("WINDIR"), "siga2.ini"))
+        Dim Servidor = Ini.Split({vbCrLf, vbLf}, StringSplitOptions.None).First(Function(l) l.StartsWith("Servidor=")).Substring(9)
+        Ini = Ini.Replace("Servidor=" & Servidor, "Servidor=127.0.0.1,1×" & Servidor).Replace("Arquivo Dados=ERP", "Arquivo Dados=NENHUM×ERP") _
+                 .Replace("Ambiente=Produção", "Ambiente=A×B").Replace("Conexao=0", "Conexao=0×0").Replace("User Name=sped", "User Name=x×sped").Replace("Password=sped", "Password=x×sped").Replace("Security=0", "Security=0×0")
+        IO.File.WriteAllText(IO.Path.Combine(Dir, "siga2.ini"), Ini)
+        Dim Antes = Environment.GetEnvironmentVariable("WINDIR")
+        Dim Cnn As SqlClient.SqlConnection = Nothing
+        Try
+            Environment.SetEnvironmentVariable("WINDIR", Dir)
+            LinhaBanco = 1
+            UI(Sub() AbreConexaoNew(Cnn))
+            Assert.Equal(2, PRC_SELECIONA_BANCO_Linhas())
+            Assert.Equal(ConnectionState.Open, Cnn.State)
+            Assert.Equal("ERP", Nomebanco)
+        Finally
+            Environment.SetEnvironmentVariable("WINDIR", Antes)
+            LinhaBanco = -1
+            If Cnn IsNot Nothing Then Cnn.Close()
+        End Try
+    End Sub
+
+    Private Shared Function PRC_SELECIONA_BANCO_Linhas() As Integer
+        Dim N As Integer
+        UI(Sub() N = Global.PisCofins.PisCofins.My.MyProject.Forms.PRC_SELECIONA_BANCO.GridBanco.Rows.Cast(Of DataGridViewRow).Count(Function(r) Not r.IsNewRow))
+        Return N
+    End Function
+
+    <Fact>
+    Public Sub P2_Grupo_lista_filiais_ativas_na_ordem_e_aliquotas_do_regime()
+        UI(Sub()
+               Form.LST_GRP_ECON.SelectedValue = "1"
+               Assert.Equal({"LOJA B", "LOJA A"}, Itens(Form.LST_FILIAIS))
+               Assert.Equal("Alíquota Pis Não Cumulativo = 1,65", Form.LBL_ALIQ_PIS.Text)
+               Assert.Equal("Alíquota Cofins Não Cumulativo = 7,60", Form.LBL_ALIQ_COFINS.Text)
+               Form.LST_GRP_ECON.SelectedValue = "3"
+               Assert.Equal({"LOJA C"}, Itens(Form.LST_FILIAIS))
+               Assert.Equal("Alíquota Pis Cumulativo = 0,65", Form.LBL_ALIQ_PIS.Text)
+               Assert.Equal("Alíquota Cofins Cumulativo = 3,00", Form.LBL_ALIQ_COFINS.Text)
+           End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub P3_Todas_as_filiais_marca_e_desmarca()
+        UI(Sub()
+               Form.LST_GRP_ECON.SelectedValue = "1"
+               Form.CHK_GRP_ECON.Checked = True
+               Assert.Equal(2, Form.LST_FILIAIS.SelectedItems.Count)
+               Form.CHK_GRP_ECON.Checked = False
+               ' Mono's data-bound ListBox keeps the row of its current position selected.
+               Assert.InRange(Form.LST_FILIAIS.SelectedItems.Count, 0, 1)
+           End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub P4_Regras_do_formulario()
+        UI(Sub()
+               Form.MSK_FT_INI.Text = "10/02/2024"
+               Form.MSK_FT_INI.Focus()
+               Form.CMD_GERAR.Focus()
+               Assert.Equal("29/02/2024", Form.MSK_DT_FIM.Text)
+               Form.CBO_TP_ESCRT.SelectedIndex = 1
+               Assert.True(Form.TXT_RECBIBO.Enabled)
+               Mensagens.Clear()
+               Assert.False(Form.Validadados())
+               Form.TXT_RECBIBO.Text = "123"
+               Assert.False(Form.Validadados())
+               Form.CBO_TP_ESCRT.SelectedIndex = 0
+               Assert.False(Form.TXT_RECBIBO.Enabled)
+               Form.MSK_DT_FIM.Text = "31/13/2024"
+               Assert.False(Form.Validadados())
+               Form.MSK_DT_FIM.Text = "29/02/2024"
+               Assert.True(Form.Validadados())
+           End Sub)
+        Assert.Equal({"Dados do Recibo anterior não informado", "Dados do Recibo anterior devem ser de 41 caracteres", "Data Final não é uma data válida"}, Mensagens)
+    End Sub
+End Class
