@@ -1124,7 +1124,6 @@ Partial Public Class SpedPisCofins
             arquivo.Flush()
             arquivo.Write(linha)
             linha.Remove(0, linha.Length)
-            ContadorRegistroC += 1
             If _moEPCD.C499 IsNot Nothing Then
                 linha.Append("|" & _moEPCD.C499.REG.Trim & "|")
                 linha.Append(_moEPCD.C499.NUM_PROC.Trim & "|")
