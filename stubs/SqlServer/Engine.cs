@@ -42,6 +42,7 @@ sealed class Engine : IDisposable
         Exec("BEGIN");
         foreach (var st in TSql.Split(text))
         {
+            if (Regex.IsMatch(st, @"^\s*(SET|USE|BEGIN\s+TRAN\w*|COMMIT|ROLLBACK)\b", RegexOptions.IgnoreCase)) continue;
             try { Run(TSql.Rewrite(st), null, null, 0xFD); }
             catch (SqlError e) { failed++; Console.Error.WriteLine($"{file}: {e.Message} in: {st.Trim()}"); }
         }
