@@ -109,4 +109,28 @@ Public Class StartTests
            End Sub)
         Assert.Equal({"Dados do Recibo anterior não informado", "Dados do Recibo anterior devem ser de 41 caracteres", "Data Final não é uma data válida"}, Mensagens)
     End Sub
+
+    Private Shared Function Xdotool(ByVal Args As String) As String
+        Dim P = Process.Start(New ProcessStartInfo("xdotool", Args) With {.UseShellExecute = False, .RedirectStandardOutput = True})
+        Dim Saida = P.StandardOutput.ReadToEnd()
+        P.WaitForExit()
+        Return Saida.Trim()
+    End Function
+
+    <Fact>
+    Public Sub P6_Sair_encerra_o_programa()
+        UI(Sub() Form.Hide())
+        Dim P = Process.Start(New ProcessStartInfo("mono", """" & GetType(FRM_PISCOFINS).Assembly.Location & """") With {.UseShellExecute = False})
+        Try
+            Dim Janela = Xdotool("search --sync --onlyvisible --name ""Gerador SPED""").Split(CChar(vbLf))(0)
+            Dim Tamanho = Xdotool("getwindowgeometry " & Janela).Split(CChar(vbLf)).First(Function(l) l.Contains("Geometry")).Split(" "c).Last().Split("x"c)
+            ' CMD_SAIR's centre in the designer's 878x387 client area, scaled to the window drawn.
+            Xdotool(String.Format("mousemove --window {0} {1} {2} click 1", Janela, CInt(805 * CInt(Tamanho(0)) / 878), CInt(176 * CInt(Tamanho(1)) / 387)))
+            Assert.True(P.WaitForExit(30000))
+            Assert.Equal(0, P.ExitCode)
+        Finally
+            If Not P.HasExited Then P.Kill()
+            UI(Sub() Form.Show())
+        End Try
+    End Sub
 End Class

@@ -319,7 +319,7 @@ Public Class FRM_PISCOFINS
 
                     Call Sped.GerarArquivoTexto_Bloco_0(RegSped, "", 0, Rs_Fil.Tables(0).Rows.Count, Contador0150, Contador0200, Contador0400, Contador0500)
                 Else
-                    Call Sped.GerarArquivoTexto_Bloco_0(RegSped) ' --- OK
+                    Call Sped.GerarArquivoTexto_Bloco_0(RegSped, "", 0, Rs_Fil.Tables(0).Rows.Count) ' --- OK
                 End If
 
                 '0900
