@@ -63,7 +63,7 @@ sealed class Engine : IDisposable
             Program.Log("sql: " + st.Trim() + (prms == null || prms.Count == 0 ? "" : "  -- " + string.Join(", ", prms.Select(p => p.Key + "=" + p.Value))));
             try
             {
-                var words = Regex.Matches(st, @"[A-Za-z_]+").Select(m => m.Value.ToUpperInvariant()).Take(2).ToArray();
+                var words = Regex.Matches(Regex.Replace(st, @"--[^\n]*|/\*.*?\*/", " ", RegexOptions.Singleline), @"[A-Za-z_]+").Select(m => m.Value.ToUpperInvariant()).Take(2).ToArray();
                 string first = words.FirstOrDefault() ?? "", second = words.Length > 1 ? words[1] : "";
                 if (first == "SET" || first == "USE") w.Done(done, 0, 0, 0);
                 else if (first == "BEGIN" && second.StartsWith("TRAN")) { Begin(w); w.Done(done, 0, 0, 0); }

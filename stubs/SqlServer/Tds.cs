@@ -21,7 +21,7 @@ sealed class TdsConnection
     readonly Stream stream, output;
     readonly Engine engine;
     readonly Dictionary<int, Session> sessions = new();
-    int packetSize = 4096;
+    int packetSize = 4096, pendingPacketSize;
     byte packetId;
 
     public TdsConnection(TcpClient client, Engine engine)
@@ -148,8 +148,6 @@ sealed class TdsConnection
         if (requested >= 512) pendingPacketSize = requested;
     }
 
-    int pendingPacketSize;
-
     void Transaction(byte[] msg, TokenWriter w)
     {
         int pos = SkipHeaders(msg);
@@ -209,7 +207,7 @@ sealed class TdsConnection
             return;
         }
         if (engine.Batch(sql, prms, w, true)) w.ReturnStatus(0);
-        w.Done(0xFE, w.Failed ? 2 : 0, 0xE0, 0);
+        w.Done(0xFE, w.Failed ? 2 : 0, 0, 0);
     }
 
     void Send(Session ss, byte[] data)
