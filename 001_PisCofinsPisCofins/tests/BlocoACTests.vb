@@ -8,42 +8,42 @@ Public Class BlocoACTests
     Private Const Vd As String = "INSERT INTO PDV_VD (CD_EMP, CD_FILIAL, CD_VD, DT_VD, CD_CX, ST_VD, NR_DOC, SERIE, CHV_DOC) VALUES "
     Private Const VdIt As String = "INSERT INTO PDV_VD_IT (CD_EMP, CD_FILIAL, CD_VD, DT_VD, CD_IT, CD_PROD, ST_IT, QTD, VLR_TOT_IT, VLR_DESC_IT, CFOP, CST_PIS, VLR_BASE_PIS, ALIQ_PIS, VLR_PIS, CST_COFINS, VLR_BASE_COFINS, ALIQ_COFINS, VLR_COFINS) VALUES "
 
-    ' Branch 71 in March: an entry invoice, an exit invoice, an NFC-e with two items, an ECF till day
-    ' with its summary map and a SAT sale; branch 72 an exit invoice; branch 73 a service invoice and an RPS.
+    ' Branch 51 in March: an entry invoice, an exit invoice, an NFC-e with two items, an ECF till day
+    ' with its summary map and a SAT sale; branch 52 an exit invoice; branch 53 a service invoice and an RPS.
     Shared Sub New()
         AbreForm()
-        Exec("DELETE FROM GLB_MOV_OP WHERE CD_MOV_OP IN (71,72); DELETE FROM GLB_NT_OP WHERE CD_NT_OP IN (71,72);" &
-             "DELETE FROM EST_PRODUTO WHERE CD_PROD IN (71,72,73); DELETE FROM EST_FORNECEDOR WHERE CD_FORN = 79;" &
-             "DELETE FROM EST_NF_SERIE WHERE CD_NF_SERIE = 71; DELETE FROM EST_NF_ENT WHERE CD_FILIAL = 71;" &
-             "DELETE FROM EST_NF_ENT_IT WHERE CD_FILIAL = 71; DELETE FROM EST_NF_SAI WHERE CD_FILIAL IN (71,72,73);" &
-             "DELETE FROM EST_NF_SAI_IT WHERE CD_FILIAL IN (71,72,73); DELETE FROM PDV_CX WHERE CD_FILIAL IN (71,73);" &
-             "DELETE FROM PDV_VD WHERE CD_FILIAL IN (71,73); DELETE FROM PDV_VD_IT WHERE CD_FILIAL IN (71,73);" &
-             "DELETE FROM PDV_MAPA_RESUMO WHERE CD_FILIAL = 71; DELETE FROM EST_RPS WHERE CD_FILIAL = 73;" &
-             "DELETE FROM PDV_VD_IT_EST_RPS WHERE CD_FILIAL = 73;" &
-             "INSERT INTO GLB_MOV_OP (CD_MOV_OP, TP_MOV, FLAG_NAO_GERAR_ARQ_SPED) VALUES (71,0,0);" &
-             "INSERT INTO GLB_MOV_OP (CD_MOV_OP, TP_MOV, FLAG_NAO_GERAR_ARQ_SPED) VALUES (72,32,0);" &
-             "INSERT INTO GLB_NT_OP (CD_NT_OP, CFOP) VALUES (71,'1102'); INSERT INTO GLB_NT_OP (CD_NT_OP, CFOP) VALUES (72,'5102');" &
-             "INSERT INTO EST_PRODUTO (CD_PROD, DS_PROD, NCM, UNID) VALUES (71,'ARROZ','10063021','KG');" &
-             "INSERT INTO EST_PRODUTO (CD_PROD, DS_PROD, NCM, UNID) VALUES (72,'FEIJAO','07133319','KG');" &
-             "INSERT INTO EST_PRODUTO (CD_PROD, DS_PROD) VALUES (73,'CONSERTO');" &
-             "INSERT INTO EST_FORNECEDOR (CD_FORN, CGC) VALUES (79,'11.111.111/0001-91');" &
-             "INSERT INTO EST_NF_SERIE (CD_EMP, CD_NF_SERIE, SERIE, MODELO) VALUES (1,71,'1','55');" &
-             "INSERT INTO EST_NF_ENT (CD_EMP, CD_FILIAL, CD_NF, NF_NF, SERIE, MODELO, CD_NT_MOV, CD_FORN, DT_EMI, DT_ENT, CHV_NFE, TP_PGTO, VLR_TOT_NF, VLR_DESC) VALUES (1,71,1,100,'1','55',71,79,'2024-03-04','2024-03-05','K1',1,1000,0);" &
-             String.Format(It, "ENT") & "(1,71,1,1,71,71,100,1000,0,'000',1000,12,120,0,'50',1000,1.65,16.5,'50',1000,7.6,76);" &
-             Sai & "(1,71,2,200,71,71,5,'2024-03-10',0,'K2',0,500,0,0);" & String.Format(It, "SAI") & "(1,71,2,1,72,72,10,500,0,'000',500,18,90,0,'01',500,1.65,8.25,'01',500,7.6,38);" &
-             Sai & "(1,72,3,201,71,71,6,'2024-03-11',0,'K4',0,300,0,0);" & String.Format(It, "SAI") & "(1,72,3,1,71,72,5,300,0,'000',300,18,54,0,'01',300,1.65,4.95,'01',300,7.6,22.8);" &
-             Sai & "(1,73,4,600,71,72,5,'2024-03-18',0,'',0,200,0,10);" & String.Format(It, "SAI") & "(1,73,4,1,73,72,1,200,0,'',0,0,0,0,'01',200,1.65,3.3,'01',200,7.6,15.2);" &
-             "INSERT INTO PDV_CX (CD_EMP, CD_FILIAL, CD_CX, FLAG_NFCE, FLAG_SAT, CX_IMPORTACAO, ECF_MOD, ECF_FAB, NR_SAT) VALUES (1,71,1,1,0,0,NULL,NULL,NULL);" &
-             "INSERT INTO PDV_CX (CD_EMP, CD_FILIAL, CD_CX, FLAG_NFCE, FLAG_SAT, CX_IMPORTACAO, ECF_MOD, ECF_FAB, NR_SAT) VALUES (1,71,2,0,0,0,'MP-4200','BE0001',NULL);" &
-             "INSERT INTO PDV_CX (CD_EMP, CD_FILIAL, CD_CX, FLAG_NFCE, FLAG_SAT, CX_IMPORTACAO, ECF_MOD, ECF_FAB, NR_SAT) VALUES (1,71,3,0,1,0,NULL,NULL,'900001');" &
-             Vd & "(1,71,1,'2024-03-12',1,0,300,'2','K3');" & VdIt & "(1,71,1,'2024-03-12',1,72,1,2,100,0,'5102','01',100,1.65,1.65,'01',100,7.6,7.6);" &
-             VdIt & "(1,71,1,'2024-03-12',2,71,1,1,50,5,'5102','01',45,1.65,0.74,'01',45,7.6,3.42);" &
-             Vd & "(1,71,2,'2024-03-15',2,0,400,NULL,NULL);" & VdIt & "(1,71,2,'2024-03-15',1,71,1,3,30,0,'5102','01',30,1.65,0.5,'01',30,7.6,2.28);" &
-             "INSERT INTO PDV_MAPA_RESUMO (CD_EMP, CD_FILIAL, DT_ECF, CD_CX, CRO, CRZ, NUM_COO_FIN, GT_FIN, VL_BRT) VALUES (1,71,'2024-03-15',2,1,10,400,10000,30);" &
-             Vd & "(1,71,3,'2024-03-16',3,0,500,'1','K5');" & VdIt & "(1,71,3,'2024-03-16',1,72,1,1,20,0,'5102','01',20,1.65,0.33,'01',20,7.6,1.52);" &
-             Vd & "(1,73,5,'2024-03-20',9,0,0,NULL,NULL);" & VdIt & "(1,73,5,'2024-03-20',1,73,1,1,80,0,'5933','01',80,1.65,1.32,'01',80,7.6,6.08);" &
-             "INSERT INTO EST_RPS (CD_EMP, CD_FILIAL, ID, NR_RPS, SERIE, DT_COMP, CD_CLI) VALUES (1,73,1,700,'A','2024-03-20',8);" &
-             "INSERT INTO PDV_VD_IT_EST_RPS (CD_EMP, CD_FILIAL, CD_VD, CD_IT, ID) VALUES (1,73,5,1,1)")
+        Exec("DELETE FROM GLB_MOV_OP WHERE CD_MOV_OP IN (51,52); DELETE FROM GLB_NT_OP WHERE CD_NT_OP IN (51,52);" &
+             "DELETE FROM EST_PRODUTO WHERE CD_PROD IN (51,52,53); DELETE FROM EST_FORNECEDOR WHERE CD_FORN = 59;" &
+             "DELETE FROM EST_NF_SERIE WHERE CD_NF_SERIE = 51; DELETE FROM EST_NF_ENT WHERE CD_FILIAL = 51;" &
+             "DELETE FROM EST_NF_ENT_IT WHERE CD_FILIAL = 51; DELETE FROM EST_NF_SAI WHERE CD_FILIAL IN (51,52,53);" &
+             "DELETE FROM EST_NF_SAI_IT WHERE CD_FILIAL IN (51,52,53); DELETE FROM PDV_CX WHERE CD_FILIAL IN (51,53);" &
+             "DELETE FROM PDV_VD WHERE CD_FILIAL IN (51,53); DELETE FROM PDV_VD_IT WHERE CD_FILIAL IN (51,53);" &
+             "DELETE FROM PDV_MAPA_RESUMO WHERE CD_FILIAL = 51; DELETE FROM EST_RPS WHERE CD_FILIAL = 53;" &
+             "DELETE FROM PDV_VD_IT_EST_RPS WHERE CD_FILIAL = 53;" &
+             "INSERT INTO GLB_MOV_OP (CD_MOV_OP, TP_MOV, FLAG_NAO_GERAR_ARQ_SPED) VALUES (51,0,0);" &
+             "INSERT INTO GLB_MOV_OP (CD_MOV_OP, TP_MOV, FLAG_NAO_GERAR_ARQ_SPED) VALUES (52,32,0);" &
+             "INSERT INTO GLB_NT_OP (CD_NT_OP, CFOP) VALUES (51,'1102'); INSERT INTO GLB_NT_OP (CD_NT_OP, CFOP) VALUES (52,'5102');" &
+             "INSERT INTO EST_PRODUTO (CD_PROD, DS_PROD, NCM, UNID) VALUES (51,'ARROZ','10063021','KG');" &
+             "INSERT INTO EST_PRODUTO (CD_PROD, DS_PROD, NCM, UNID) VALUES (52,'FEIJAO','05133319','KG');" &
+             "INSERT INTO EST_PRODUTO (CD_PROD, DS_PROD) VALUES (53,'CONSERTO');" &
+             "INSERT INTO EST_FORNECEDOR (CD_FORN, CGC) VALUES (59,'11.111.111/0001-91');" &
+             "INSERT INTO EST_NF_SERIE (CD_EMP, CD_NF_SERIE, SERIE, MODELO) VALUES (1,51,'1','55');" &
+             "INSERT INTO EST_NF_ENT (CD_EMP, CD_FILIAL, CD_NF, NF_NF, SERIE, MODELO, CD_NT_MOV, CD_FORN, DT_EMI, DT_ENT, CHV_NFE, TP_PGTO, VLR_TOT_NF, VLR_DESC) VALUES (1,51,1,100,'1','55',51,59,'2024-03-04','2024-03-05','K1',1,1000,0);" &
+             String.Format(It, "ENT") & "(1,51,1,1,51,51,100,1000,0,'000',1000,12,120,0,'50',1000,1.65,16.5,'50',1000,7.6,76);" &
+             Sai & "(1,51,2,200,51,51,5,'2024-03-10',0,'K2',0,500,0,0);" & String.Format(It, "SAI") & "(1,51,2,1,52,52,10,500,0,'000',500,18,90,0,'01',500,1.65,8.25,'01',500,7.6,38);" &
+             Sai & "(1,52,3,201,51,51,6,'2024-03-11',0,'K4',0,300,0,0);" & String.Format(It, "SAI") & "(1,52,3,1,51,52,5,300,0,'000',300,18,54,0,'01',300,1.65,4.95,'01',300,7.6,22.8);" &
+             Sai & "(1,53,4,600,51,52,5,'2024-03-18',0,'',0,200,0,10);" & String.Format(It, "SAI") & "(1,53,4,1,53,52,1,200,0,'',0,0,0,0,'01',200,1.65,3.3,'01',200,7.6,15.2);" &
+             "INSERT INTO PDV_CX (CD_EMP, CD_FILIAL, CD_CX, FLAG_NFCE, FLAG_SAT, CX_IMPORTACAO, ECF_MOD, ECF_FAB, NR_SAT) VALUES (1,51,1,1,0,0,NULL,NULL,NULL);" &
+             "INSERT INTO PDV_CX (CD_EMP, CD_FILIAL, CD_CX, FLAG_NFCE, FLAG_SAT, CX_IMPORTACAO, ECF_MOD, ECF_FAB, NR_SAT) VALUES (1,51,2,0,0,0,'MP-4200','BE0001',NULL);" &
+             "INSERT INTO PDV_CX (CD_EMP, CD_FILIAL, CD_CX, FLAG_NFCE, FLAG_SAT, CX_IMPORTACAO, ECF_MOD, ECF_FAB, NR_SAT) VALUES (1,51,3,0,1,0,NULL,NULL,'900001');" &
+             Vd & "(1,51,1,'2024-03-12',1,0,300,'2','K3');" & VdIt & "(1,51,1,'2024-03-12',1,52,1,2,100,0,'5102','01',100,1.65,1.65,'01',100,7.6,7.6);" &
+             VdIt & "(1,51,1,'2024-03-12',2,51,1,1,50,5,'5102','01',45,1.65,0.74,'01',45,7.6,3.42);" &
+             Vd & "(1,51,2,'2024-03-15',2,0,400,NULL,NULL);" & VdIt & "(1,51,2,'2024-03-15',1,51,1,3,30,0,'5102','01',30,1.65,0.5,'01',30,7.6,2.28);" &
+             "INSERT INTO PDV_MAPA_RESUMO (CD_EMP, CD_FILIAL, DT_ECF, CD_CX, CRO, CRZ, NUM_COO_FIN, GT_FIN, VL_BRT) VALUES (1,51,'2024-03-15',2,1,10,400,10000,30);" &
+             Vd & "(1,51,3,'2024-03-16',3,0,500,'1','K5');" & VdIt & "(1,51,3,'2024-03-16',1,52,1,1,20,0,'5102','01',20,1.65,0.33,'01',20,7.6,1.52);" &
+             Vd & "(1,53,5,'2024-03-20',9,0,0,NULL,NULL);" & VdIt & "(1,53,5,'2024-03-20',1,53,1,1,80,0,'5933','01',80,1.65,1.32,'01',80,7.6,6.08);" &
+             "INSERT INTO EST_RPS (CD_EMP, CD_FILIAL, ID, NR_RPS, SERIE, DT_COMP, CD_CLI) VALUES (1,53,1,700,'A','2024-03-20',8);" &
+             "INSERT INTO PDV_VD_IT_EST_RPS (CD_EMP, CD_FILIAL, CD_VD, CD_IT, ID) VALUES (1,53,5,1,1)")
     End Sub
 
     ''' <summary>Runs Gera on the UI thread with a fresh writer and file, and returns the written lines.</summary>
@@ -60,23 +60,23 @@ Public Class BlocoACTests
         Return IO.File.ReadAllLines(Caminho)
     End Function
 
-    ''' <summary>Block C of branch 71 as CMD_GERAR_Click builds it, with the given consolidation boxes.</summary>
+    ''' <summary>Block C of branch 51 as CMD_GERAR_Click builds it, with the given consolidation boxes.</summary>
     Private Shared Function BlocoC(ByVal ConsolidaEnt As Boolean, ByVal ConsolidaSai As Boolean) As String()
         Return Escreve(Sub(Sped)
                            RegSped.C001 = New Registros.RegC001 With {.IND_MOV = 0}
                            Sped.GerarArquivoTexto_Bloco_C(RegSped, "", 0, 1)
                            RegSped = New Escrituracao_PisCofins_Digital()
-                           FiliL_Rep_Agrup = 71
-                           RegSped.C010.Add(New Registros.RegC010 With {.CNPJ = "71111111000171", .IND_ESCRI = If(ConsolidaEnt Or ConsolidaSai, 1, 2), .COD_FILIAL = 71})
-                           If ConsolidaEnt Then Notas_Bloco_C_190("71", CDate(Periodo), CDate(Fim)) Else Notas_Bloco_C_100("71", CDate(Periodo), CDate(Fim), 0)
+                           FiliL_Rep_Agrup = 51
+                           RegSped.C010.Add(New Registros.RegC010 With {.CNPJ = "51111111000151", .IND_ESCRI = If(ConsolidaEnt Or ConsolidaSai, 1, 2), .COD_FILIAL = 51})
+                           If ConsolidaEnt Then Notas_Bloco_C_190("51", CDate(Periodo), CDate(Fim)) Else Notas_Bloco_C_100("51", CDate(Periodo), CDate(Fim), 0)
                            If ConsolidaSai Then
-                               Notas_Bloco_C_180("71", CDate(Periodo), CDate(Fim))
+                               Notas_Bloco_C_180("51", CDate(Periodo), CDate(Fim))
                            Else
-                               Notas_Bloco_C_100("71", CDate(Periodo), CDate(Fim), 1)
-                               Notas_Bloco_C_100_NFC_e("71", CDate(Periodo), CDate(Fim), 0, 0)
-                               If ConsolidaEnt Then RegistrosECF_C490("71", CDate(Periodo), CDate(Fim)) Else RegistrosECF_C400("71", CDate(Periodo), CDate(Fim))
-                               Notas_Bloco_C_500("71", CDate(Periodo), CDate(Fim))
-                               Notas_Bloco_C_860("71", CDate(Periodo), CDate(Fim))
+                               Notas_Bloco_C_100("51", CDate(Periodo), CDate(Fim), 1)
+                               Notas_Bloco_C_100_NFC_e("51", CDate(Periodo), CDate(Fim), 0, 0)
+                               If ConsolidaEnt Then RegistrosECF_C490("51", CDate(Periodo), CDate(Fim)) Else RegistrosECF_C400("51", CDate(Periodo), CDate(Fim))
+                               Notas_Bloco_C_500("51", CDate(Periodo), CDate(Fim))
+                               Notas_Bloco_C_860("51", CDate(Periodo), CDate(Fim))
                            End If
                            Sped.GerarArquivoTexto_Bloco_C(RegSped, "", 0, 1, , , , , contadorC491, ContadorC495)
                            RegSped = New Escrituracao_PisCofins_Digital() With {.C990 = New Registros.RegC990}
@@ -86,22 +86,22 @@ Public Class BlocoACTests
 
     <Fact>
     Public Sub BlocoC_documentos_da_filial()
-        Assert.Equal({"|C001|0|", "|C010|71111111000171|2|",
-                      "|C100|0|1|79|55|00|1|100|K1|04032024|05032024|1000,00|1|0,00|0,00|1000,00|9|0,00|0,00|0,00|1000,00|120,00|0,00|0,00|0,00|16,50|76,00|0,00|0,00|",
-                      "|C170|1|71|ARROZ|100,00000|KG|1000,00|0,00|0|000|1102|71|1000,00|12,00|120,00|0,00|0,00|0,00|0|||0,00|0,00|0,00|50|1000,00|1,6500|||16,50|50|1000,00|7,6000|||76,00||",
-                      "|C100|1|0|5|55|00|1|200|K2|10032024|10032024|500,00|0|0,00|0,00|500,00|9|0,00|0,00|0,00|500,00|90,00|0,00|0,00|0,00|8,25|38,00|0,00|0,00|",
-                      "|C170|1|72|FEIJAO|10,00000|KG|500,00|0,00|0|000|5102|72|500,00|18,00|90,00|0,00|0,00|0,00|0|||0,00|0,00|0,00|01|500,00|1,6500|||8,25|01|500,00|7,6000|||38,00||",
+        Assert.Equal({"|C001|0|", "|C010|51111111000151|2|",
+                      "|C100|0|1|F59|55|00|1|100|K1|04032024|05032024|1000,00|1|0,00|0,00|1000,00|9|0,00|0,00|0,00|1000,00|120,00|0,00|0,00|0,00|16,50|76,00|0,00|0,00|",
+                      "|C170|1|51|ARROZ|100,00000|KG|1000,00|0,00|0|000|1102|51|1000,00|12,00|120,00|0,00|0,00|0,00|0|||0,00|0,00|0,00|50|1000,00|1,6500|||16,50|50|1000,00|7,6000|||76,00||",
+                      "|C100|1|0|C5|55|00|1|200|K2|10032024|10032024|500,00|0|0,00|0,00|500,00|9|0,00|0,00|0,00|500,00|90,00|0,00|0,00|0,00|8,25|38,00|0,00|0,00|",
+                      "|C170|1|52|FEIJAO|10,00000|KG|500,00|0,00|0|000|5102|52|500,00|18,00|90,00|0,00|0,00|0,00|0|||0,00|0,00|0,00|01|500,00|1,6500|||8,25|01|500,00|7,6000|||38,00||",
                       "|C100|1|0||65|00|2|300|K3|12032024|12032024|145,00|0|5,00|0,00|150,00|9|0,00|0,00|0,00|0,00|0,00|0,00|0,00|0,00|2,39|11,02|0,00|0,00|",
                       "|C175|5102|150,00|5,00|01|145,00|1,6500|||2,39|01|145,00|7,6000|||11,02|||",
                       "|C400|2D|MP-4200|BE0001|2|", "|C405|15032024|1|10|400|10000,00|30,00|",
-                      "|C481|01|30,00|30,00|1,6500|||0,50|71||", "|C485|01|30,00|30,00|7,6000|||2,28|71||",
-                      "|C860|59|900001|16032024|500|500|", "|C870|72|5102|20,00|0,00|01|20,00|1,6500|0,33|01|20,00|7,6000|1,52||",
+                      "|C481|01|30,00|30,00|1,6500|||0,50|51||", "|C485|01|30,00|30,00|7,6000|||2,28|51||",
+                      "|C860|59|900001|16032024|500|500|", "|C870|52|5102|20,00|0,00|01|20,00|1,6500|0,33|01|20,00|7,6000|1,52||",
                       "|C990|15|"}, BlocoC(False, False))
         ' Consolidated entries and exits: C190 and C180 families by item instead of the documents.
-        Assert.Equal({"|C001|0|", "|C010|71111111000171|1|",
-                      "|C180|55|01032024|31032024|72|07133319||500,00|", "|C181|01|5102|500,00|0,00|500,00|1,6500|||8,25||",
+        Assert.Equal({"|C001|0|", "|C010|51111111000151|1|",
+                      "|C180|55|01032024|31032024|52|05133319||500,00|", "|C181|01|5102|500,00|0,00|500,00|1,6500|||8,25||",
                       "|C185|01|5102|500,00|0,00|500,00|7,6000|||38,00||",
-                      "|C190|55|01032024|31032024|71|10063021||1000|", "|C191|11111111000191|50|1102|1000,00|0,00|1000,00|1,6500|||16,50||",
+                      "|C190|55|01032024|31032024|51|10063021||1000|", "|C191|11111111000191|50|1102|1000,00|0,00|1000,00|1,6500|||16,50||",
                       "|C195|11111111000191|50|1102|1000,00|0,00|1000,00|7,6000|||76,00||", "|C990|9|"}, BlocoC(True, True))
     End Sub
 
@@ -111,14 +111,14 @@ Public Class BlocoACTests
     Public Sub BlocoC_vendas_sat_e_ecf_consolidado()
         For Each Caso In {({0, 0}, 1), ({1, 0}, 1), ({1, 1}, 1), ({0, 1}, 2)}
             UI(Sub()
-                   RegSped = New Escrituracao_PisCofins_Digital() : FiliL_Rep_Agrup = 71
-                   Notas_Bloco_C_100_NFC_e("71", CDate(Periodo), CDate(Fim), Caso.Item1(0), Caso.Item1(1))
+                   RegSped = New Escrituracao_PisCofins_Digital() : FiliL_Rep_Agrup = 51
+                   Notas_Bloco_C_100_NFC_e("51", CDate(Periodo), CDate(Fim), Caso.Item1(0), Caso.Item1(1))
                End Sub)
             Assert.Equal(Caso.Item2, RegSped.C100.Count)
         Next
         Assert.Equal({"59", "500", "K5", "20,00", "0,33"}, {RegSped.C100(1).COD_MOD, RegSped.C100(1).NUM_DOC, RegSped.C100(1).CHV_NFE, RegSped.C100(1).VL_DOC, RegSped.C100(1).C170(0).VL_PIS})
         Dim Linhas = BlocoC(True, False)
-        Assert.Equal({"|C490|01032024|31032024|2D|", "|C491|71|01|5102|30,00|30,00|1,6500|||0,50||", "|C495|71|01|5102|30,00|30,00|7,6000|||2,28||"},
+        Assert.Equal({"|C490|01032024|31032024|2D|", "|C491|51|01|5102|30,00|30,00|1,6500|||0,50||", "|C495|51|01|5102|30,00|30,00|7,6000|||2,28||"},
                      Linhas.Where(Function(l) l.StartsWith("|C4")).ToArray)
         Assert.DoesNotContain(Linhas, Function(l) l.StartsWith("|C100|0|"))
     End Sub
@@ -126,16 +126,16 @@ Public Class BlocoACTests
     <Fact>
     Public Sub BlocoA_nota_de_servico_e_rps()
         Dim Linhas = Escreve(Sub(Sped)
-                                 FiliL_Rep_Agrup = 73
-                                 Notas_Bloco_A("73", CDate(Periodo), CDate(Fim), "73.333.333/0001-73", 1)
+                                 FiliL_Rep_Agrup = 53
+                                 Notas_Bloco_A("53", CDate(Periodo), CDate(Fim), "53.333.333/0001-53", 1)
                                  RegSped.A990 = New Registros.RegA990
                                  Sped.GerarArquivoTexto_Bloco_A(RegSped)
                              End Sub)
-        Assert.Equal({"|A010|73333333000173|",
-                      "|A100|1|0|5|00|1||600||18032024|18032024|200,00|0|0,00|200,00|3,30|200,00|15,20|0,00|0,00|10,00|",
-                      "|A170|1|73|CONSERTO|200,00|0,00|||01|200,00|1,6500|3,30|01|200,00|7,6000|15,20|||",
-                      "|A100|1|0|8|00|A||700||20032024|20032024|80,00|0|0,00|80,00|1,32|80,00|6,08|0,00|0,00|0,00|",
-                      "|A170|1|73|CONSERTO|80,00|0,00|||01|80,00|1,6500|1,32|01|80,00|7,6000|6,08|||",
+        Assert.Equal({"|A010|53333333000153|",
+                      "|A100|1|0|C5|00|1||600||18032024|18032024|200,00|0|0,00|200,00|3,30|200,00|15,20|0,00|0,00|10,00|",
+                      "|A170|1|53|CONSERTO|200,00|0,00|||01|200,00|1,6500|3,30|01|200,00|7,6000|15,20|||",
+                      "|A100|1|0|C8|00|A||700||20032024|20032024|80,00|0|0,00|80,00|1,32|80,00|6,08|0,00|0,00|0,00|",
+                      "|A170|1|53|CONSERTO|80,00|0,00|||01|80,00|1,6500|1,32|01|80,00|7,6000|6,08|||",
                       "|A990|6|"}, Linhas)
     End Sub
 
@@ -144,7 +144,7 @@ Public Class BlocoACTests
     Public Sub TodosBlocos_notas_de_cada_filial_sob_seu_C010()
         Dim Linhas = Escreve(Sub(Sped)
                                  RegSped.C001 = New Registros.RegC001 With {.IND_MOV = 0}
-                                 For Each Filial In {71, 72}
+                                 For Each Filial In {51, 52}
                                      FiliL_Rep_Agrup = Filial
                                      RegSped.C010.Add(New Registros.RegC010 With {.CNPJ = Filial & "111111000100", .IND_ESCRI = 2, .COD_FILIAL = Filial})
                                      Notas_Bloco_C_100(CStr(Filial), CDate(Periodo), CDate(Fim), 1)
@@ -152,7 +152,7 @@ Public Class BlocoACTests
                                  RegSped.C990 = New Registros.RegC990
                                  Sped.GerarArquivoTexto_Todos_Blocos(RegSped, "", 0, 2, 0, 0, 0, 0)
                              End Sub)
-        Assert.Equal({"|C001|0|", "|C010|71111111000100|2|", "|C100|200|", "|C170|72|", "|C010|72111111000100|2|", "|C100|201|", "|C170|71|", "|C990|8|"},
+        Assert.Equal({"|C001|0|", "|C010|51111111000100|2|", "|C100|200|", "|C170|52|", "|C010|52111111000100|2|", "|C100|201|", "|C170|51|", "|C990|8|"},
                      Linhas.Select(Function(l) If(l.StartsWith("|C100|"), "|C100|" & l.Split("|"c)(8) & "|", If(l.StartsWith("|C170|"), "|C170|" & l.Split("|"c)(3) & "|", l))).ToArray)
     End Sub
 End Class

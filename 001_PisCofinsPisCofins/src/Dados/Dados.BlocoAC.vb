@@ -46,7 +46,7 @@ Partial Module Dados
             Dim Cab As DataRow = Doc.First
             Dim Entrada As Boolean = CInt(Cab("ORIGEM")) = 2
             Dim A100 As New RegA100 With {.CodNf = Doc.Key, .COD_FILIAL = CStr(FiliL_Rep_Agrup), .IND_OPER = If(Entrada, "0", "1"),
-                .IND_EMIT = If(Entrada, "1", "0"), .COD_PART = TxtAC(Cab("COD_PART")), .COD_SIT = "00", .SER = TxtAC(Cab("SERIE")),
+                .IND_EMIT = If(Entrada, "1", "0"), .COD_PART = PartAC(Entrada, Cab("COD_PART")), .COD_SIT = "00", .SER = TxtAC(Cab("SERIE")),
                 .SUBSER = "", .NUM_DOC = TxtAC(Cab("NUM_DOC")), .CHV_NFSE = "", .DT_DOC = DataAC(Cab("DT_DOC")),
                 .DT_EXE_SERV = DataAC(Cab("DT_EXE")), .VL_DOC = ValAC(SomaAC(Doc, "VLR_TOT_IT") - SomaAC(Doc, "VLR_DESC_IT")),
                 .IND_PGTO = TxtAC(Cab("TP_PGTO")), .VL_DESC = ValAC(SomaAC(Doc, "VLR_DESC_IT")),
@@ -184,7 +184,7 @@ Partial Module Dados
     Public Sub Notas_Bloco_C_500(ByVal CodFil As String, ByVal DtIni As Date, ByVal DtFim As Date)
         For Each Doc In LinhasAC(SqlNotasAC(CodFil, True, "N.MODELO IN " & ModelosC500AC), DtIni, DtFim).GroupBy(Function(r) r("CD_FILIAL").ToString & "-" & r("CD_NF").ToString)
             Dim Cab As DataRow = Doc.First
-            Dim C500 As New RegC500 With {.COD_PART = TxtAC(Cab("COD_PART")), .COD_MOD = TxtAC(Cab("COD_MOD")), .COD_SIT = "00", .SER = TxtAC(Cab("SERIE")),
+            Dim C500 As New RegC500 With {.COD_PART = PartAC(True, Cab("COD_PART")), .COD_MOD = TxtAC(Cab("COD_MOD")), .COD_SIT = "00", .SER = TxtAC(Cab("SERIE")),
                 .SUBSER = "", .NUM_DOC = TxtAC(Cab("NUM_DOC")), .DT_DOC = DataAC(Cab("DT_DOC")), .DT_ENT = DataAC(Cab("DT_ES")),
                 .VL_DOC = ValAC(NumAC(Cab("VLR_TOT_NF"))), .VL_ICMS = ValAC(SomaAC(Doc, "VLR_ICMS")), .COD_INF = "",
                 .VL_PIS = ValAC(SomaAC(Doc, "VLR_PIS")), .VL_COFINS = ValAC(SomaAC(Doc, "VLR_COFINS")), .CHV_DOCe = TxtAC(Cab("CHV"))}
@@ -273,7 +273,7 @@ Partial Module Dados
             Dim Cab As DataRow = Doc.First
             Dim Entrada As Boolean = TxtAC(Cab("ORIGEM")) = "E"
             Dim Key As String = Doc.Key
-            Dim C100 As New RegC100 With {.CodNf = Key, .COD_FILIAL = CStr(FiliL_Rep_Agrup), .COD_PART = TxtAC(Cab("COD_PART")),
+            Dim C100 As New RegC100 With {.CodNf = Key, .COD_FILIAL = CStr(FiliL_Rep_Agrup), .COD_PART = PartAC(Entrada, Cab("COD_PART")),
                 .COD_MOD = TxtAC(Cab("COD_MOD")), .COD_SIT = "00", .SER = TxtAC(Cab("SERIE")), .NUM_DOC = TxtAC(Cab("NUM_DOC")), .CHV_NFE = TxtAC(Cab("CHV")),
                 .DT_DOC = DataAC(Cab("DT_DOC")), .DT_E_S = DataAC(Cab("DT_ES")), .IND_PGTO = TxtAC(Cab("TP_PGTO")), .VL_ABAT_NT = ValAC(0),
                 .VL_MERC = ValAC(SomaAC(Doc, "VLR_TOT_IT")), .VL_FRT = ValAC(NumAC(Cab("VLR_FRETE"))), .VL_SEG = ValAC(NumAC(Cab("VLR_SEGURO"))),
@@ -324,6 +324,12 @@ Partial Module Dados
             New Parametros With {.Campo = "@DTFIM", .ValorCampo = DtFim.ToString("dd/MM/yyyy", CultureInfo.InvariantCulture), .TipoCampos = TipoCampos.Data}}
         If Not RetornaRegistro(Rs, Sql, Param) Then Return New List(Of DataRow)
         Return Rs.Tables(0).Rows.Cast(Of DataRow).ToList
+    End Function
+
+    ''' <summary>Participant code as block 0 writes it in 0150: "F" and the supplier, "C" and the customer.</summary>
+    Private Function PartAC(ByVal Fornecedor As Boolean, ByVal Codigo As Object) As String
+        If TxtAC(Codigo) = "" Then Return ""
+        Return If(Fornecedor, "F", "C") & TxtAC(Codigo)
     End Function
 
     Private Function NumAC(ByVal V As Object) As Decimal
