@@ -92,4 +92,47 @@ Public Class BlocoM1Tests
                       "|1500|012024|01||101|460,00|0,00|460,00|276,00|0,00|0,00|184,00|0,00|0,00|0,00|0,00|0,00|184,00|",
                       "|1990|3|"}, Linhas)
     End Sub
+
+    ' Job P5 from the button, on the sample data (group 1, branches 1 and 2, March 2024): one file with
+    ' blocks 0, A, C, D, F, M, 1 and 9 in order, each x990 and 9900 count equal to the lines written and
+    ' 9999 equal to the file's lines; without a carried credit balance block 1 has no movement.
+    <Fact>
+    Public Sub P5_Gerar_escreve_o_arquivo_com_as_contagens_certas()
+        LimpaBanco()
+        Exec(IO.File.ReadAllText(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../db/dados-exemplo.sql")))
+        Dim Linhas = Gerar()
+        Assert.Equal("0ACDFM19", String.Concat(Linhas.Select(Function(l) l(1)).Distinct()))
+        For Each Bloco As Char In "0ACDFM19"
+            Assert.Contains("|" & Bloco & "990|" & Linhas.Count(Function(l) l(1) = Bloco) & "|", Linhas)
+        Next
+        Dim Contagem = Linhas.GroupBy(Function(l) l.Split("|"c)(1)).ToDictionary(Function(g) g.Key, Function(g) g.Count())
+        Dim Resumo = Linhas.Where(Function(l) l.StartsWith("|9900|")).Select(Function(l) l.Split("|"c)).ToDictionary(Function(p) p(2), Function(p) CInt(p(3)))
+        Assert.Equal(Contagem.OrderBy(Function(p) p.Key), Resumo.OrderBy(Function(p) p.Key))
+        Assert.Equal("|9999|" & Linhas.Length & "|", Linhas.Last())
+        Assert.Contains("|M001|0|", Linhas)
+        Assert.Contains("|1001|0|", Linhas)
+        Assert.Equal(1, Contagem("1100"))
+
+        Exec("DELETE FROM CTB_APURA_PIS_COFINS_SALDO_CRED")
+        Linhas = Gerar()
+        Assert.Equal({"|1001|1|", "|1990|2|"}, Linhas.Where(Function(l) l(1) = "1"c))
+    End Sub
+
+    ''' <summary>Clicks Gerar for all branches of group 1 in the period and returns the lines of the file it names.</summary>
+    Private Shared Function Gerar() As String()
+        Dim Caminho As String = ""
+        UI(Sub()
+               ' The group list as the form's Load fills it, from the rows just inserted.
+               Form.LST_GRP_ECON.ValueMember = "Key" : Form.LST_GRP_ECON.DisplayMember = "Value"
+               Form.LST_GRP_ECON.DataSource = New List(Of KeyValuePair(Of String, String)) From {New KeyValuePair(Of String, String)("1", "GRUPO EXEMPLO")}
+               Form.LST_GRP_ECON.SelectedValue = "1"
+               Form.CHK_GRP_ECON.Checked = False
+               Form.CHK_GRP_ECON.Checked = True
+               Form.MSK_FT_INI.Text = Periodo : Form.MSK_DT_FIM.Text = Fim
+               Form.CMD_GERAR.PerformClick()
+               Assert.Equal("Arquivo gerado com sucesso.", Form.LBL_FILIAL.Text)
+               Caminho = Form.LBL_MSG.Text.Replace("Local do arquivo: ", "").Replace("\", "/")
+           End Sub)
+        Return IO.File.ReadAllLines(Caminho)
+    End Function
 End Class
