@@ -10,7 +10,7 @@ Partial Module Dados
             If Nota <> Row("CD_FILIAL").ToString & "/" & Row("CD_NF").ToString Then
                 Nota = Row("CD_FILIAL").ToString & "/" & Row("CD_NF").ToString
                 Doc = New Registros.RegD100 With {
-                    .IND_OPER = "0", .IND_EMIT = "1", .COD_PART = TextoDF(Row("CD_FORN")), .COD_MOD = TextoDF(Row("MODELO")),
+                    .IND_OPER = "0", .IND_EMIT = "1", .COD_PART = ParticipanteDF(Row("CD_FORN")), .COD_MOD = TextoDF(Row("MODELO")),
                     .COD_SIT = "00", .SER = TextoDF(Row("SERIE")), .SUBSER = "", .NUM_DOC = TextoDF(Row("NF_NF")),
                     .CHV_CTE = TextoDF(Row("CHV_NFE")), .DT_DOC = DataDF(Row("DT_EMI")), .DT_A_P = DataDF(Row("DT_ENT")),
                     .TP_CTe = "", .CHV_CTE_REF = "", .VL_DOC = ValorDF(Row("VLR_TOT_NF")), .VL_DESC = ValorDF(Row("VLR_DESC")),
@@ -39,7 +39,7 @@ Partial Module Dados
         For Each Row As DataRow In NotasBlocoD(CodFil, DtIni, DtFim, True)
             If Doc Is Nothing OrElse Doc.CodNf <> Row("CD_FILIAL").ToString & "/" & Row("CD_NF").ToString Then
                 Doc = New Registros.RegD500 With {
-                    .CodNf = Row("CD_FILIAL").ToString & "/" & Row("CD_NF").ToString, .IND_OPER = "0", .IND_EMIT = "1", .COD_PART = TextoDF(Row("CD_FORN")),
+                    .CodNf = Row("CD_FILIAL").ToString & "/" & Row("CD_NF").ToString, .IND_OPER = "0", .IND_EMIT = "1", .COD_PART = ParticipanteDF(Row("CD_FORN")),
                     .COD_MOD = TextoDF(Row("MODELO")), .COD_SIT = "00", .SER = TextoDF(Row("SERIE")), .SUBSER = "",
                     .NUM_DOC = TextoDF(Row("NF_NF")), .DT_DOC = DataDF(Row("DT_EMI")), .DT_A_P = DataDF(Row("DT_ENT")),
                     .VL_DOC = ValorDF(Row("VLR_TOT_NF")), .VL_DESC = ValorDF(Row("VLR_DESC")), .VL_SERV = ValorDF(Row("VLR_TOT_NF")),
@@ -142,6 +142,11 @@ Partial Module Dados
     Private Function ValorDF(ByVal Valor As Object, Optional ByVal Casas As Integer = 2) As String
         If IsDBNull(Valor) Then Valor = 0
         Return CDec(Valor).ToString("F" & Casas, Globalization.CultureInfo.GetCultureInfo("pt-BR"))
+    End Function
+
+    ''' <summary>The supplier as block 0's 0150 codes it: "F" and its code.</summary>
+    Private Function ParticipanteDF(ByVal CdForn As Object) As String
+        Return If(IsDBNull(CdForn), "", "F" & CdForn.ToString)
     End Function
 
     Private Function TextoDF(ByVal Valor As Object) As String
