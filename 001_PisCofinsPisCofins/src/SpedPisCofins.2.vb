@@ -121,12 +121,12 @@ Partial Public Class SpedPisCofins
                         nRow = RsTemp.NewRow
                         nRow.Item("Reg") = "9900"
                         nRow.Item("REG_BLC") = RegC100.REG.Trim
-                        ' This row is created once, on the first C100 written, with the size of
-                        ' the whole _moEPCD.C100 collection across all branches. It is never
-                        ' raised afterwards. Every C100 in that collection is therefore expected
-                        ' to be written under some branch.
-                        nRow.Item("QTD_REG_BLC") = _moEPCD.C100.Count
+                        ' The form writes block C one branch at a time, so each C100 written adds
+                        ' one to the count of the file.
+                        nRow.Item("QTD_REG_BLC") = 1
                         RsTemp.Rows.Add(nRow)
+                    Else
+                        drow(0).Item("QTD_REG_BLC") += 1
                     End If
                     FilterC.CodNf = 0
                     ' CodNf must be set to this invoice's value before the C110, C175 and C170

@@ -13,8 +13,6 @@ Public Module Harness
     Private Marshal As Control
     Private Vigia As System.Windows.Forms.Timer
     Private Aberto As Boolean
-    ''' <summary>The start date the form showed when it opened.</summary>
-    Public DataInicialPadrao As String
 
     Public ReadOnly Property Form As FRM_PISCOFINS
         Get
@@ -69,10 +67,7 @@ Public Module Harness
 
     ''' <summary>Shows the main form once (its Load connects through siga2.ini and fills the lists).</summary>
     Public Sub AbreForm()
-        If Not Aberto Then UI(Sub()
-                                  Form.Show()
-                                  DataInicialPadrao = Form.MSK_FT_INI.Text
-                              End Sub)
+        If Not Aberto Then UI(Sub() Form.Show())
         Aberto = True
     End Sub
 

@@ -1,6 +1,10 @@
 ''' <summary>Jobs P1-P4 and P6: the start, the form's lists and its own rules.</summary>
 <Collection("Form")>
 Public Class StartTests
+    ''' <summary>A form of its own, loaded on this class's data (the shared one serves the generation tests).</summary>
+    Private Shared F As FRM_PISCOFINS
+    Private Shared DataInicialPadrao As String
+
     Shared Sub New()
         LimpaBanco()
         Exec("INSERT INTO PRC_GRP_ECON (CD_GRP_ECON,NM_GRP_ECON,STS_GRP_ECON) VALUES (1,'GRUPO UM',0); INSERT INTO PRC_GRP_ECON (CD_GRP_ECON,NM_GRP_ECON,STS_GRP_ECON) VALUES (2,'GRUPO INATIVO',1);" &
@@ -13,8 +17,14 @@ Public Class StartTests
              "INSERT INTO PRC_GRP_ECON_PRC_FILIAL (CD_GRP_ECON,CD_EMP,CD_FILIAL) VALUES (1,1,3); INSERT INTO PRC_GRP_ECON_PRC_FILIAL (CD_GRP_ECON,CD_EMP,CD_FILIAL) VALUES (3,1,4);" &
              "INSERT INTO GLB_IMPOSTOS (TIPO_IMPOSTO,PERC_IMP) VALUES (1,1.65); INSERT INTO GLB_IMPOSTOS (TIPO_IMPOSTO,PERC_IMP) VALUES (2,7.6);" &
              "INSERT INTO GLB_IMPOSTOS (TIPO_IMPOSTO,PERC_IMP) VALUES (32,0.65); INSERT INTO GLB_IMPOSTOS (TIPO_IMPOSTO,PERC_IMP) VALUES (33,3)")
-        AbreForm()
-        UI(Sub() Form.Limpar())
+        ' Locals, not the shared fields: the UI thread must not wait for this type's initializer.
+        Dim Novo As FRM_PISCOFINS = Nothing, Inicio As String = ""
+        UI(Sub()
+               Novo = New FRM_PISCOFINS()
+               Novo.Show()
+               Inicio = Novo.MSK_FT_INI.Text
+           End Sub)
+        F = Novo : DataInicialPadrao = Inicio
     End Sub
 
     Private Shared Function Itens(ByVal Lst As ListBox) As String()
@@ -24,8 +34,8 @@ Public Class StartTests
     <Fact>
     Public Sub P1_Start_lista_grupos_ativos_e_nome_do_banco()
         UI(Sub()
-               Assert.Equal({"GRUPO CUMULATIVO", "GRUPO UM"}, Itens(Form.LST_GRP_ECON).OrderBy(Function(s) s).ToArray())
-               Assert.Contains("Banco Dados : ERP", Form.StatusStrip1.Items.Cast(Of ToolStripItem).Select(Function(i) i.Text))
+               Assert.Equal({"GRUPO CUMULATIVO", "GRUPO UM"}, Itens(F.LST_GRP_ECON).OrderBy(Function(s) s).ToArray())
+               Assert.Contains("Banco Dados : ERP", F.StatusStrip1.Items.Cast(Of ToolStripItem).Select(Function(i) i.Text))
                Assert.Equal("01/" & Date.Today.ToString("MM/yyyy"), DataInicialPadrao)
            End Sub)
     End Sub
@@ -64,48 +74,48 @@ Public Class StartTests
     <Fact>
     Public Sub P2_Grupo_lista_filiais_ativas_na_ordem_e_aliquotas_do_regime()
         UI(Sub()
-               Form.LST_GRP_ECON.SelectedValue = "1"
-               Assert.Equal({"LOJA B", "LOJA A"}, Itens(Form.LST_FILIAIS))
-               Assert.Equal("Alíquota Pis Não Cumulativo = 1,65", Form.LBL_ALIQ_PIS.Text)
-               Assert.Equal("Alíquota Cofins Não Cumulativo = 7,60", Form.LBL_ALIQ_COFINS.Text)
-               Form.LST_GRP_ECON.SelectedValue = "3"
-               Assert.Equal({"LOJA C"}, Itens(Form.LST_FILIAIS))
-               Assert.Equal("Alíquota Pis Cumulativo = 0,65", Form.LBL_ALIQ_PIS.Text)
-               Assert.Equal("Alíquota Cofins Cumulativo = 3,00", Form.LBL_ALIQ_COFINS.Text)
+               F.LST_GRP_ECON.SelectedValue = "1"
+               Assert.Equal({"LOJA B", "LOJA A"}, Itens(F.LST_FILIAIS))
+               Assert.Equal("Alíquota Pis Não Cumulativo = 1,65", F.LBL_ALIQ_PIS.Text)
+               Assert.Equal("Alíquota Cofins Não Cumulativo = 7,60", F.LBL_ALIQ_COFINS.Text)
+               F.LST_GRP_ECON.SelectedValue = "3"
+               Assert.Equal({"LOJA C"}, Itens(F.LST_FILIAIS))
+               Assert.Equal("Alíquota Pis Cumulativo = 0,65", F.LBL_ALIQ_PIS.Text)
+               Assert.Equal("Alíquota Cofins Cumulativo = 3,00", F.LBL_ALIQ_COFINS.Text)
            End Sub)
     End Sub
 
     <Fact>
     Public Sub P3_Todas_as_filiais_marca_e_desmarca()
         UI(Sub()
-               Form.LST_GRP_ECON.SelectedValue = "1"
-               Form.CHK_GRP_ECON.Checked = True
-               Assert.Equal(2, Form.LST_FILIAIS.SelectedItems.Count)
-               Form.CHK_GRP_ECON.Checked = False
+               F.LST_GRP_ECON.SelectedValue = "1"
+               F.CHK_GRP_ECON.Checked = True
+               Assert.Equal(2, F.LST_FILIAIS.SelectedItems.Count)
+               F.CHK_GRP_ECON.Checked = False
                ' Mono's data-bound ListBox keeps the row of its current position selected.
-               Assert.InRange(Form.LST_FILIAIS.SelectedItems.Count, 0, 1)
+               Assert.InRange(F.LST_FILIAIS.SelectedItems.Count, 0, 1)
            End Sub)
     End Sub
 
     <Fact>
     Public Sub P4_Regras_do_formulario()
         UI(Sub()
-               Form.MSK_FT_INI.Text = "10/02/2024"
-               Form.MSK_FT_INI.Focus()
-               Form.CMD_GERAR.Focus()
-               Assert.Equal("29/02/2024", Form.MSK_DT_FIM.Text)
-               Form.CBO_TP_ESCRT.SelectedIndex = 1
-               Assert.True(Form.TXT_RECBIBO.Enabled)
+               F.MSK_FT_INI.Text = "10/02/2024"
+               F.MSK_FT_INI.Focus()
+               F.CMD_GERAR.Focus()
+               Assert.Equal("29/02/2024", F.MSK_DT_FIM.Text)
+               F.CBO_TP_ESCRT.SelectedIndex = 1
+               Assert.True(F.TXT_RECBIBO.Enabled)
                Mensagens.Clear()
-               Assert.False(Form.Validadados())
-               Form.TXT_RECBIBO.Text = "123"
-               Assert.False(Form.Validadados())
-               Form.CBO_TP_ESCRT.SelectedIndex = 0
-               Assert.False(Form.TXT_RECBIBO.Enabled)
-               Form.MSK_DT_FIM.Text = "31/13/2024"
-               Assert.False(Form.Validadados())
-               Form.MSK_DT_FIM.Text = "29/02/2024"
-               Assert.True(Form.Validadados())
+               Assert.False(F.Validadados())
+               F.TXT_RECBIBO.Text = "123"
+               Assert.False(F.Validadados())
+               F.CBO_TP_ESCRT.SelectedIndex = 0
+               Assert.False(F.TXT_RECBIBO.Enabled)
+               F.MSK_DT_FIM.Text = "31/13/2024"
+               Assert.False(F.Validadados())
+               F.MSK_DT_FIM.Text = "29/02/2024"
+               Assert.True(F.Validadados())
            End Sub)
         Assert.Equal({"Dados do Recibo anterior não informado", "Dados do Recibo anterior devem ser de 41 caracteres", "Data Final não é uma data válida"}, Mensagens)
     End Sub
@@ -119,7 +129,11 @@ Public Class StartTests
 
     <Fact>
     Public Sub P6_Sair_encerra_o_programa()
-        UI(Sub() Form.Hide())
+        Dim Abertos As List(Of System.Windows.Forms.Form) = Nothing
+        UI(Sub()
+               Abertos = Application.OpenForms.Cast(Of System.Windows.Forms.Form).Where(Function(x) x.Visible).ToList()
+               Abertos.ForEach(Sub(x) x.Hide())
+           End Sub)
         Dim P = Process.Start(New ProcessStartInfo("mono", """" & GetType(FRM_PISCOFINS).Assembly.Location & """") With {.UseShellExecute = False})
         Try
             Dim Janela = Xdotool("search --sync --onlyvisible --name ""Gerador SPED""").Split(CChar(vbLf))(0)
@@ -130,7 +144,7 @@ Public Class StartTests
             Assert.Equal(0, P.ExitCode)
         Finally
             If Not P.HasExited Then P.Kill()
-            UI(Sub() Form.Show())
+            UI(Sub() Abertos.ForEach(Sub(x) x.Show()))
         End Try
     End Sub
 End Class
