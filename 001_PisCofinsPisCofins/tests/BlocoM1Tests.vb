@@ -118,9 +118,25 @@ Public Class BlocoM1Tests
         Assert.Equal({"|1001|1|", "|1990|2|"}, Linhas.Where(Function(l) l(1) = "1"c))
     End Sub
 
-    ''' <summary>Clicks Gerar for all branches of group 1 in the period and returns the lines of the file it names.</summary>
-    Private Shared Function Gerar() As String()
-        Dim Caminho As String = ""
+    ' The form's own branches of Gerar: no branch with movement, a period up to 31/10/2017 (no 0500),
+    ' a till day without summary map (generation stops with its message).
+    <Fact>
+    Public Sub P5_Gerar_sem_movimento_corte_do_0500_e_mapa_resumo_ausente()
+        LimpaBanco()
+        Exec(IO.File.ReadAllText(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../db/dados-exemplo.sql")))
+        Assert.Equal({"", "Não há registros para estes parâmetros."}, Clica("01/01/2020", "31/01/2020"))
+        Assert.Contains(Gerar(), Function(l) l.StartsWith("|0500|"))
+        Exec("UPDATE EST_NF_SAI SET DT_EMI_NF = '2017-10-10'")
+        Assert.DoesNotContain(Gerar("01/10/2017", "31/10/2017"), Function(l) l.StartsWith("|0500|"))
+        Exec("DELETE FROM PDV_MAPA_RESUMO")
+        Mensagens.Clear()
+        Assert.Equal("Não foi possível gerar o arquivo. Veja Mapas resumos Não gravados em:", Clica(Periodo, Fim)(0))
+        Assert.Equal({"Não existe Mapa Resumo gravado para a Filial 1, dia 15 Caixa 02    Corrija este registro para que o arquivo seja gerado."}, Mensagens)
+    End Sub
+
+    ''' <summary>Clicks Gerar for all branches of group 1 in the period and returns the form's two message lines.</summary>
+    Private Shared Function Clica(ByVal Ini As String, ByVal DtFim As String) As String()
+        Dim Textos As String() = Nothing
         UI(Sub()
                ' The group list as the form's Load fills it, from the rows just inserted.
                Form.LST_GRP_ECON.ValueMember = "Key" : Form.LST_GRP_ECON.DisplayMember = "Value"
@@ -128,11 +144,17 @@ Public Class BlocoM1Tests
                Form.LST_GRP_ECON.SelectedValue = "1"
                Form.CHK_GRP_ECON.Checked = False
                Form.CHK_GRP_ECON.Checked = True
-               Form.MSK_FT_INI.Text = Periodo : Form.MSK_DT_FIM.Text = Fim
+               Form.MSK_FT_INI.Text = Ini : Form.MSK_DT_FIM.Text = DtFim
                Form.CMD_GERAR.PerformClick()
-               Assert.Equal("Arquivo gerado com sucesso.", Form.LBL_FILIAL.Text)
-               Caminho = Form.LBL_MSG.Text.Replace("Local do arquivo: ", "").Replace("\", "/")
+               Textos = {Form.LBL_FILIAL.Text, Form.LBL_MSG.Text}
            End Sub)
-        Return IO.File.ReadAllLines(Caminho)
+        Return Textos
+    End Function
+
+    ''' <summary>Clicks Gerar and returns the lines of the file the form names.</summary>
+    Private Shared Function Gerar(Optional ByVal Ini As String = Periodo, Optional ByVal DtFim As String = Fim) As String()
+        Dim Textos = Clica(Ini, DtFim)
+        Assert.Equal("Arquivo gerado com sucesso.", Textos(0))
+        Return IO.File.ReadAllLines(Textos(1).Replace("Local do arquivo: ", "").Replace("\", "/"))
     End Function
 End Class
