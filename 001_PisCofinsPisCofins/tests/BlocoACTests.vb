@@ -46,23 +46,9 @@ Public Class BlocoACTests
              "INSERT INTO PDV_VD_IT_EST_RPS (CD_EMP, CD_FILIAL, CD_VD, CD_IT, ID) VALUES (1,53,5,1,1)")
     End Sub
 
-    ''' <summary>Runs Gera on the UI thread with a fresh writer and file, and returns the written lines.</summary>
-    Private Shared Function Escreve(ByVal Gera As Action(Of SpedPisCofins)) As String()
-        Dim Caminho = IO.Path.GetTempFileName()
-        UI(Sub()
-               Form.MSK_FT_INI.Text = Periodo : Form.MSK_DT_FIM.Text = Fim
-               Util.arquivo = New IO.StreamWriter(Caminho, False, Text.Encoding.ASCII)
-               RegSped = New Escrituracao_PisCofins_Digital()
-               CodCta = "" : contadorC491 = 0 : ContadorC495 = 0
-               Gera(New SpedPisCofins())
-               Util.arquivo.Close()
-           End Sub)
-        Return IO.File.ReadAllLines(Caminho)
-    End Function
-
     ''' <summary>Block C of branch 51 as CMD_GERAR_Click builds it, with the given consolidation boxes.</summary>
     Private Shared Function BlocoC(ByVal ConsolidaEnt As Boolean, ByVal ConsolidaSai As Boolean) As String()
-        Return Escreve(Sub(Sped)
+        Return Escreve(Periodo, Fim, Sub(Sped)
                            RegSped.C001 = New Registros.RegC001 With {.IND_MOV = 0}
                            Sped.GerarArquivoTexto_Bloco_C(RegSped, "", 0, 1)
                            RegSped = New Escrituracao_PisCofins_Digital()
@@ -125,7 +111,7 @@ Public Class BlocoACTests
 
     <Fact>
     Public Sub BlocoA_nota_de_servico_e_rps()
-        Dim Linhas = Escreve(Sub(Sped)
+        Dim Linhas = Escreve(Periodo, Fim, Sub(Sped)
                                  FiliL_Rep_Agrup = 53
                                  Notas_Bloco_A("53", CDate(Periodo), CDate(Fim), "53.333.333/0001-53", 1)
                                  RegSped.A990 = New Registros.RegA990
@@ -142,7 +128,7 @@ Public Class BlocoACTests
     ' Job P7: one call writes the whole file; each branch's invoices stay under its own C010.
     <Fact>
     Public Sub TodosBlocos_notas_de_cada_filial_sob_seu_C010()
-        Dim Linhas = Escreve(Sub(Sped)
+        Dim Linhas = Escreve(Periodo, Fim, Sub(Sped)
                                  RegSped.C001 = New Registros.RegC001 With {.IND_MOV = 0}
                                  For Each Filial In {51, 52}
                                      FiliL_Rep_Agrup = Filial

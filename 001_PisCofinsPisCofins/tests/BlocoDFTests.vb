@@ -9,20 +9,6 @@ Public Class BlocoDFTests
         AbreForm()
     End Sub
 
-    ''' <summary>Runs Gera on the UI thread with a fresh writer and file, and returns the written lines.</summary>
-    Private Shared Function Escreve(ByVal Gera As Action(Of SpedPisCofins)) As String()
-        Dim Caminho = IO.Path.GetTempFileName()
-        UI(Sub()
-               Form.MSK_FT_INI.Text = Periodo : Form.MSK_DT_FIM.Text = Fim
-               Util.arquivo = New IO.StreamWriter(Caminho, False, Text.Encoding.ASCII)
-               RegSped = New Escrituracao_PisCofins_Digital()
-               CodCta = ""
-               Gera(New SpedPisCofins())
-               Util.arquivo.Close()
-           End Sub)
-        Return IO.File.ReadAllLines(Caminho)
-    End Function
-
     ' Branch 61: a freight CT-e (model 57, TP_MOV 29) and a telecom bill (model 22, TP_MOV 63) in March,
     ' a freight entry of April, and a March freight entry whose movement is flagged to skip SPED.
     <Fact>
@@ -40,7 +26,7 @@ Public Class BlocoDFTests
              "INSERT INTO EST_NF_ENT_IT (CD_EMP, CD_FILIAL, CD_NF, CD_IT, VLR_TOT_IT, NAT_BC_CRED, CST_PIS, VLR_BASE_PIS, ALIQ_PIS, VLR_PIS, CST_COFINS, VLR_BASE_COFINS, ALIQ_COFINS, VLR_COFINS, VLR_BASE_ICMS, VLR_ICMS) VALUES (1,61,2,2,80,'13','50',80,1.65,1.32,'50',80,7.6,6.08,80,20);" &
              "INSERT INTO EST_NF_ENT_IT (CD_EMP, CD_FILIAL, CD_NF, CD_IT, VLR_TOT_IT, CST_PIS, VLR_BASE_PIS, VLR_PIS) VALUES (1,61,3,1,900,'50',900,14.85);" &
              "INSERT INTO EST_NF_ENT_IT (CD_EMP, CD_FILIAL, CD_NF, CD_IT, VLR_TOT_IT, CST_PIS, VLR_BASE_PIS, VLR_PIS) VALUES (1,61,4,1,700,'50',700,11.55)")
-        Dim Linhas = Escreve(Sub(Sped)
+        Dim Linhas = Escreve(Periodo, Fim, Sub(Sped)
                                  RegSped.D001 = New Registros.RegD001 With {.IND_MOV = 0}
                                  Sped.GerarArquivoTexto_Bloco_D(RegSped, "", 0, 1)
                                  RegSped = New Escrituracao_PisCofins_Digital()
@@ -76,7 +62,7 @@ Public Class BlocoDFTests
              F100 & "(1,63,'2024-03-20','1','P2','IT2',400,'01',400,1.65,6.6,'01',400,7.6,30.4,NULL,NULL,'3.1.1','RECEITA');" &
              F120 & "(1,62,'2024-03-31','09','01','0','1',3000,0,'50',3000,1.65,49.5,'50',3000,7.6,228,'1.2.3','MAQUINA');" &
              F120 & "(1,63,'2024-04-30','09','01','0','1',3000,0,'50',3000,1.65,49.5,'50',3000,7.6,228,'1.2.3','MAQUINA ABRIL')")
-        Dim Linhas = Escreve(Sub(Sped)
+        Dim Linhas = Escreve(Periodo, Fim, Sub(Sped)
                                  RegSped.F001 = New Registros.RegF001 With {.IND_MOV = 0}
                                  Sped.GerarArquivoTexto_Bloco_F(RegSped, "", 0, 2)
                                  RegSped = New Escrituracao_PisCofins_Digital()

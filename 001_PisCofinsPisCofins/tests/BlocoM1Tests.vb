@@ -28,19 +28,12 @@ Public Class BlocoM1Tests
              "INSERT INTO CTB_PIS_COFINS_M400_M800 VALUES (1,71,2024,3,'06','06','999',200)")
     End Sub
 
-    ''' <summary>Runs Gera on the UI thread with a fresh writer and file, and returns the written lines.</summary>
+    ''' <summary>Harness.Escreve for this class's period, at the rates its expected values use.</summary>
     Private Shared Function Escreve(ByVal Gera As Action(Of SpedPisCofins)) As String()
-        Dim Caminho = IO.Path.GetTempFileName()
-        UI(Sub()
-               Form.MSK_FT_INI.Text = Periodo : Form.MSK_DT_FIM.Text = Fim
-               AliqPis = 1.65 : AliqCofins = 7.6
-               Util.arquivo = New IO.StreamWriter(Caminho, False, Text.Encoding.ASCII)
-               RegSped = New Escrituracao_PisCofins_Digital()
-               ContadorM200 = 0 : Contador1100 = 0 : Contador1500 = 0
-               Gera(New SpedPisCofins())
-               Util.arquivo.Close()
-           End Sub)
-        Return IO.File.ReadAllLines(Caminho)
+        Return Harness.Escreve(Periodo, Fim, Sub(Sped)
+                                                 AliqPis = 1.65 : AliqCofins = 7.6
+                                                 Gera(Sped)
+                                             End Sub)
     End Function
 
     <Fact>

@@ -79,6 +79,24 @@ Public Module Harness
         Next
     End Sub
 
+    ''' <summary>
+    ''' Runs Gera on the UI thread for the period, with a fresh RegSped, counters at zero and a new
+    ''' file as Util.arquivo, and returns the lines written.
+    ''' </summary>
+    Public Function Escreve(ByVal Ini As String, ByVal DtFim As String, ByVal Gera As Action(Of SpedPisCofins)) As String()
+        Dim Caminho = IO.Path.GetTempFileName()
+        UI(Sub()
+               Form.MSK_FT_INI.Text = Ini : Form.MSK_DT_FIM.Text = DtFim
+               Util.arquivo = New IO.StreamWriter(Caminho, False, Text.Encoding.ASCII)
+               RegSped = New Escrituracao_PisCofins_Digital()
+               CodCta = "" : contadorC491 = 0 : ContadorC495 = 0
+               ContadorM200 = 0 : Contador1100 = 0 : Contador1500 = 0
+               Gera(New SpedPisCofins())
+               Util.arquivo.Close()
+           End Sub)
+        Return IO.File.ReadAllLines(Caminho)
+    End Function
+
     ''' <summary>Runs SQL statements (separated by ";") on the database of siga2.ini.</summary>
     Public Sub Exec(ByVal Sql As String)
         If Cn Is Nothing OrElse Cn.State <> ConnectionState.Open Then UI(Sub() AbreConexaoNew(Cn))
