@@ -14,7 +14,7 @@ Partial Public Class SpedPisCofins
     ''' counter. RsTemp collects the 9900 summary rows: Reg, REG_BLC (a register code) and
     ''' QTD_REG_BLC (its line count). The block 9 summary is written only when FinalArquivo is
     ''' nonzero. Collections enumerated without a Nothing check must be non-null: R0140, R0150,
-    ''' R0200, R0400, A100, C010, C100, C500, D100, D500, M100, M110, M200, M400, M500, M510 and
+    ''' R0200, R0400, R0500, A100, C010, C100, C500, D100, D500, M100, M110, M200, M400, M500, M510 and
     ''' M800.
     ''' </summary>
     Public Sub GerarArquivoTexto_Todos_Blocos(ByVal _moEPCD As Escrituracao_PisCofins_Digital, ByVal StrFilial As String, ByVal FinalArquivo As Integer, ByVal QtdeFiliais_C As Integer, ByVal QtdeReg150 As Long, ByVal QtdeReg200 As Long, ByVal QtdeReg400 As Long, ByVal QtdeFiliais_A As Integer)
@@ -355,12 +355,32 @@ Partial Public Class SpedPisCofins
             linha.Remove(0, linha.Length)
             ContadorRegistro0 += 1
         End If
-        If _moEPCD.R0500 IsNot Nothing Then
+        For Each Reg0500 As Reg0500 In _moEPCD.R0500
+            linha.Append("|" & Reg0500.REG.Trim & "|")
+            linha.Append(Reg0500.DT_ALT.Trim & "|")
+            linha.Append(Reg0500.COD_NAT_CC.Trim & "|")
+            linha.Append(Reg0500.IND_CTA.Trim & "|")
+            linha.Append(Reg0500.NIVEL.Trim & "|")
+            linha.Append(Reg0500.COD_CTA.Trim & "|")
+            linha.Append(Reg0500.NOME_CTA.Trim & "|")
+            linha.Append(Reg0500.COD_CTA_REF.Trim & "|")
+            linha.Append(Reg0500.CNPJ_EST.Trim & "|" & Environment.NewLine.ToString)
+
             arquivo.Flush()
             arquivo.Write(linha)
             linha.Remove(0, linha.Length)
+            VrRows = RsTemp.Select("REG_BLC ='" & Reg0500.REG.Trim & "'")
+            If VrRows.Length = 0 Then
+                LinDados = RsTemp.NewRow
+                LinDados.Item("Reg") = "9900"
+                LinDados.Item("REG_BLC") = Reg0500.REG.Trim
+                LinDados.Item("QTD_REG_BLC") = 1
+                RsTemp.Rows.Add(LinDados)
+            Else
+                VrRows(0)("QTD_REG_BLC") += 1
+            End If
             ContadorRegistro0 += 1
-        End If
+        Next
         If _moEPCD.R0600 IsNot Nothing Then
             linha.Append("|" & _moEPCD.R0600.REG.Trim & "|")
             linha.Append(_moEPCD.R0600.DT_ALT.Trim & "|")
@@ -373,9 +393,8 @@ Partial Public Class SpedPisCofins
             ContadorRegistro0 += 1
         End If
         If _moEPCD.R0990 IsNot Nothing Then
-            ' Block 0's closing total adds QtdeFiliais_C instead of the single 1 used by other
-            ' blocks. For example, 12 counted lines and QtdeFiliais_C = 1 give |0990|13|.
-            ContadorRegistro0 += QtdeFiliais_C
+            ' The counter is incremented before it is written so the 0990 record counts itself.
+            ContadorRegistro0 += 1
             linha.Append("|" & _moEPCD.R0990.REG.Trim & "|")
             linha.Append(ContadorRegistro0.ToString & "|" & Environment.NewLine.ToString)
 

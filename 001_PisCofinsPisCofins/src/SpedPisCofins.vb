@@ -387,7 +387,6 @@ Partial Public Class SpedPisCofins
         ' REGISTRO 0900 : COMPOSIÇÃO DAS RECEITAS DO PERÍODO
         ' ---------------------------------------------------------------------------
         If _moEPCD.R0900 IsNot Nothing Then
-            ' 0900 adds to ContadorRegistro0 but adds no 9900 row to RsTemp.
             StrBuilder.Append("|" & _moEPCD.R0900.REG.Trim & "|")
             StrBuilder.Append(_moEPCD.R0900.REC_TOTAL_BLOCO_A.Trim & "|")
             StrBuilder.Append(_moEPCD.R0900.REC_NRB_BLOCO_A.Trim & "|")
@@ -401,12 +400,19 @@ Partial Public Class SpedPisCofins
             StrBuilder.Append(_moEPCD.R0900.REC_NRB_BLOCO_I.Trim & "|")
             StrBuilder.Append(_moEPCD.R0900.REC_TOTAL_BLOCO_1.Trim & "|")
             StrBuilder.Append(_moEPCD.R0900.REC_NRB_BLOCO_1.Trim & "|")
-            StrBuilder.Append(_moEPCD.R0900.REC_TOTAL_BLOCO_1.Trim & "|")
             StrBuilder.Append(_moEPCD.R0900.REC_TOTAL_PERIODO.Trim & "|")
             StrBuilder.Append(_moEPCD.R0900.REC_TOTAL_NRB_PERÍODO.Trim & "|" & Environment.NewLine.ToString)
             Util.arquivo.Flush()
             Util.arquivo.Write(StrBuilder)
             StrBuilder.Remove(0, StrBuilder.Length)
+            AuxRows = RsTemp.Select("REG_BLC ='" & _moEPCD.R0900.REG.Trim & "'")
+            If AuxRows.Length = 0 Then
+                Row = RsTemp.NewRow()
+                Row("Reg") = "9900"
+                Row("REG_BLC") = _moEPCD.R0900.REG.Trim
+                Row("QTD_REG_BLC") = 1
+                RsTemp.Rows.Add(Row)
+            End If
             ContadorRegistro0 += 1
         End If
 

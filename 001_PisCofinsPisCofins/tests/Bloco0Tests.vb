@@ -96,15 +96,29 @@ Public Class Bloco0Tests
 
     <Fact>
     Public Sub P5_Bloco9_conta_cada_registro_e_o_arquivo()
-        Dim Linhas = GeraArquivo()
-        Dim Contagens = Linhas.Where(Function(l) l.StartsWith("|9900|")).ToList()
-        Assert.Equal(Linhas.Select(Function(l) l.Substring(1, 4)).Distinct().Count(), Contagens.Count)
-        For Each L In Contagens
-            Dim C = L.Split("|"c)
-            Assert.True(Linhas.Count(Function(x) x.StartsWith("|" & C(2) & "|")) = CInt(C(3)), L)
-        Next
-        Assert.Equal("|9990|" & Linhas.Count(Function(l) l.StartsWith("|9")) & "|", Linhas(Linhas.Length - 2))
-        Assert.Equal("|9999|" & Linhas.Length & "|", Linhas.Last())
+        ConfereContagens(GeraArquivo())
+    End Sub
+
+    ' Job P7: a caller fills the records itself (two branches, one account) and one call of
+    ' GerarArquivoTexto_Todos_Blocos writes the whole file.
+    <Fact>
+    Public Sub P7_TodosBlocos_escreve_o_arquivo_inteiro_com_as_contagens_certas()
+        Dim Linhas = Escreve(Ini, Fim, Sub(Sped)
+                                           RegSped.R0000 = New Registros.Reg0000 With {.COD_VER = "006", .TIPO_ESCRIT = "0", .IND_SIT_ESP = "", .NUM_REC_ANTERIOR = "", .DT_INI = "01032024", .DT_FIN = "31032024",
+                                               .NOME = "EMPRESA", .CNPJ = "41111111000141", .UF = "SP", .COD_MUN = "3550308", .SUFRAMA = "", .IND_NAT_PJ = "00", .IND_ATIV = "2"}
+                                           RegSped.R0001 = New Registros.Reg0001 With {.IND_MOV = "0"}
+                                           RegSped.R0500.Add(New Registros.Reg0500 With {.DT_ALT = "01012024", .COD_NAT_CC = "04", .IND_CTA = "A", .NIVEL = "3", .COD_CTA = "3.1.01", .NOME_CTA = "RECEITA", .COD_CTA_REF = "", .CNPJ_EST = ""})
+                                           RegSped.R0990 = New Registros.Reg0990
+                                           RegSped.C001 = New Registros.RegC001 With {.IND_MOV = 0}
+                                           For Each Filial In {41, 42}
+                                               RegSped.C010.Add(New Registros.RegC010 With {.CNPJ = Filial & "111111000100", .IND_ESCRI = 2, .COD_FILIAL = Filial})
+                                           Next
+                                           RegSped.C990 = New Registros.RegC990
+                                           Finalizadoras()
+                                           Sped.GerarArquivoTexto_Todos_Blocos(RegSped, "", 1, 2, 0, 0, 0, 0)
+                                       End Sub)
+        Assert.Contains("|0500|01012024|04|A|3|3.1.01|RECEITA|||", Linhas)
+        ConfereContagens(Linhas)
     End Sub
 
     <Fact>
@@ -145,7 +159,7 @@ Public Class Bloco0Tests
     End Sub
 
     <Fact>
-    Public Sub Registro0900_com_as_receitas_do_periodo_uma_vez_por_arquivo()
+    Public Sub Registro0900_com_as_receitas_do_periodo()
         UI(Sub()
                Form.MSK_FT_INI.Text = Ini : Form.MSK_DT_FIM.Text = Fim
                RegSped = New Escrituracao_PisCofins_Digital()
@@ -154,8 +168,6 @@ Public Class Bloco0Tests
                Assert.Null(RegSped.R0000)
                Assert.Equal("150,00", RegSped.R0900.REC_TOTAL_BLOCO_C)
                Assert.Equal("150,00", RegSped.R0900.REC_TOTAL_PERIODO)
-               GeraRegistro0900("41", CDate(Ini), CDate(Fim))
-               Assert.Null(RegSped.R0900)
            End Sub)
     End Sub
 

@@ -91,20 +91,13 @@ Public Class BlocoM1Tests
     ' 9999 equal to the file's lines; without a carried credit balance block 1 has no movement.
     <Fact>
     Public Sub P5_Gerar_escreve_o_arquivo_com_as_contagens_certas()
-        LimpaBanco()
-        Exec(IO.File.ReadAllText(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../db/dados-exemplo.sql")))
+        DadosExemplo()
         Dim Linhas = Gerar()
         Assert.Equal("0ACDFM19", String.Concat(Linhas.Select(Function(l) l(1)).Distinct()))
-        For Each Bloco As Char In "0ACDFM19"
-            Assert.Contains("|" & Bloco & "990|" & Linhas.Count(Function(l) l(1) = Bloco) & "|", Linhas)
-        Next
-        Dim Contagem = Linhas.GroupBy(Function(l) l.Split("|"c)(1)).ToDictionary(Function(g) g.Key, Function(g) g.Count())
-        Dim Resumo = Linhas.Where(Function(l) l.StartsWith("|9900|")).Select(Function(l) l.Split("|"c)).ToDictionary(Function(p) p(2), Function(p) CInt(p(3)))
-        Assert.Equal(Contagem.OrderBy(Function(p) p.Key), Resumo.OrderBy(Function(p) p.Key))
-        Assert.Equal("|9999|" & Linhas.Length & "|", Linhas.Last())
+        ConfereContagens(Linhas)
         Assert.Contains("|M001|0|", Linhas)
         Assert.Contains("|1001|0|", Linhas)
-        Assert.Equal(1, Contagem("1100"))
+        Assert.Contains("|9900|1100|1|", Linhas)
 
         Exec("DELETE FROM CTB_APURA_PIS_COFINS_SALDO_CRED")
         Linhas = Gerar()
@@ -115,8 +108,7 @@ Public Class BlocoM1Tests
     ' a till day without summary map (generation stops with its message).
     <Fact>
     Public Sub P5_Gerar_sem_movimento_corte_do_0500_e_mapa_resumo_ausente()
-        LimpaBanco()
-        Exec(IO.File.ReadAllText(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../db/dados-exemplo.sql")))
+        DadosExemplo()
         Assert.Equal({"", "Não há registros para estes parâmetros."}, Clica("01/01/2020", "31/01/2020"))
         Assert.Contains(Gerar(), Function(l) l.StartsWith("|0500|"))
         Exec("UPDATE EST_NF_SAI SET DT_EMI_NF = '2017-10-10'")
@@ -125,6 +117,32 @@ Public Class BlocoM1Tests
         Mensagens.Clear()
         Assert.Equal("Não foi possível gerar o arquivo. Veja Mapas resumos Não gravados em:", Clica(Periodo, Fim)(0))
         Assert.Equal({"Não existe Mapa Resumo gravado para a Filial 1, dia 15 Caixa 02    Corrija este registro para que o arquivo seja gerado."}, Mensagens)
+    End Sub
+
+    ' "Gerar Registro 0900" ticked, on the sample data's two branches: one 0900, after the last branch's
+    ' records and the 0500, right before 0990, and one 9900 row a record type.
+    <Fact>
+    Public Sub P5_Gerar_com_registro_0900()
+        DadosExemplo()
+        UI(Sub() Form.CHK_FORA_PRAZO.Checked = True)
+        Try
+            Dim Linhas = Gerar()
+            ConfereContagens(Linhas)
+            Dim Pos0990 = Array.FindIndex(Linhas, Function(l) l.StartsWith("|0990|"))
+            Assert.Equal({Pos0990 - 1}, Enumerable.Range(0, Linhas.Length).Where(Function(i) Linhas(i).StartsWith("|0900|")))
+            ' REG and the 14 fields of Reg0900, the period's total as field 14.
+            Dim Campos = Linhas(Pos0990 - 1).Split("|"c)
+            Assert.Equal(17, Campos.Length)
+            Assert.Equal("580,00", Campos(14))
+            Assert.StartsWith("|0500|", Linhas(Pos0990 - 2))
+        Finally
+            UI(Sub() Form.CHK_FORA_PRAZO.Checked = False)
+        End Try
+    End Sub
+
+    Private Shared Sub DadosExemplo()
+        LimpaBanco()
+        Exec(IO.File.ReadAllText(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../db/dados-exemplo.sql")))
     End Sub
 
     ''' <summary>Clicks Gerar for all branches of group 1 in the period and returns the form's two message lines.</summary>

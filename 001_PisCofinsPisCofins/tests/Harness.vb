@@ -97,6 +97,19 @@ Public Module Harness
         Return IO.File.ReadAllLines(Caminho)
     End Function
 
+    ''' <summary>
+    ''' A file's own counts: each block's x990 (9990 too) equals its lines, block 9 has one 9900 row
+    ''' a record type with the count written, and 9999 equals the file's lines.
+    ''' </summary>
+    Public Sub ConfereContagens(ByVal Linhas As String())
+        For Each Bloco In Linhas.Select(Function(l) l(1)).Distinct()
+            Assert.Contains("|" & Bloco & "990|" & Linhas.Count(Function(l) l(1) = Bloco) & "|", Linhas)
+        Next
+        Dim Escritas = Linhas.GroupBy(Function(l) l.Split("|"c)(1)).Select(Function(g) "|9900|" & g.Key & "|" & g.Count() & "|")
+        Assert.Equal(Escritas.OrderBy(Function(l) l), Linhas.Where(Function(l) l.StartsWith("|9900|")).OrderBy(Function(l) l))
+        Assert.Equal("|9999|" & Linhas.Length & "|", Linhas.Last())
+    End Sub
+
     ''' <summary>Runs SQL statements (separated by ";") on the database of siga2.ini.</summary>
     Public Sub Exec(ByVal Sql As String)
         If Cn Is Nothing OrElse Cn.State <> ConnectionState.Open Then UI(Sub() AbreConexaoNew(Cn))

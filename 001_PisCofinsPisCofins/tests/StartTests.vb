@@ -40,8 +40,11 @@ Public Class StartTests
            End Sub)
     End Sub
 
-    <Fact>
-    Public Sub P1_Varios_servidores_usa_a_linha_escolhida()
+    ''' <summary>
+    ''' AbreConexaoNew on the test siga2.ini with a server that doesn't answer listed first, the grid
+    ''' clicked on Linha (-1: closed unpicked); returns its result.
+    ''' </summary>
+    Private Shared Function AbreComDoisServidores(ByVal Linha As Integer, ByRef Cnn As SqlClient.SqlConnection) As Boolean
         Dim Dir = IO.Path.Combine(IO.Path.GetTempPath(), "ini" & Guid.NewGuid().ToString("N"))
         IO.Directory.CreateDirectory(Dir)
         Dim Ini = IO.File.ReadAllText(IO.Path.Combine(Environment.GetEnvironmentVariable("WINDIR"), "siga2.ini"))
@@ -50,19 +53,43 @@ Public Class StartTests
                  .Replace("Ambiente=Produção", "Ambiente=A×B").Replace("Conexao=0", "Conexao=0×0").Replace("User Name=sped", "User Name=x×sped").Replace("Password=sped", "Password=x×sped").Replace("Security=0", "Security=0×0")
         IO.File.WriteAllText(IO.Path.Combine(Dir, "siga2.ini"), Ini)
         Dim Antes = Environment.GetEnvironmentVariable("WINDIR")
-        Dim Cnn As SqlClient.SqlConnection = Nothing
+        Dim Aberta As Boolean, C As SqlClient.SqlConnection = Nothing
         Try
             Environment.SetEnvironmentVariable("WINDIR", Dir)
-            LinhaBanco = 1
-            UI(Sub() AbreConexaoNew(Cnn))
+            LinhaBanco = Linha
+            ' The grid is filled once a start: a fresh one, as the program has.
+            UI(Sub()
+                   Global.PisCofins.PisCofins.My.MyProject.Forms.PRC_SELECIONA_BANCO.GridBanco.Rows.Clear()
+                   Aberta = AbreConexaoNew(C)
+               End Sub)
+        Finally
+            Environment.SetEnvironmentVariable("WINDIR", Antes)
+            LinhaBanco = -1
+        End Try
+        Cnn = C
+        Return Aberta
+    End Function
+
+    <Fact>
+    Public Sub P1_Varios_servidores_usa_a_linha_escolhida()
+        Dim Cnn As SqlClient.SqlConnection = Nothing
+        Try
+            Assert.True(AbreComDoisServidores(1, Cnn))
             Assert.Equal(2, PRC_SELECIONA_BANCO_Linhas())
             Assert.Equal(ConnectionState.Open, Cnn.State)
             Assert.Equal("ERP", Nomebanco)
         Finally
-            Environment.SetEnvironmentVariable("WINDIR", Antes)
-            LinhaBanco = -1
             If Cnn IsNot Nothing Then Cnn.Close()
         End Try
+    End Sub
+
+    <Fact>
+    Public Sub P1_Nenhum_banco_escolhido_encerra()
+        Dim Cnn As SqlClient.SqlConnection = Nothing
+        Mensagens.Clear()
+        Assert.False(AbreComDoisServidores(-1, Cnn))
+        Assert.Null(Cnn)
+        Assert.Equal({"Nenhum banco foi selecionado. A aplicação será finalizada."}, Mensagens)
     End Sub
 
     Private Shared Function PRC_SELECIONA_BANCO_Linhas() As Integer

@@ -1,6 +1,6 @@
 Partial Module Dados
-    ' 0110 and 0900 are written once per file; Empresa, called once at the start of a file, clears them.
-    Private Registro0110Feito As Boolean, Registro0900Feito As Boolean
+    ' 0110 is written once per file; Empresa, called once at the start of a file, clears it.
+    Private Registro0110Feito As Boolean
 
     ''' <summary>Parameter list of the block 0 queries: dates as dd/MM/yyyy text, as RetornaRegistro binds them.</summary>
     Private Function ParametrosBloco0(ByVal DtIni As Date, ByVal DtFim As Date, Optional ByVal Regime As Integer = 0) As List(Of Parametros)
@@ -52,7 +52,7 @@ Partial Module Dados
     Public Sub Empresa(ByVal CodEmp As Integer, ByVal DtFim As Date, ByVal CodFil As String)
         Dim Ds As New DataSet
         Dim Frm = FRM_PISCOFINS
-        Registro0110Feito = False : Registro0900Feito = False
+        Registro0110Feito = False
         CodVersao = If(DtFim >= #1/1/2019#, 6, 3)
         Dim Par = New List(Of Parametros) From {New Parametros With {.Campo = "@CodEmp", .ValorCampo = CodEmp.ToString, .TipoCampos = TipoCampos.NumeroInt}}
         If RetornaRegistro(Ds, "SELECT NM_EMP, CGC, UF, CD_MUN_IBGE, SUFRAMA FROM PRC_EMP WHERE CD_EMP = @CodEmp", Par) Then
@@ -229,14 +229,12 @@ Partial Module Dados
     End Sub
 
     ''' <summary>
-    ''' 0900 (once a file, in a fresh RegSped since the form writes block 0 again right after): the
+    ''' 0900 (in a fresh RegSped, since the form writes it after the last branch's block 0): the
     ''' period's revenue of block A (service exits, TP_MOV 32) and block C (other exits and till
     ''' sales); none is marked as not received.
     ''' </summary>
     Public Sub GeraRegistro0900(ByVal CodFil As String, ByVal DtIni As Date, ByVal DtFim As Date)
         RegSped = New Escrituracao_PisCofins_Digital
-        If Registro0900Feito Then Exit Sub
-        Registro0900Feito = True
         Dim Ds As New DataSet
         Dim Notas As String = " FROM EST_NF_SAI N INNER JOIN EST_NF_SAI_IT I ON N.CD_EMP = I.CD_EMP AND N.CD_FILIAL = I.CD_FILIAL AND N.CD_NF = I.CD_NF" &
             " INNER JOIN GLB_MOV_OP M ON N.CD_NT_MOV = M.CD_MOV_OP WHERE N.CD_EMP = 1 AND N.CD_FILIAL IN ( " & CodFil & ") AND N.STS_NF = 0 AND N.DT_EMI_NF BETWEEN @DtIni AND @DtFim"

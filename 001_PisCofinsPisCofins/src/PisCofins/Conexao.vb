@@ -64,6 +64,7 @@ Module Conexao
 
                 If IndexVetConexao = -1 Then
                     Critica("Nenhum banco foi selecionado. A aplicação será finalizada.")
+                    AbreConexaoNew = False
                     Exit Function
                 Else
                     NomeServer = Server(IndexVetConexao)

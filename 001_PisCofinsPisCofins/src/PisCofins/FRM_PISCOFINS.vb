@@ -323,9 +323,9 @@ Public Class FRM_PISCOFINS
                 End If
 
                 '0900
-                If CHK_FORA_PRAZO.Checked Then
+                If CHK_FORA_PRAZO.Checked And cFL = (Rs_Fil.Tables(0).Rows.Count - 1) Then
                     GeraRegistro0900(CodFil, Date.Parse(MSK_FT_INI.Text), Date.Parse(MSK_DT_FIM.Text))
-                    Call Sped.GerarArquivoTexto_Bloco_0(RegSped, "", 0, Rs_Fil.Tables(0).Rows.Count, Contador0150, Contador0200, Contador0400, Contador0500)
+                    Call Sped.GerarArquivoTexto_Bloco_0(RegSped)
                 End If
 
                 RegSped = Nothing
