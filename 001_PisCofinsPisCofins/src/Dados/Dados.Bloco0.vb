@@ -2,17 +2,11 @@ Partial Module Dados
     ' 0110 is written once per file; Empresa, called once at the start of a file, clears it.
     Private Registro0110Feito As Boolean
 
-    ''' <summary>Parameter list of the block 0 queries: dates as dd/MM/yyyy text, as RetornaRegistro binds them.</summary>
+    ''' <summary>Parameter list of the block 0 queries: the period and @Regime.</summary>
     Private Function ParametrosBloco0(ByVal DtIni As Date, ByVal DtFim As Date, Optional ByVal Regime As Integer = 0) As List(Of Parametros)
-        Dim Inv = Globalization.CultureInfo.InvariantCulture
-        Return New List(Of Parametros) From {
-            New Parametros With {.Campo = "@DtIni", .ValorCampo = DtIni.ToString("dd/MM/yyyy", Inv), .TipoCampos = TipoCampos.Data},
-            New Parametros With {.Campo = "@DtFim", .ValorCampo = DtFim.ToString("dd/MM/yyyy", Inv), .TipoCampos = TipoCampos.Data},
-            New Parametros With {.Campo = "@Regime", .ValorCampo = Regime.ToString, .TipoCampos = TipoCampos.NumeroInt}}
-    End Function
-
-    Private Function TextoBloco0(ByVal Valor As Object) As String
-        Return If(IsDBNull(Valor), "", CStr(Valor).Trim)
+        Dim Lista As List(Of Parametros) = ParametrosPeriodo(DtIni, DtFim)
+        Lista.Add(New Parametros With {.Campo = "@Regime", .ValorCampo = Regime.ToString, .TipoCampos = TipoCampos.NumeroInt})
+        Return Lista
     End Function
 
     ''' <summary>
@@ -61,8 +55,8 @@ Partial Module Dados
                 .COD_VER = CodVersao.ToString("000"), .TIPO_ESCRIT = Frm.CBO_TP_ESCRT.SelectedIndex.ToString, .IND_SIT_ESP = "",
                 .NUM_REC_ANTERIOR = If(Frm.CBO_TP_ESCRT.SelectedIndex = 1, Frm.TXT_RECBIBO.Text, ""),
                 .DT_INI = Date.Parse(Frm.MSK_FT_INI.Text).ToString("ddMMyyyy"), .DT_FIN = DtFim.ToString("ddMMyyyy"),
-                .NOME = TextoBloco0(Linha("NM_EMP")), .CNPJ = Limpa_Numeros(TextoBloco0(Linha("CGC"))), .UF = TextoBloco0(Linha("UF")),
-                .COD_MUN = TextoBloco0(Linha("CD_MUN_IBGE")), .SUFRAMA = TextoBloco0(Linha("SUFRAMA")),
+                .NOME = TextoCampo(Linha("NM_EMP")), .CNPJ = Limpa_Numeros(TextoCampo(Linha("CGC"))), .UF = TextoCampo(Linha("UF")),
+                .COD_MUN = TextoCampo(Linha("CD_MUN_IBGE")), .SUFRAMA = TextoCampo(Linha("SUFRAMA")),
                 .IND_NAT_PJ = Frm.CBO_NAT_PES.SelectedIndex.ToString("00"), .IND_ATIV = Left(Frm.CBO_ATIV.Text, 1)}
             RegSped.R0001 = New Registros.Reg0001 With {.IND_MOV = "0"}
         End If
@@ -76,11 +70,11 @@ Partial Module Dados
         If RetornaRegistro(Ds, "SELECT NM_CONTAB, CPF, CRC, CNPJ, CEP, ENDERECO, NUMERO, COMPL, BAIRRO, FONE, FAX, EMAIL, CD_MUN_IBGE FROM PRC_CONTABILISTA WHERE CD_EMP = @CodEmp", Par) Then
             Dim L = Ds.Tables(0).Rows(0)
             RegSped.R0100 = New Registros.Reg0100 With {
-                .NOME = TextoBloco0(L("NM_CONTAB")), .CPF = Limpa_Numeros(TextoBloco0(L("CPF"))), .CRC = TextoBloco0(L("CRC")),
-                .CNPJ = Limpa_Numeros(TextoBloco0(L("CNPJ"))), .CEP = Limpa_Numeros(TextoBloco0(L("CEP"))), .ENDERECO = TextoBloco0(L("ENDERECO")),
-                .NUM = TextoBloco0(L("NUMERO")), .COMPL = TextoBloco0(L("COMPL")), .BAIRRO = TextoBloco0(L("BAIRRO")),
-                .FONE = Limpa_Numeros(TextoBloco0(L("FONE"))), .FAX = Limpa_Numeros(TextoBloco0(L("FAX"))), .EMAIL = TextoBloco0(L("EMAIL")),
-                .COD_MUN = TextoBloco0(L("CD_MUN_IBGE"))}
+                .NOME = TextoCampo(L("NM_CONTAB")), .CPF = Limpa_Numeros(TextoCampo(L("CPF"))), .CRC = TextoCampo(L("CRC")),
+                .CNPJ = Limpa_Numeros(TextoCampo(L("CNPJ"))), .CEP = Limpa_Numeros(TextoCampo(L("CEP"))), .ENDERECO = TextoCampo(L("ENDERECO")),
+                .NUM = TextoCampo(L("NUMERO")), .COMPL = TextoCampo(L("COMPL")), .BAIRRO = TextoCampo(L("BAIRRO")),
+                .FONE = Limpa_Numeros(TextoCampo(L("FONE"))), .FAX = Limpa_Numeros(TextoCampo(L("FAX"))), .EMAIL = TextoCampo(L("EMAIL")),
+                .COD_MUN = TextoCampo(L("CD_MUN_IBGE"))}
         End If
     End Sub
 
@@ -112,9 +106,9 @@ Partial Module Dados
                     .REC_BRU_NCUM_EXP = "0,00", .REC_BRU_CUM = "0,00", .REC_BRU_TOTAL = (Trib + NT).ToString("0.00")}
             End If
         End If
-        RegSped.R0140.Add(New Registros.Reg0140 With {.COD_EST = L("CD_FILIAL").ToString, .NOME = TextoBloco0(L("NM_FILIAL")),
-            .CNPJ = Limpa_Numeros(TextoBloco0(L("CGC"))), .UF = TextoBloco0(L("UF")), .IE = Limpa_Numeros(TextoBloco0(L("IE"))),
-            .COD_MUN = TextoBloco0(L("CD_MUN_IBGE")), .IM = TextoBloco0(L("IM")), .SUFRAMA = TextoBloco0(L("SUFRAMA"))})
+        RegSped.R0140.Add(New Registros.Reg0140 With {.COD_EST = L("CD_FILIAL").ToString, .NOME = TextoCampo(L("NM_FILIAL")),
+            .CNPJ = Limpa_Numeros(TextoCampo(L("CGC"))), .UF = TextoCampo(L("UF")), .IE = Limpa_Numeros(TextoCampo(L("IE"))),
+            .COD_MUN = TextoCampo(L("CD_MUN_IBGE")), .IM = TextoCampo(L("IM")), .SUFRAMA = TextoCampo(L("SUFRAMA"))})
     End Sub
 
     ''' <summary>
@@ -134,12 +128,12 @@ Partial Module Dados
         Ds.Tables(0).Columns.Add("COD_PART")
         For Each L As DataRow In Ds.Tables(0).Rows
             L("COD_PART") = If(CInt(L("TP_PART")) = 0, "C", "F") & L("CD_PART").ToString
-            Dim Doc As String = Limpa_Numeros(TextoBloco0(L("CGC")))
-            RegSped.R0150.Add(New Registros.Reg0150 With {.COD_PART = L("COD_PART").ToString, .NOME = TextoBloco0(L("NOME")),
-                .COD_PAIS = If(TextoBloco0(L("CD_PAIS")) = "", "01058", TextoBloco0(L("CD_PAIS"))),
-                .CNPJ = If(Doc.Length = 14, Doc, ""), .CPF = If(Doc.Length = 11, Doc, ""), .IE = Limpa_Numeros(TextoBloco0(L("IE"))),
-                .COD_MUN = TextoBloco0(L("CD_MUN_IBGE")), .SUFRAMA = TextoBloco0(L("SUFRAMA")), .ENDERECO = TextoBloco0(L("ENDERECO")),
-                .NUM = TextoBloco0(L("NUMERO")), .COMPL = TextoBloco0(L("COMPL")), .BAIRRO = TextoBloco0(L("BAIRRO"))})
+            Dim Doc As String = Limpa_Numeros(TextoCampo(L("CGC")))
+            RegSped.R0150.Add(New Registros.Reg0150 With {.COD_PART = L("COD_PART").ToString, .NOME = TextoCampo(L("NOME")),
+                .COD_PAIS = If(TextoCampo(L("CD_PAIS")) = "", "01058", TextoCampo(L("CD_PAIS"))),
+                .CNPJ = If(Doc.Length = 14, Doc, ""), .CPF = If(Doc.Length = 11, Doc, ""), .IE = Limpa_Numeros(TextoCampo(L("IE"))),
+                .COD_MUN = TextoCampo(L("CD_MUN_IBGE")), .SUFRAMA = TextoCampo(L("SUFRAMA")), .ENDERECO = TextoCampo(L("ENDERECO")),
+                .NUM = TextoCampo(L("NUMERO")), .COMPL = TextoCampo(L("COMPL")), .BAIRRO = TextoCampo(L("BAIRRO"))})
             Contador0150 += 1
         Next
         Return Ds
@@ -155,7 +149,7 @@ Partial Module Dados
             " WHERE @Regime = 0 AND N.CD_EMP = 1 AND N.CD_FILIAL IN ( " & CodFil & ") AND N.DT_ENT BETWEEN @DtIni AND @DtFim) ORDER BY O.CD_NT_OP"
         If RetornaRegistro(Ds, Sql, ParametrosBloco0(DtIni, DtFim, Regime)) Then
             For Each L As DataRow In Ds.Tables(0).Rows
-                RegSped.R0400.Add(New Registros.Reg0400 With {.COD_NAT = L("CD_NT_OP").ToString, .DESCR_NAT = TextoBloco0(L("NM_NT_OP"))})
+                RegSped.R0400.Add(New Registros.Reg0400 With {.COD_NAT = L("CD_NT_OP").ToString, .DESCR_NAT = TextoCampo(L("NM_NT_OP"))})
                 Contador0400 += 1
             Next
         End If
@@ -181,18 +175,18 @@ Partial Module Dados
             " AND (@SemSat = 0 OR ISNULL(X.FLAG_SAT,0) = 0)) ORDER BY P.CD_PROD"
         If Not RetornaRegistro(Ds, Sql, Par) Then Exit Sub
         For Each L As DataRow In Ds.Tables(0).Rows
-            RegSped.R0200.Add(New Registros.Reg0200 With {.COD_ITEM = L("CD_PROD").ToString, .DESCR_ITEM = TextoBloco0(L("DS_PROD")),
-                .COD_BARRA = TextoBloco0(L("COD_BARRA")), .COD_ANT_ITEM = "", .UNID_INV = "01", .TIPO_ITEM = TextoBloco0(L("TP_ITEM")),
-                .COD_NCM = TextoBloco0(L("NCM")), .EX_IPI = "", .COD_GEN = Left(TextoBloco0(L("NCM")), 2),
+            RegSped.R0200.Add(New Registros.Reg0200 With {.COD_ITEM = L("CD_PROD").ToString, .DESCR_ITEM = TextoCampo(L("DS_PROD")),
+                .COD_BARRA = TextoCampo(L("COD_BARRA")), .COD_ANT_ITEM = "", .UNID_INV = "01", .TIPO_ITEM = TextoCampo(L("TP_ITEM")),
+                .COD_NCM = TextoCampo(L("NCM")), .EX_IPI = "", .COD_GEN = Left(TextoCampo(L("NCM")), 2),
                 .COD_LST = "", .ALIQ_ICMS = ""})
             Contador0200 += 1
-            If TextoBloco0(L("DS_PROD_ANT")) <> "" Then
-                RegSped.R0205 = New Registros.Reg0205 With {.DESCR_ANT_ITEM = TextoBloco0(L("DS_PROD_ANT")), .COD_ANT_ITEM = "",
+            If TextoCampo(L("DS_PROD_ANT")) <> "" Then
+                RegSped.R0205 = New Registros.Reg0205 With {.DESCR_ANT_ITEM = TextoCampo(L("DS_PROD_ANT")), .COD_ANT_ITEM = "",
                     .DT_INI = If(IsDBNull(L("DT_ALT_DS")), "", CDate(L("DT_ALT_DS")).ToString("ddMMyyyy")), .DT_FIM = DtFim.ToString("ddMMyyyy")}
             End If
-            If TextoBloco0(L("CD_ANP")) <> "" Then RegSped.R0206 = New Registros.Reg0206 With {.COD_COMB = TextoBloco0(L("CD_ANP"))}
-            If TextoBloco0(L("CD_TAB_BEB")) <> "" Then
-                RegSped.R0208 = New Registros.Reg0208 With {.COD_TAB = TextoBloco0(L("CD_TAB_BEB")), .COD_GRU = TextoBloco0(L("CD_GRU_BEB")), .MARCA_COM = TextoBloco0(L("MARCA_BEB"))}
+            If TextoCampo(L("CD_ANP")) <> "" Then RegSped.R0206 = New Registros.Reg0206 With {.COD_COMB = TextoCampo(L("CD_ANP"))}
+            If TextoCampo(L("CD_TAB_BEB")) <> "" Then
+                RegSped.R0208 = New Registros.Reg0208 With {.COD_TAB = TextoCampo(L("CD_TAB_BEB")), .COD_GRU = TextoCampo(L("CD_GRU_BEB")), .MARCA_COM = TextoCampo(L("MARCA_BEB"))}
             End If
         Next
     End Sub
@@ -203,7 +197,7 @@ Partial Module Dados
         Dim Sql As String = "SELECT G.CD_INF_COMPL, G.TXT_INF_COMPL FROM GLB_INF_COMPL G WHERE G.CD_INF_COMPL IN (SELECT N.CD_INF_COMPL FROM EST_NF_SAI N" &
             " WHERE N.CD_EMP = 1 AND N.CD_FILIAL IN ( " & CodFil & ") AND N.STS_NF = 0 AND N.DT_EMI_NF BETWEEN @DtIni AND @DtFim) ORDER BY G.CD_INF_COMPL"
         If RetornaRegistro(Ds, Sql, ParametrosBloco0(DtIni, DtFim)) Then
-            RegSped.R0450 = New Registros.Reg0450 With {.COD_INF = Ds.Tables(0).Rows(0)("CD_INF_COMPL").ToString, .TXT = TextoBloco0(Ds.Tables(0).Rows(0)("TXT_INF_COMPL"))}
+            RegSped.R0450 = New Registros.Reg0450 With {.COD_INF = Ds.Tables(0).Rows(0)("CD_INF_COMPL").ToString, .TXT = TextoCampo(Ds.Tables(0).Rows(0)("TXT_INF_COMPL"))}
         End If
     End Sub
 
@@ -219,10 +213,10 @@ Partial Module Dados
         If Not RetornaRegistro(Ds, Sql, ParametrosBloco0(DtIni, DtFim)) Then Exit Sub
         Dim Cta As String = CodCta
         For Each L As DataRow In Ds.Tables(0).Rows
-            Dim Codigo As String = If(CodCtaReduzida, L("CD_DESP_REC").ToString, TextoBloco0(L("NR_CNT")))
-            If TextoBloco0(L("NR_CNT")) = Cta Then CodCta = Codigo
-            RegSped.R0500.Add(New Registros.Reg0500 With {.DT_ALT = CDate(L("DT_ALT")).ToString("ddMMyyyy"), .COD_NAT_CC = TextoBloco0(L("COD_NAT_CC")),
-                .IND_CTA = TextoBloco0(L("IND_CTA")), .NIVEL = TextoBloco0(L("NIVEL")), .COD_CTA = Codigo, .NOME_CTA = TextoBloco0(L("NM_DESP_REC")),
+            Dim Codigo As String = If(CodCtaReduzida, L("CD_DESP_REC").ToString, TextoCampo(L("NR_CNT")))
+            If TextoCampo(L("NR_CNT")) = Cta Then CodCta = Codigo
+            RegSped.R0500.Add(New Registros.Reg0500 With {.DT_ALT = CDate(L("DT_ALT")).ToString("ddMMyyyy"), .COD_NAT_CC = TextoCampo(L("COD_NAT_CC")),
+                .IND_CTA = TextoCampo(L("IND_CTA")), .NIVEL = TextoCampo(L("NIVEL")), .COD_CTA = Codigo, .NOME_CTA = TextoCampo(L("NM_DESP_REC")),
                 .COD_CTA_REF = "", .CNPJ_EST = ""})
             Contador0500 += 1
         Next

@@ -1,4 +1,3 @@
-Imports System.Globalization
 Imports PisCofins.PisCofins.Registros
 
 ''' <summary>
@@ -9,7 +8,6 @@ Imports PisCofins.PisCofins.Registros
 ''' and C100 carries the C010's branch (FiliL_Rep_Agrup) in COD_FILIAL.
 ''' </summary>
 Partial Module Dados
-    Private ReadOnly CulturaAC As New CultureInfo("pt-BR")
     Private Const ModelosC500AC As String = "('06','28','29')"
 
     Public Sub Notas_Bloco_A(ByVal CodFil As String, ByVal DtIni As Date, ByVal DtFim As Date, ByVal Cgc As String, ByVal Regime As Integer)
@@ -22,14 +20,14 @@ Partial Module Dados
             " INNER JOIN GLB_MOV_OP M ON M.CD_MOV_OP = N.CD_NT_MOV" &
             " LEFT JOIN EST_NF_SERIE S ON S.CD_EMP = N.CD_EMP AND S.CD_NF_SERIE = N.CD_NF_SERIE" &
             " LEFT JOIN EST_PRODUTO P ON P.CD_PROD = I.CD_PROD" &
-            " WHERE N.CD_EMP = 1 AND N.CD_FILIAL IN (" & CodFil & ") AND N.DT_EMI_NF BETWEEN @DTINI AND @DTFIM" &
+            " WHERE N.CD_EMP = 1 AND N.CD_FILIAL IN (" & CodFil & ") AND N.DT_EMI_NF BETWEEN @DtIni AND @DtFim" &
             " AND N.STS_NF = 0 AND M.TP_MOV = 32 AND M.FLAG_NAO_GERAR_ARQ_SPED = 0"
         If Regime = 0 Then
             Sql &= " UNION ALL SELECT 2, N.CD_FILIAL, N.CD_NF, N.CD_FORN, N.SERIE, N.NF_NF, N.DT_EMI, N.DT_ENT, N.TP_PGTO, N.VLR_ISS, I.NAT_BC_CRED" & Itens &
                 " FROM EST_NF_ENT N INNER JOIN EST_NF_ENT_IT I ON I.CD_EMP = N.CD_EMP AND I.CD_FILIAL = N.CD_FILIAL AND I.CD_NF = N.CD_NF" &
                 " INNER JOIN GLB_MOV_OP M ON M.CD_MOV_OP = N.CD_NT_MOV" &
                 " LEFT JOIN EST_PRODUTO P ON P.CD_PROD = I.CD_PROD" &
-                " WHERE N.CD_EMP = 1 AND N.CD_FILIAL IN (" & CodFil & ") AND N.DT_ENT BETWEEN @DTINI AND @DTFIM" &
+                " WHERE N.CD_EMP = 1 AND N.CD_FILIAL IN (" & CodFil & ") AND N.DT_ENT BETWEEN @DtIni AND @DtFim" &
                 " AND M.TP_MOV = 32 AND M.FLAG_NAO_GERAR_ARQ_SPED = 0"
         End If
         Sql &= " UNION ALL SELECT 3, R.CD_FILIAL, R.ID, R.CD_CLI, R.SERIE, R.NR_RPS, R.DT_COMP, R.DT_COMP, 0, 0, ''" & Itens &
@@ -37,7 +35,7 @@ Partial Module Dados
             " INNER JOIN PDV_VD V ON V.CD_EMP = I.CD_EMP AND V.CD_FILIAL = I.CD_FILIAL AND V.CD_VD = I.CD_VD" &
             " INNER JOIN EST_RPS R ON R.CD_EMP = X.CD_EMP AND R.CD_FILIAL = X.CD_FILIAL AND R.ID = X.ID" &
             " LEFT JOIN EST_PRODUTO P ON P.CD_PROD = I.CD_PROD" &
-            " WHERE V.CD_EMP = 1 AND V.CD_FILIAL IN (" & CodFil & ") AND R.DT_COMP BETWEEN @DTINI AND @DTFIM AND I.ST_IT = 1 AND V.ST_VD = 0" &
+            " WHERE V.CD_EMP = 1 AND V.CD_FILIAL IN (" & CodFil & ") AND R.DT_COMP BETWEEN @DtIni AND @DtFim AND I.ST_IT = 1 AND V.ST_VD = 0" &
             " ORDER BY 1, 2, 3, 12"
         Dim Linhas = LinhasAC(Sql, DtIni, DtFim)
         If Linhas.Count = 0 Then Exit Sub
@@ -46,20 +44,20 @@ Partial Module Dados
             Dim Cab As DataRow = Doc.First
             Dim Entrada As Boolean = CInt(Cab("ORIGEM")) = 2
             Dim A100 As New RegA100 With {.CodNf = Doc.Key, .COD_FILIAL = CStr(FiliL_Rep_Agrup), .IND_OPER = If(Entrada, "0", "1"),
-                .IND_EMIT = If(Entrada, "1", "0"), .COD_PART = PartAC(Entrada, Cab("COD_PART")), .COD_SIT = "00", .SER = TxtAC(Cab("SERIE")),
-                .SUBSER = "", .NUM_DOC = TxtAC(Cab("NUM_DOC")), .CHV_NFSE = "", .DT_DOC = DataAC(Cab("DT_DOC")),
-                .DT_EXE_SERV = DataAC(Cab("DT_EXE")), .VL_DOC = ValAC(SomaAC(Doc, "VLR_TOT_IT") - SomaAC(Doc, "VLR_DESC_IT")),
-                .IND_PGTO = TxtAC(Cab("TP_PGTO")), .VL_DESC = ValAC(SomaAC(Doc, "VLR_DESC_IT")),
-                .VL_BC_PIS = ValAC(SomaAC(Doc, "VLR_BASE_PIS")), .VL_PIS = ValAC(SomaAC(Doc, "VLR_PIS")),
-                .VL_BC_COFINS = ValAC(SomaAC(Doc, "VLR_BASE_COFINS")), .VL_COFINS = ValAC(SomaAC(Doc, "VLR_COFINS")),
-                .VL_PIS_RET = ValAC(0), .VL_COFINS_RET = ValAC(0), .VL_ISS = ValAC(NumAC(Cab("VLR_ISS")))}
+                .IND_EMIT = If(Entrada, "1", "0"), .COD_PART = PartAC(Entrada, Cab("COD_PART")), .COD_SIT = "00", .SER = TextoCampo(Cab("SERIE")),
+                .SUBSER = "", .NUM_DOC = TextoCampo(Cab("NUM_DOC")), .CHV_NFSE = "", .DT_DOC = DataSped(Cab("DT_DOC")),
+                .DT_EXE_SERV = DataSped(Cab("DT_EXE")), .VL_DOC = ValorSped(SomaAC(Doc, "VLR_TOT_IT") - SomaAC(Doc, "VLR_DESC_IT")),
+                .IND_PGTO = TextoCampo(Cab("TP_PGTO")), .VL_DESC = ValorSped(SomaAC(Doc, "VLR_DESC_IT")),
+                .VL_BC_PIS = ValorSped(SomaAC(Doc, "VLR_BASE_PIS")), .VL_PIS = ValorSped(SomaAC(Doc, "VLR_PIS")),
+                .VL_BC_COFINS = ValorSped(SomaAC(Doc, "VLR_BASE_COFINS")), .VL_COFINS = ValorSped(SomaAC(Doc, "VLR_COFINS")),
+                .VL_PIS_RET = ValorSped(0), .VL_COFINS_RET = ValorSped(0), .VL_ISS = ValorSped(NumeroCampo(Cab("VLR_ISS")))}
             For Each r In Doc
-                A100.A170.Add(New RegA170 With {.CodNf = Doc.Key, .NUM_ITEM = TxtAC(r("CD_IT")), .COD_ITEM = TxtAC(r("CD_PROD")),
-                    .DESCR_COMPL = TxtAC(r("DS_PROD")), .VL_ITEM = ValAC(NumAC(r("VLR_TOT_IT"))), .VL_DESC = ValAC(NumAC(r("VLR_DESC_IT"))),
-                    .NAT_BC_CRED = TxtAC(r("NAT_BC_CRED")), .IND_ORIG_CRED = If(Entrada, "0", ""), .CST_PIS = TxtAC(r("CST_PIS")),
-                    .VL_BC_PIS = ValAC(NumAC(r("VLR_BASE_PIS"))), .ALIQ_PIS = ValAC(NumAC(r("ALIQ_PIS")), 4), .VL_PIS = ValAC(NumAC(r("VLR_PIS"))),
-                    .CST_COFINS = TxtAC(r("CST_COFINS")), .VL_BC_COFINS = ValAC(NumAC(r("VLR_BASE_COFINS"))),
-                    .ALIQ_COFINS = ValAC(NumAC(r("ALIQ_COFINS")), 4), .VL_COFINS = ValAC(NumAC(r("VLR_COFINS"))), .COD_CTA = CodCta, .COD_CCUS = ""})
+                A100.A170.Add(New RegA170 With {.CodNf = Doc.Key, .NUM_ITEM = TextoCampo(r("CD_IT")), .COD_ITEM = TextoCampo(r("CD_PROD")),
+                    .DESCR_COMPL = TextoCampo(r("DS_PROD")), .VL_ITEM = ValorSped(NumeroCampo(r("VLR_TOT_IT"))), .VL_DESC = ValorSped(NumeroCampo(r("VLR_DESC_IT"))),
+                    .NAT_BC_CRED = TextoCampo(r("NAT_BC_CRED")), .IND_ORIG_CRED = If(Entrada, "0", ""), .CST_PIS = TextoCampo(r("CST_PIS")),
+                    .VL_BC_PIS = ValorSped(NumeroCampo(r("VLR_BASE_PIS"))), .ALIQ_PIS = ValorSped(NumeroCampo(r("ALIQ_PIS")), 4), .VL_PIS = ValorSped(NumeroCampo(r("VLR_PIS"))),
+                    .CST_COFINS = TextoCampo(r("CST_COFINS")), .VL_BC_COFINS = ValorSped(NumeroCampo(r("VLR_BASE_COFINS"))),
+                    .ALIQ_COFINS = ValorSped(NumeroCampo(r("ALIQ_COFINS")), 4), .VL_COFINS = ValorSped(NumeroCampo(r("VLR_COFINS"))), .COD_CTA = CodCta, .COD_CCUS = ""})
             Next
             RegSped.A100.Add(A100)
         Next
@@ -86,19 +84,19 @@ Partial Module Dados
 
     ''' <summary>Exit invoices consolidated by model and item: C180 with C181 (PIS) and C185 (COFINS).</summary>
     Public Sub Notas_Bloco_C_180(ByVal CodFil As String, ByVal DtIni As Date, ByVal DtFim As Date)
-        For Each Prod In LinhasAC(SqlNotasAC(CodFil, False), DtIni, DtFim).GroupBy(Function(r) TxtAC(r("COD_MOD")) & "|" & TxtAC(r("CD_PROD")))
+        For Each Prod In LinhasAC(SqlNotasAC(CodFil, False), DtIni, DtFim).GroupBy(Function(r) TextoCampo(r("COD_MOD")) & "|" & TextoCampo(r("CD_PROD")))
             Dim Cab As DataRow = Prod.First
-            Dim C180 As New RegC180 With {.COD_MOD = TxtAC(Cab("COD_MOD")), .DT_DOC_INI = DtIni.ToString("ddMMyyyy"), .DT_DOC_FIN = DtFim.ToString("ddMMyyyy"),
-                .COD_ITEM = TxtAC(Cab("CD_PROD")), .COD_NCM = TxtAC(Cab("NCM")), .EX_IPI = "", .VL_TOT_ITEM = SomaAC(Prod, "VLR_TOT_IT"), .COD_VALID = Prod.Key}
-            For Each Grp In Prod.GroupBy(Function(r) TxtAC(r("CST_PIS")) & "|" & TxtAC(r("CFOP")) & "|" & TxtAC(r("ALIQ_PIS")))
-                C180.C181.Add(New RegC181 With {.CST_PIS = TxtAC(Grp.First()("CST_PIS")), .CFOP = TxtAC(Grp.First()("CFOP")), .VL_ITEM = SomaAC(Grp, "VLR_TOT_IT"),
-                    .VL_DESC = ValAC(SomaAC(Grp, "VLR_DESC_IT")), .VL_BC_PIS = ValAC(SomaAC(Grp, "VLR_BASE_PIS")), .ALIQ_PIS = ValAC(NumAC(Grp.First()("ALIQ_PIS")), 4),
-                    .QUANT_BC_PIS = "", .ALIQ_PIS_QUANT = "", .VL_PIS = ValAC(SomaAC(Grp, "VLR_PIS")), .COD_CTA = CodCta})
+            Dim C180 As New RegC180 With {.COD_MOD = TextoCampo(Cab("COD_MOD")), .DT_DOC_INI = DtIni.ToString("ddMMyyyy"), .DT_DOC_FIN = DtFim.ToString("ddMMyyyy"),
+                .COD_ITEM = TextoCampo(Cab("CD_PROD")), .COD_NCM = TextoCampo(Cab("NCM")), .EX_IPI = "", .VL_TOT_ITEM = SomaAC(Prod, "VLR_TOT_IT"), .COD_VALID = Prod.Key}
+            For Each Grp In Prod.GroupBy(Function(r) TextoCampo(r("CST_PIS")) & "|" & TextoCampo(r("CFOP")) & "|" & TextoCampo(r("ALIQ_PIS")))
+                C180.C181.Add(New RegC181 With {.CST_PIS = TextoCampo(Grp.First()("CST_PIS")), .CFOP = TextoCampo(Grp.First()("CFOP")), .VL_ITEM = SomaAC(Grp, "VLR_TOT_IT"),
+                    .VL_DESC = ValorSped(SomaAC(Grp, "VLR_DESC_IT")), .VL_BC_PIS = ValorSped(SomaAC(Grp, "VLR_BASE_PIS")), .ALIQ_PIS = ValorSped(NumeroCampo(Grp.First()("ALIQ_PIS")), 4),
+                    .QUANT_BC_PIS = "", .ALIQ_PIS_QUANT = "", .VL_PIS = ValorSped(SomaAC(Grp, "VLR_PIS")), .COD_CTA = CodCta})
             Next
-            For Each Grp In Prod.GroupBy(Function(r) TxtAC(r("CST_COFINS")) & "|" & TxtAC(r("CFOP")) & "|" & TxtAC(r("ALIQ_COFINS")))
-                C180.C185.Add(New RegC185 With {.CST_COFINS = TxtAC(Grp.First()("CST_COFINS")), .CFOP = TxtAC(Grp.First()("CFOP")), .VL_ITEM = SomaAC(Grp, "VLR_TOT_IT"),
-                    .VL_DESC = ValAC(SomaAC(Grp, "VLR_DESC_IT")), .VL_BC_COFINS = ValAC(SomaAC(Grp, "VLR_BASE_COFINS")), .ALIQ_COFINS = ValAC(NumAC(Grp.First()("ALIQ_COFINS")), 4),
-                    .QUANT_BC_COFINS = "", .ALIQ_COFINS_QUANT = "", .VL_COFINS = ValAC(SomaAC(Grp, "VLR_COFINS")), .COD_CTA = CodCta})
+            For Each Grp In Prod.GroupBy(Function(r) TextoCampo(r("CST_COFINS")) & "|" & TextoCampo(r("CFOP")) & "|" & TextoCampo(r("ALIQ_COFINS")))
+                C180.C185.Add(New RegC185 With {.CST_COFINS = TextoCampo(Grp.First()("CST_COFINS")), .CFOP = TextoCampo(Grp.First()("CFOP")), .VL_ITEM = SomaAC(Grp, "VLR_TOT_IT"),
+                    .VL_DESC = ValorSped(SomaAC(Grp, "VLR_DESC_IT")), .VL_BC_COFINS = ValorSped(SomaAC(Grp, "VLR_BASE_COFINS")), .ALIQ_COFINS = ValorSped(NumeroCampo(Grp.First()("ALIQ_COFINS")), 4),
+                    .QUANT_BC_COFINS = "", .ALIQ_COFINS_QUANT = "", .VL_COFINS = ValorSped(SomaAC(Grp, "VLR_COFINS")), .COD_CTA = CodCta})
             Next
             RegSped.C180.Add(C180)
         Next
@@ -107,21 +105,21 @@ Partial Module Dados
     ''' <summary>Entry invoices consolidated by model and item: C190 with C191/C195 by supplier CNPJ, CST and CFOP.</summary>
     Public Sub Notas_Bloco_C_190(ByVal CodFil As String, ByVal DtIni As Date, ByVal DtFim As Date)
         Dim Linhas = LinhasAC(SqlNotasAC(CodFil, True, "ISNULL(N.MODELO,'55') NOT IN " & ModelosC500AC), DtIni, DtFim)
-        For Each Prod In Linhas.GroupBy(Function(r) TxtAC(r("COD_MOD")) & "|" & TxtAC(r("CD_PROD")))
+        For Each Prod In Linhas.GroupBy(Function(r) TextoCampo(r("COD_MOD")) & "|" & TextoCampo(r("CD_PROD")))
             Dim Cab As DataRow = Prod.First
-            Dim C190 As New RegC190 With {.COD_MOD = TxtAC(Cab("COD_MOD")), .DT_REF_INI = DtIni.ToString("ddMMyyyy"), .DT_REF_FIN = DtFim.ToString("ddMMyyyy"),
-                .COD_ITEM = TxtAC(Cab("CD_PROD")), .COD_NCM = TxtAC(Cab("NCM")), .EX_IPI = "", .VL_TOT_ITEM = ValAC(SomaAC(Prod, "VLR_TOT_IT"))}
-            For Each Grp In Prod.GroupBy(Function(r) TxtAC(r("CGC")) & "|" & TxtAC(r("CST_PIS")) & "|" & TxtAC(r("CFOP")) & "|" & TxtAC(r("ALIQ_PIS")))
-                C190.C191.Add(New RegC191 With {.CNPJ_CPF_PART = RetiraCaracteresEspeciais(TxtAC(Grp.First()("CGC"))), .CST_PIS = TxtAC(Grp.First()("CST_PIS")),
-                    .CFOP = TxtAC(Grp.First()("CFOP")), .VL_ITEM = ValAC(SomaAC(Grp, "VLR_TOT_IT")), .VL_DESC = ValAC(SomaAC(Grp, "VLR_DESC_IT")),
-                    .VL_BC_PIS = ValAC(SomaAC(Grp, "VLR_BASE_PIS")), .ALIQ_PIS = ValAC(NumAC(Grp.First()("ALIQ_PIS")), 4), .QUANT_BC_PIS = "",
-                    .ALIQ_PIS_QUANT = "", .VL_PIS = ValAC(SomaAC(Grp, "VLR_PIS")), .COD_CTA = CodCta})
+            Dim C190 As New RegC190 With {.COD_MOD = TextoCampo(Cab("COD_MOD")), .DT_REF_INI = DtIni.ToString("ddMMyyyy"), .DT_REF_FIN = DtFim.ToString("ddMMyyyy"),
+                .COD_ITEM = TextoCampo(Cab("CD_PROD")), .COD_NCM = TextoCampo(Cab("NCM")), .EX_IPI = "", .VL_TOT_ITEM = ValorSped(SomaAC(Prod, "VLR_TOT_IT"))}
+            For Each Grp In Prod.GroupBy(Function(r) TextoCampo(r("CGC")) & "|" & TextoCampo(r("CST_PIS")) & "|" & TextoCampo(r("CFOP")) & "|" & TextoCampo(r("ALIQ_PIS")))
+                C190.C191.Add(New RegC191 With {.CNPJ_CPF_PART = RetiraCaracteresEspeciais(TextoCampo(Grp.First()("CGC"))), .CST_PIS = TextoCampo(Grp.First()("CST_PIS")),
+                    .CFOP = TextoCampo(Grp.First()("CFOP")), .VL_ITEM = ValorSped(SomaAC(Grp, "VLR_TOT_IT")), .VL_DESC = ValorSped(SomaAC(Grp, "VLR_DESC_IT")),
+                    .VL_BC_PIS = ValorSped(SomaAC(Grp, "VLR_BASE_PIS")), .ALIQ_PIS = ValorSped(NumeroCampo(Grp.First()("ALIQ_PIS")), 4), .QUANT_BC_PIS = "",
+                    .ALIQ_PIS_QUANT = "", .VL_PIS = ValorSped(SomaAC(Grp, "VLR_PIS")), .COD_CTA = CodCta})
             Next
-            For Each Grp In Prod.GroupBy(Function(r) TxtAC(r("CGC")) & "|" & TxtAC(r("CST_COFINS")) & "|" & TxtAC(r("CFOP")) & "|" & TxtAC(r("ALIQ_COFINS")))
-                C190.C195.Add(New RegC195 With {.CNPJ_CPF_PART = RetiraCaracteresEspeciais(TxtAC(Grp.First()("CGC"))), .CST_COFINS = TxtAC(Grp.First()("CST_COFINS")),
-                    .CFOP = TxtAC(Grp.First()("CFOP")), .VL_ITEM = ValAC(SomaAC(Grp, "VLR_TOT_IT")), .VL_DESC = ValAC(SomaAC(Grp, "VLR_DESC_IT")),
-                    .VL_BC_COFINS = ValAC(SomaAC(Grp, "VLR_BASE_COFINS")), .ALIQ_COFINS = ValAC(NumAC(Grp.First()("ALIQ_COFINS")), 4), .QUANT_BC_COFINS = "",
-                    .ALIQ_COFINS_QUANT = "", .VL_COFINS = ValAC(SomaAC(Grp, "VLR_COFINS")), .COD_CTA = CodCta})
+            For Each Grp In Prod.GroupBy(Function(r) TextoCampo(r("CGC")) & "|" & TextoCampo(r("CST_COFINS")) & "|" & TextoCampo(r("CFOP")) & "|" & TextoCampo(r("ALIQ_COFINS")))
+                C190.C195.Add(New RegC195 With {.CNPJ_CPF_PART = RetiraCaracteresEspeciais(TextoCampo(Grp.First()("CGC"))), .CST_COFINS = TextoCampo(Grp.First()("CST_COFINS")),
+                    .CFOP = TextoCampo(Grp.First()("CFOP")), .VL_ITEM = ValorSped(SomaAC(Grp, "VLR_TOT_IT")), .VL_DESC = ValorSped(SomaAC(Grp, "VLR_DESC_IT")),
+                    .VL_BC_COFINS = ValorSped(SomaAC(Grp, "VLR_BASE_COFINS")), .ALIQ_COFINS = ValorSped(NumeroCampo(Grp.First()("ALIQ_COFINS")), 4), .QUANT_BC_COFINS = "",
+                    .ALIQ_COFINS_QUANT = "", .VL_COFINS = ValorSped(SomaAC(Grp, "VLR_COFINS")), .COD_CTA = CodCta})
             Next
             RegSped.C190.Add(C190)
         Next
@@ -134,26 +132,26 @@ Partial Module Dados
     Public Sub RegistrosECF_C400(ByVal CodFil As String, ByVal DtIni As Date, ByVal DtFim As Date)
         Dim Sql As String = "SELECT C.CD_FILIAL, C.CD_CX, C.ECF_MOD, C.ECF_FAB, R.DT_ECF, R.CRO, R.CRZ, R.NUM_COO_FIN, R.GT_FIN, R.VL_BRT" &
             " FROM PDV_CX C INNER JOIN PDV_MAPA_RESUMO R ON R.CD_EMP = C.CD_EMP AND R.CD_FILIAL = C.CD_FILIAL AND R.CD_CX = C.CD_CX" &
-            " WHERE C.CD_EMP = 1 AND C.CD_FILIAL IN (" & CodFil & ") AND R.DT_ECF BETWEEN @DTINI AND @DTFIM AND " & TillsEcfAC &
+            " WHERE C.CD_EMP = 1 AND C.CD_FILIAL IN (" & CodFil & ") AND R.DT_ECF BETWEEN @DtIni AND @DtFim AND " & TillsEcfAC &
             " ORDER BY C.CD_FILIAL, C.CD_CX, R.DT_ECF"
         Dim Vendas = LinhasAC(SqlVendasAC(CodFil, TillsEcfAC), DtIni, DtFim)
         For Each Cx In LinhasAC(Sql, DtIni, DtFim).GroupBy(Function(r) r("CD_FILIAL").ToString & "-" & r("CD_CX").ToString)
-            Dim C400 As New RegC400 With {.COD_MOD = "2D", .ECF_MOD = TxtAC(Cx.First()("ECF_MOD")), .ECF_FAB = TxtAC(Cx.First()("ECF_FAB")),
-                .ECF_CX = TxtAC(Cx.First()("CD_CX")), .COD_ID = Cx.Key}
+            Dim C400 As New RegC400 With {.COD_MOD = "2D", .ECF_MOD = TextoCampo(Cx.First()("ECF_MOD")), .ECF_FAB = TextoCampo(Cx.First()("ECF_FAB")),
+                .ECF_CX = TextoCampo(Cx.First()("CD_CX")), .COD_ID = Cx.Key}
             For Each Mapa In Cx
-                Dim Dia As String = DataAC(Mapa("DT_ECF"))
-                Dim C405 As New RegC405 With {.DT_DOC = Dia, .CRO = TxtAC(Mapa("CRO")), .CRZ = TxtAC(Mapa("CRZ")), .NUM_COO_FIN = TxtAC(Mapa("NUM_COO_FIN")),
-                    .GT_FIN = ValAC(NumAC(Mapa("GT_FIN"))), .VL_BRT = ValAC(NumAC(Mapa("VL_BRT"))), .COD_ID = Cx.Key}
-                Dim DoDia = Vendas.Where(Function(r) r("CD_FILIAL").ToString & "-" & r("CD_CX").ToString = Cx.Key AndAlso DataAC(r("DT_DOC")) = Dia).ToList
-                For Each Grp In DoDia.GroupBy(Function(r) TxtAC(r("CST_PIS")) & "|" & TxtAC(r("ALIQ_PIS")) & "|" & TxtAC(r("CD_PROD")))
-                    C405.C481.Add(New RegC481 With {.DT_DOC = Dia, .CST_PIS = TxtAC(Grp.First()("CST_PIS")), .VL_ITEM = ValAC(LiquidoAC(Grp)),
-                        .VL_BC_PIS = ValAC(SomaAC(Grp, "VLR_BASE_PIS")), .ALIQ_PIS = ValAC(NumAC(Grp.First()("ALIQ_PIS")), 4), .QUANT_BC_PIS = "",
-                        .ALIQ_PIS_QUANT = "", .VL_PIS = ValAC(SomaAC(Grp, "VLR_PIS")), .COD_ITEM = TxtAC(Grp.First()("CD_PROD")), .COD_CTA = CodCta, .COD_ID = Cx.Key})
+                Dim Dia As String = DataSped(Mapa("DT_ECF"))
+                Dim C405 As New RegC405 With {.DT_DOC = Dia, .CRO = TextoCampo(Mapa("CRO")), .CRZ = TextoCampo(Mapa("CRZ")), .NUM_COO_FIN = TextoCampo(Mapa("NUM_COO_FIN")),
+                    .GT_FIN = ValorSped(NumeroCampo(Mapa("GT_FIN"))), .VL_BRT = ValorSped(NumeroCampo(Mapa("VL_BRT"))), .COD_ID = Cx.Key}
+                Dim DoDia = Vendas.Where(Function(r) r("CD_FILIAL").ToString & "-" & r("CD_CX").ToString = Cx.Key AndAlso DataSped(r("DT_DOC")) = Dia).ToList
+                For Each Grp In DoDia.GroupBy(Function(r) TextoCampo(r("CST_PIS")) & "|" & TextoCampo(r("ALIQ_PIS")) & "|" & TextoCampo(r("CD_PROD")))
+                    C405.C481.Add(New RegC481 With {.DT_DOC = Dia, .CST_PIS = TextoCampo(Grp.First()("CST_PIS")), .VL_ITEM = ValorSped(LiquidoAC(Grp)),
+                        .VL_BC_PIS = ValorSped(SomaAC(Grp, "VLR_BASE_PIS")), .ALIQ_PIS = ValorSped(NumeroCampo(Grp.First()("ALIQ_PIS")), 4), .QUANT_BC_PIS = "",
+                        .ALIQ_PIS_QUANT = "", .VL_PIS = ValorSped(SomaAC(Grp, "VLR_PIS")), .COD_ITEM = TextoCampo(Grp.First()("CD_PROD")), .COD_CTA = CodCta, .COD_ID = Cx.Key})
                 Next
-                For Each Grp In DoDia.GroupBy(Function(r) TxtAC(r("CST_COFINS")) & "|" & TxtAC(r("ALIQ_COFINS")) & "|" & TxtAC(r("CD_PROD")))
-                    C405.C485.Add(New RegC485 With {.DT_DOC = Dia, .CST_COFINS = TxtAC(Grp.First()("CST_COFINS")), .VL_ITEM = ValAC(LiquidoAC(Grp)),
-                        .VL_BC_COFINS = ValAC(SomaAC(Grp, "VLR_BASE_COFINS")), .ALIQ_COFINS = ValAC(NumAC(Grp.First()("ALIQ_COFINS")), 4), .QUANT_BC_COFINS = "",
-                        .ALIQ_COFINS_QUANT = "", .VL_COFINS = ValAC(SomaAC(Grp, "VLR_COFINS")), .COD_ITEM = TxtAC(Grp.First()("CD_PROD")), .COD_CTA = CodCta, .COD_ID = Cx.Key})
+                For Each Grp In DoDia.GroupBy(Function(r) TextoCampo(r("CST_COFINS")) & "|" & TextoCampo(r("ALIQ_COFINS")) & "|" & TextoCampo(r("CD_PROD")))
+                    C405.C485.Add(New RegC485 With {.DT_DOC = Dia, .CST_COFINS = TextoCampo(Grp.First()("CST_COFINS")), .VL_ITEM = ValorSped(LiquidoAC(Grp)),
+                        .VL_BC_COFINS = ValorSped(SomaAC(Grp, "VLR_BASE_COFINS")), .ALIQ_COFINS = ValorSped(NumeroCampo(Grp.First()("ALIQ_COFINS")), 4), .QUANT_BC_COFINS = "",
+                        .ALIQ_COFINS_QUANT = "", .VL_COFINS = ValorSped(SomaAC(Grp, "VLR_COFINS")), .COD_ITEM = TextoCampo(Grp.First()("CD_PROD")), .COD_CTA = CodCta, .COD_ID = Cx.Key})
                 Next
                 C400.C405.Add(C405)
             Next
@@ -166,16 +164,16 @@ Partial Module Dados
         Dim Vendas = LinhasAC(SqlVendasAC(CodFil, TillsEcfAC), DtIni, DtFim)
         If Vendas.Count = 0 Then Exit Sub
         RegSped.C490 = New RegC490 With {.DT_DOC_INI = DtIni.ToString("ddMMyyyy"), .DT_DOC_FIN = DtFim.ToString("ddMMyyyy"), .COD_MOD = "2D"}
-        For Each Grp In Vendas.GroupBy(Function(r) TxtAC(r("CD_PROD")) & "|" & TxtAC(r("CST_PIS")) & "|" & TxtAC(r("CFOP")) & "|" & TxtAC(r("ALIQ_PIS")))
-            RegSped.C491.Add(New RegC491 With {.COD_ITEM = TxtAC(Grp.First()("CD_PROD")), .CST_PIS = TxtAC(Grp.First()("CST_PIS")), .CFOP = TxtAC(Grp.First()("CFOP")),
-                .VL_ITEM = ValAC(LiquidoAC(Grp)), .VL_BC_PIS = ValAC(SomaAC(Grp, "VLR_BASE_PIS")), .ALIQ_PIS = ValAC(NumAC(Grp.First()("ALIQ_PIS")), 4),
-                .QUANT_BC_PIS = "", .ALIQ_PIS_QUANT = "", .VL_PIS = ValAC(SomaAC(Grp, "VLR_PIS")), .COD_CTA = CodCta})
+        For Each Grp In Vendas.GroupBy(Function(r) TextoCampo(r("CD_PROD")) & "|" & TextoCampo(r("CST_PIS")) & "|" & TextoCampo(r("CFOP")) & "|" & TextoCampo(r("ALIQ_PIS")))
+            RegSped.C491.Add(New RegC491 With {.COD_ITEM = TextoCampo(Grp.First()("CD_PROD")), .CST_PIS = TextoCampo(Grp.First()("CST_PIS")), .CFOP = TextoCampo(Grp.First()("CFOP")),
+                .VL_ITEM = ValorSped(LiquidoAC(Grp)), .VL_BC_PIS = ValorSped(SomaAC(Grp, "VLR_BASE_PIS")), .ALIQ_PIS = ValorSped(NumeroCampo(Grp.First()("ALIQ_PIS")), 4),
+                .QUANT_BC_PIS = "", .ALIQ_PIS_QUANT = "", .VL_PIS = ValorSped(SomaAC(Grp, "VLR_PIS")), .COD_CTA = CodCta})
             contadorC491 += 1
         Next
-        For Each Grp In Vendas.GroupBy(Function(r) TxtAC(r("CD_PROD")) & "|" & TxtAC(r("CST_COFINS")) & "|" & TxtAC(r("CFOP")) & "|" & TxtAC(r("ALIQ_COFINS")))
-            RegSped.C495.Add(New RegC495 With {.COD_ITEM = TxtAC(Grp.First()("CD_PROD")), .CST_COFINS = TxtAC(Grp.First()("CST_COFINS")), .CFOP = TxtAC(Grp.First()("CFOP")),
-                .VL_ITEM = ValAC(LiquidoAC(Grp)), .VL_BC_COFINS = ValAC(SomaAC(Grp, "VLR_BASE_COFINS")), .ALIQ_COFINS = ValAC(NumAC(Grp.First()("ALIQ_COFINS")), 4),
-                .QUANT_BC_COFINS = "", .ALIQ_COFINS_QUANT = "", .VL_COFINS = ValAC(SomaAC(Grp, "VLR_COFINS")), .COD_CTA = CodCta})
+        For Each Grp In Vendas.GroupBy(Function(r) TextoCampo(r("CD_PROD")) & "|" & TextoCampo(r("CST_COFINS")) & "|" & TextoCampo(r("CFOP")) & "|" & TextoCampo(r("ALIQ_COFINS")))
+            RegSped.C495.Add(New RegC495 With {.COD_ITEM = TextoCampo(Grp.First()("CD_PROD")), .CST_COFINS = TextoCampo(Grp.First()("CST_COFINS")), .CFOP = TextoCampo(Grp.First()("CFOP")),
+                .VL_ITEM = ValorSped(LiquidoAC(Grp)), .VL_BC_COFINS = ValorSped(SomaAC(Grp, "VLR_BASE_COFINS")), .ALIQ_COFINS = ValorSped(NumeroCampo(Grp.First()("ALIQ_COFINS")), 4),
+                .QUANT_BC_COFINS = "", .ALIQ_COFINS_QUANT = "", .VL_COFINS = ValorSped(SomaAC(Grp, "VLR_COFINS")), .COD_CTA = CodCta})
             ContadorC495 += 1
         Next
     End Sub
@@ -184,19 +182,19 @@ Partial Module Dados
     Public Sub Notas_Bloco_C_500(ByVal CodFil As String, ByVal DtIni As Date, ByVal DtFim As Date)
         For Each Doc In LinhasAC(SqlNotasAC(CodFil, True, "N.MODELO IN " & ModelosC500AC), DtIni, DtFim).GroupBy(Function(r) r("CD_FILIAL").ToString & "-" & r("CD_NF").ToString)
             Dim Cab As DataRow = Doc.First
-            Dim C500 As New RegC500 With {.COD_PART = PartAC(True, Cab("COD_PART")), .COD_MOD = TxtAC(Cab("COD_MOD")), .COD_SIT = "00", .SER = TxtAC(Cab("SERIE")),
-                .SUBSER = "", .NUM_DOC = TxtAC(Cab("NUM_DOC")), .DT_DOC = DataAC(Cab("DT_DOC")), .DT_ENT = DataAC(Cab("DT_ES")),
-                .VL_DOC = ValAC(NumAC(Cab("VLR_TOT_NF"))), .VL_ICMS = ValAC(SomaAC(Doc, "VLR_ICMS")), .COD_INF = "",
-                .VL_PIS = ValAC(SomaAC(Doc, "VLR_PIS")), .VL_COFINS = ValAC(SomaAC(Doc, "VLR_COFINS")), .CHV_DOCe = TxtAC(Cab("CHV"))}
-            For Each Grp In Doc.GroupBy(Function(r) TxtAC(r("CST_PIS")) & "|" & TxtAC(r("ALIQ_PIS")) & "|" & TxtAC(r("NAT_BC_CRED")))
-                C500.C501.Add(New RegC501 With {.CST_PIS = TxtAC(Grp.First()("CST_PIS")), .VL_ITEM = ValAC(SomaAC(Grp, "VLR_TOT_IT")),
-                    .NAT_BC_CRED = TxtAC(Grp.First()("NAT_BC_CRED")), .VL_BC_PIS = ValAC(SomaAC(Grp, "VLR_BASE_PIS")),
-                    .ALIQ_PIS = ValAC(NumAC(Grp.First()("ALIQ_PIS")), 4), .VL_PIS = ValAC(SomaAC(Grp, "VLR_PIS")), .COD_CTA = CodCta})
+            Dim C500 As New RegC500 With {.COD_PART = PartAC(True, Cab("COD_PART")), .COD_MOD = TextoCampo(Cab("COD_MOD")), .COD_SIT = "00", .SER = TextoCampo(Cab("SERIE")),
+                .SUBSER = "", .NUM_DOC = TextoCampo(Cab("NUM_DOC")), .DT_DOC = DataSped(Cab("DT_DOC")), .DT_ENT = DataSped(Cab("DT_ES")),
+                .VL_DOC = ValorSped(NumeroCampo(Cab("VLR_TOT_NF"))), .VL_ICMS = ValorSped(SomaAC(Doc, "VLR_ICMS")), .COD_INF = "",
+                .VL_PIS = ValorSped(SomaAC(Doc, "VLR_PIS")), .VL_COFINS = ValorSped(SomaAC(Doc, "VLR_COFINS")), .CHV_DOCe = TextoCampo(Cab("CHV"))}
+            For Each Grp In Doc.GroupBy(Function(r) TextoCampo(r("CST_PIS")) & "|" & TextoCampo(r("ALIQ_PIS")) & "|" & TextoCampo(r("NAT_BC_CRED")))
+                C500.C501.Add(New RegC501 With {.CST_PIS = TextoCampo(Grp.First()("CST_PIS")), .VL_ITEM = ValorSped(SomaAC(Grp, "VLR_TOT_IT")),
+                    .NAT_BC_CRED = TextoCampo(Grp.First()("NAT_BC_CRED")), .VL_BC_PIS = ValorSped(SomaAC(Grp, "VLR_BASE_PIS")),
+                    .ALIQ_PIS = ValorSped(NumeroCampo(Grp.First()("ALIQ_PIS")), 4), .VL_PIS = ValorSped(SomaAC(Grp, "VLR_PIS")), .COD_CTA = CodCta})
             Next
-            For Each Grp In Doc.GroupBy(Function(r) TxtAC(r("CST_COFINS")) & "|" & TxtAC(r("ALIQ_COFINS")) & "|" & TxtAC(r("NAT_BC_CRED")))
-                C500.C505.Add(New RegC505 With {.CST_COFINS = TxtAC(Grp.First()("CST_COFINS")), .VL_ITEM = ValAC(SomaAC(Grp, "VLR_TOT_IT")),
-                    .NAT_BC_CRED = TxtAC(Grp.First()("NAT_BC_CRED")), .VL_BC_COFINS = ValAC(SomaAC(Grp, "VLR_BASE_COFINS")),
-                    .ALIQ_COFINS = ValAC(NumAC(Grp.First()("ALIQ_COFINS")), 4), .VL_COFINS = ValAC(SomaAC(Grp, "VLR_COFINS")), .COD_CTA = CodCta})
+            For Each Grp In Doc.GroupBy(Function(r) TextoCampo(r("CST_COFINS")) & "|" & TextoCampo(r("ALIQ_COFINS")) & "|" & TextoCampo(r("NAT_BC_CRED")))
+                C500.C505.Add(New RegC505 With {.CST_COFINS = TextoCampo(Grp.First()("CST_COFINS")), .VL_ITEM = ValorSped(SomaAC(Grp, "VLR_TOT_IT")),
+                    .NAT_BC_CRED = TextoCampo(Grp.First()("NAT_BC_CRED")), .VL_BC_COFINS = ValorSped(SomaAC(Grp, "VLR_BASE_COFINS")),
+                    .ALIQ_COFINS = ValorSped(NumeroCampo(Grp.First()("ALIQ_COFINS")), 4), .VL_COFINS = ValorSped(SomaAC(Grp, "VLR_COFINS")), .COD_CTA = CodCta})
             Next
             RegSped.C500.Add(C500)
         Next
@@ -204,16 +202,16 @@ Partial Module Dados
 
     ''' <summary>SAT sales summarised per device and day (C860, CF-e numbers first to last) with C870 per item, CFOP, CST and rate.</summary>
     Public Sub Notas_Bloco_C_860(ByVal CodFil As String, ByVal DtIni As Date, ByVal DtFim As Date)
-        For Each Dia In LinhasAC(SqlVendasAC(CodFil, "ISNULL(C.FLAG_SAT,0) = 1"), DtIni, DtFim).GroupBy(Function(r) r("CD_FILIAL").ToString & "-" & r("CD_CX").ToString & "-" & DataAC(r("DT_DOC")))
-            Dim C860 As New RegC860 With {.COD_MOD = "59", .NR_SAT = TxtAC(Dia.First()("NR_SAT")), .DT_DOC = DataAC(Dia.First()("DT_DOC")),
-                .DOC_INI = Dia.Min(Function(r) CLng(NumAC(r("NUM_DOC")))).ToString, .DOC_FIM = Dia.Max(Function(r) CLng(NumAC(r("NUM_DOC")))).ToString, .COD_ID = Dia.Key}
-            For Each Grp In Dia.GroupBy(Function(r) TxtAC(r("CD_PROD")) & "|" & TxtAC(r("CFOP")) & "|" & TxtAC(r("CST_PIS")) & "|" & TxtAC(r("ALIQ_PIS")) & "|" & TxtAC(r("CST_COFINS")) & "|" & TxtAC(r("ALIQ_COFINS")))
+        For Each Dia In LinhasAC(SqlVendasAC(CodFil, "ISNULL(C.FLAG_SAT,0) = 1"), DtIni, DtFim).GroupBy(Function(r) r("CD_FILIAL").ToString & "-" & r("CD_CX").ToString & "-" & DataSped(r("DT_DOC")))
+            Dim C860 As New RegC860 With {.COD_MOD = "59", .NR_SAT = TextoCampo(Dia.First()("NR_SAT")), .DT_DOC = DataSped(Dia.First()("DT_DOC")),
+                .DOC_INI = Dia.Min(Function(r) CLng(NumeroCampo(r("NUM_DOC")))).ToString, .DOC_FIM = Dia.Max(Function(r) CLng(NumeroCampo(r("NUM_DOC")))).ToString, .COD_ID = Dia.Key}
+            For Each Grp In Dia.GroupBy(Function(r) TextoCampo(r("CD_PROD")) & "|" & TextoCampo(r("CFOP")) & "|" & TextoCampo(r("CST_PIS")) & "|" & TextoCampo(r("ALIQ_PIS")) & "|" & TextoCampo(r("CST_COFINS")) & "|" & TextoCampo(r("ALIQ_COFINS")))
                 Dim r0 As DataRow = Grp.First
-                C860.C870.Add(New RegC870 With {.COD_ITEM = TxtAC(r0("CD_PROD")), .CFOP = TxtAC(r0("CFOP")), .VL_ITEM = ValAC(SomaAC(Grp, "VLR_TOT_IT")),
-                    .VL_DESC = ValAC(SomaAC(Grp, "VLR_DESC_IT")), .CST_PIS = TxtAC(r0("CST_PIS")), .VL_BC_PIS = ValAC(SomaAC(Grp, "VLR_BASE_PIS")),
-                    .ALIQ_PIS = ValAC(NumAC(r0("ALIQ_PIS")), 4), .VL_PIS = ValAC(SomaAC(Grp, "VLR_PIS")), .CST_COFINS = TxtAC(r0("CST_COFINS")),
-                    .VL_BC_COFINS = ValAC(SomaAC(Grp, "VLR_BASE_COFINS")), .ALIQ_COFINS = ValAC(NumAC(r0("ALIQ_COFINS")), 4),
-                    .VL_COFINS = ValAC(SomaAC(Grp, "VLR_COFINS")), .COD_CTA = CodCta})
+                C860.C870.Add(New RegC870 With {.COD_ITEM = TextoCampo(r0("CD_PROD")), .CFOP = TextoCampo(r0("CFOP")), .VL_ITEM = ValorSped(SomaAC(Grp, "VLR_TOT_IT")),
+                    .VL_DESC = ValorSped(SomaAC(Grp, "VLR_DESC_IT")), .CST_PIS = TextoCampo(r0("CST_PIS")), .VL_BC_PIS = ValorSped(SomaAC(Grp, "VLR_BASE_PIS")),
+                    .ALIQ_PIS = ValorSped(NumeroCampo(r0("ALIQ_PIS")), 4), .VL_PIS = ValorSped(SomaAC(Grp, "VLR_PIS")), .CST_COFINS = TextoCampo(r0("CST_COFINS")),
+                    .VL_BC_COFINS = ValorSped(SomaAC(Grp, "VLR_BASE_COFINS")), .ALIQ_COFINS = ValorSped(NumeroCampo(r0("ALIQ_COFINS")), 4),
+                    .VL_COFINS = ValorSped(SomaAC(Grp, "VLR_COFINS")), .COD_CTA = CodCta})
             Next
             RegSped.C860.Add(C860)
         Next
@@ -243,7 +241,7 @@ Partial Module Dados
         Sql &= " LEFT JOIN GLB_NT_OP O ON O.CD_NT_OP = I.CD_NT_OP"
         Sql &= " LEFT JOIN EST_PRODUTO P ON P.CD_PROD = I.CD_PROD"
         Sql &= " WHERE N.CD_EMP = 1 AND N.CD_FILIAL IN (" & CodFil & ")"
-        Sql &= If(Entrada, " AND N.DT_ENT BETWEEN @DTINI AND @DTFIM", " AND N.DT_EMI_NF BETWEEN @DTINI AND @DTFIM AND N.STS_NF = 0")
+        Sql &= If(Entrada, " AND N.DT_ENT BETWEEN @DtIni AND @DtFim", " AND N.DT_EMI_NF BETWEEN @DtIni AND @DtFim AND N.STS_NF = 0")
         Sql &= " AND M.TP_MOV NOT IN (29,32,47,63) AND M.FLAG_NAO_GERAR_ARQ_SPED = 0"
         If Filtro <> "" Then Sql &= " AND " & Filtro
         Return Sql & " ORDER BY N.CD_FILIAL, N.CD_NF, I.CD_IT"
@@ -259,7 +257,7 @@ Partial Module Dados
             " V.ALIQ_PIS, V.VLR_PIS, V.CST_COFINS, V.VLR_BASE_COFINS, V.ALIQ_COFINS, V.VLR_COFINS" &
             " FROM V_PDV_VD_IT V INNER JOIN PDV_CX C ON C.CD_EMP = V.CD_EMP AND C.CD_FILIAL = V.CD_FILIAL AND C.CD_CX = V.CD_CX" &
             " LEFT JOIN EST_PRODUTO P ON P.CD_PROD = V.CD_PROD" &
-            " WHERE V.CD_EMP = 1 AND V.CD_FILIAL IN (" & CodFil & ") AND V.DT_VD BETWEEN @DTINI AND @DTFIM AND " & Tills &
+            " WHERE V.CD_EMP = 1 AND V.CD_FILIAL IN (" & CodFil & ") AND V.DT_VD BETWEEN @DtIni AND @DtFim AND " & Tills &
             " ORDER BY V.CD_FILIAL, V.CD_CX, V.DT_VD, V.CD_VD, V.CD_IT"
     End Function
 
@@ -269,48 +267,48 @@ Partial Module Dados
     ''' (VLR_TOT_NF, VLR_DESC) are written as stored; the others are the sums of the items.
     ''' </summary>
     Private Sub NotasC100AC(ByVal Linhas As List(Of DataRow))
-        For Each Doc In Linhas.GroupBy(Function(r) TxtAC(r("ORIGEM")) & r("CD_FILIAL").ToString & "-" & r("CD_NF").ToString)
+        For Each Doc In Linhas.GroupBy(Function(r) TextoCampo(r("ORIGEM")) & r("CD_FILIAL").ToString & "-" & r("CD_NF").ToString)
             Dim Cab As DataRow = Doc.First
-            Dim Entrada As Boolean = TxtAC(Cab("ORIGEM")) = "E"
+            Dim Entrada As Boolean = TextoCampo(Cab("ORIGEM")) = "E"
             Dim Key As String = Doc.Key
             Dim C100 As New RegC100 With {.CodNf = Key, .COD_FILIAL = CStr(FiliL_Rep_Agrup), .COD_PART = PartAC(Entrada, Cab("COD_PART")),
-                .COD_MOD = TxtAC(Cab("COD_MOD")), .COD_SIT = "00", .SER = TxtAC(Cab("SERIE")), .NUM_DOC = TxtAC(Cab("NUM_DOC")), .CHV_NFE = TxtAC(Cab("CHV")),
-                .DT_DOC = DataAC(Cab("DT_DOC")), .DT_E_S = DataAC(Cab("DT_ES")), .IND_PGTO = TxtAC(Cab("TP_PGTO")), .VL_ABAT_NT = ValAC(0),
-                .VL_MERC = ValAC(SomaAC(Doc, "VLR_TOT_IT")), .VL_FRT = ValAC(NumAC(Cab("VLR_FRETE"))), .VL_SEG = ValAC(NumAC(Cab("VLR_SEGURO"))),
-                .VL_OUT_DA = ValAC(NumAC(Cab("VLR_OUTRAS"))), .VL_BC_ICMS = ValAC(SomaAC(Doc, "VLR_BASE_ICMS")), .VL_ICMS = ValAC(SomaAC(Doc, "VLR_ICMS")),
-                .VL_BC_ICMS_ST = ValAC(0), .VL_ICMS_ST = ValAC(0), .VL_IPI = ValAC(SomaAC(Doc, "VLR_IPI")), .VL_PIS = ValAC(SomaAC(Doc, "VLR_PIS")),
-                .VL_COFINS = ValAC(SomaAC(Doc, "VLR_COFINS")), .VL_PIS_ST = ValAC(0), .VL_COFINS_ST = ValAC(0)}
-            C100.IND_FRT = If(NumAC(Cab("VLR_FRETE")) = 0, "9", "0")
-            C100.VL_DESC = ValAC(If(IsDBNull(Cab("VLR_DESC")), SomaAC(Doc, "VLR_DESC_IT"), NumAC(Cab("VLR_DESC"))))
-            C100.VL_DOC = ValAC(If(IsDBNull(Cab("VLR_TOT_NF")), SomaAC(Doc, "VLR_TOT_IT") - SomaAC(Doc, "VLR_DESC_IT"), NumAC(Cab("VLR_TOT_NF"))))
+                .COD_MOD = TextoCampo(Cab("COD_MOD")), .COD_SIT = "00", .SER = TextoCampo(Cab("SERIE")), .NUM_DOC = TextoCampo(Cab("NUM_DOC")), .CHV_NFE = TextoCampo(Cab("CHV")),
+                .DT_DOC = DataSped(Cab("DT_DOC")), .DT_E_S = DataSped(Cab("DT_ES")), .IND_PGTO = TextoCampo(Cab("TP_PGTO")), .VL_ABAT_NT = ValorSped(0),
+                .VL_MERC = ValorSped(SomaAC(Doc, "VLR_TOT_IT")), .VL_FRT = ValorSped(NumeroCampo(Cab("VLR_FRETE"))), .VL_SEG = ValorSped(NumeroCampo(Cab("VLR_SEGURO"))),
+                .VL_OUT_DA = ValorSped(NumeroCampo(Cab("VLR_OUTRAS"))), .VL_BC_ICMS = ValorSped(SomaAC(Doc, "VLR_BASE_ICMS")), .VL_ICMS = ValorSped(SomaAC(Doc, "VLR_ICMS")),
+                .VL_BC_ICMS_ST = ValorSped(0), .VL_ICMS_ST = ValorSped(0), .VL_IPI = ValorSped(SomaAC(Doc, "VLR_IPI")), .VL_PIS = ValorSped(SomaAC(Doc, "VLR_PIS")),
+                .VL_COFINS = ValorSped(SomaAC(Doc, "VLR_COFINS")), .VL_PIS_ST = ValorSped(0), .VL_COFINS_ST = ValorSped(0)}
+            C100.IND_FRT = If(NumeroCampo(Cab("VLR_FRETE")) = 0, "9", "0")
+            C100.VL_DESC = ValorSped(If(IsDBNull(Cab("VLR_DESC")), SomaAC(Doc, "VLR_DESC_IT"), NumeroCampo(Cab("VLR_DESC"))))
+            C100.VL_DOC = ValorSped(If(IsDBNull(Cab("VLR_TOT_NF")), SomaAC(Doc, "VLR_TOT_IT") - SomaAC(Doc, "VLR_DESC_IT"), NumeroCampo(Cab("VLR_TOT_NF"))))
             C100.IND_OPER = If(Entrada, "0", "1")
             C100.IND_EMIT = If(Entrada, "1", "0")
             ' Consumer sales: with "Consumidor final" ticked, a client whose CPF/CNPJ is not of a valid
             ' length is written as a final consumer (no participant).
-            Dim CpfCnpj As String = RetiraCaracteresEspeciais(TxtAC(Cab("CPF_CNPJ")))
-            If TxtAC(Cab("ORIGEM")) = "V" AndAlso FRM_PISCOFINS.CHK_CONS_FINAL_NFCE.Checked AndAlso CpfCnpj.Length <> 11 AndAlso CpfCnpj.Length <> 14 Then C100.COD_PART = ""
+            Dim CpfCnpj As String = RetiraCaracteresEspeciais(TextoCampo(Cab("CPF_CNPJ")))
+            If TextoCampo(Cab("ORIGEM")) = "V" AndAlso FRM_PISCOFINS.CHK_CONS_FINAL_NFCE.Checked AndAlso CpfCnpj.Length <> 11 AndAlso CpfCnpj.Length <> 14 Then C100.COD_PART = ""
             If C100.COD_MOD = "65" Then
-                For Each Grp In Doc.GroupBy(Function(r) TxtAC(r("CFOP")) & "|" & TxtAC(r("CST_PIS")) & "|" & TxtAC(r("ALIQ_PIS")) & "|" & TxtAC(r("CST_COFINS")) & "|" & TxtAC(r("ALIQ_COFINS")))
+                For Each Grp In Doc.GroupBy(Function(r) TextoCampo(r("CFOP")) & "|" & TextoCampo(r("CST_PIS")) & "|" & TextoCampo(r("ALIQ_PIS")) & "|" & TextoCampo(r("CST_COFINS")) & "|" & TextoCampo(r("ALIQ_COFINS")))
                     Dim r0 As DataRow = Grp.First
-                    C100.C175.Add(New RegC175 With {.CodNf = Key, .CFOP = TxtAC(r0("CFOP")), .VL_OPR = ValAC(SomaAC(Grp, "VLR_TOT_IT")),
-                        .VL_DESC = ValAC(SomaAC(Grp, "VLR_DESC_IT")), .CST_PIS = TxtAC(r0("CST_PIS")), .VL_BC_PIS = ValAC(SomaAC(Grp, "VLR_BASE_PIS")),
-                        .ALIQ_PIS = ValAC(NumAC(r0("ALIQ_PIS")), 4), .QUANT_BC_PIS = "", .ALIQ_PIS_QUANT = "", .VL_PIS = ValAC(SomaAC(Grp, "VLR_PIS")),
-                        .CST_COFINS = TxtAC(r0("CST_COFINS")), .VL_BC_COFINS = ValAC(SomaAC(Grp, "VLR_BASE_COFINS")),
-                        .ALIQ_COFINS = ValAC(NumAC(r0("ALIQ_COFINS")), 4), .QUANT_BC_COFINS = "", .ALIQ_COFINS_QUANT = "",
-                        .VL_COFINS = ValAC(SomaAC(Grp, "VLR_COFINS")), .COD_CTA = CodCta, .INFO_COMPL = ""})
+                    C100.C175.Add(New RegC175 With {.CodNf = Key, .CFOP = TextoCampo(r0("CFOP")), .VL_OPR = ValorSped(SomaAC(Grp, "VLR_TOT_IT")),
+                        .VL_DESC = ValorSped(SomaAC(Grp, "VLR_DESC_IT")), .CST_PIS = TextoCampo(r0("CST_PIS")), .VL_BC_PIS = ValorSped(SomaAC(Grp, "VLR_BASE_PIS")),
+                        .ALIQ_PIS = ValorSped(NumeroCampo(r0("ALIQ_PIS")), 4), .QUANT_BC_PIS = "", .ALIQ_PIS_QUANT = "", .VL_PIS = ValorSped(SomaAC(Grp, "VLR_PIS")),
+                        .CST_COFINS = TextoCampo(r0("CST_COFINS")), .VL_BC_COFINS = ValorSped(SomaAC(Grp, "VLR_BASE_COFINS")),
+                        .ALIQ_COFINS = ValorSped(NumeroCampo(r0("ALIQ_COFINS")), 4), .QUANT_BC_COFINS = "", .ALIQ_COFINS_QUANT = "",
+                        .VL_COFINS = ValorSped(SomaAC(Grp, "VLR_COFINS")), .COD_CTA = CodCta, .INFO_COMPL = ""})
                 Next
             Else
                 For Each r In Doc
-                    C100.C170.Add(New RegC170 With {.CodNf = Key, .NUM_ITEM = TxtAC(r("CD_IT")), .COD_ITEM = TxtAC(r("CD_PROD")), .DESCR_COMPL = TxtAC(r("DS_PROD")),
-                        .QTD = ValAC(NumAC(r("QTD")), 5), .UNID = If(TxtAC(r("UNID")) = "", "UN", TxtAC(r("UNID"))), .VL_ITEM = ValAC(NumAC(r("VLR_TOT_IT"))),
-                        .VL_DESC = ValAC(NumAC(r("VLR_DESC_IT"))), .IND_MOV = "0", .CST_ICMS = TxtAC(r("CST_ICMS")), .CFOP = TxtAC(r("CFOP")),
-                        .COD_NAT = TxtAC(r("CD_NT_OP")), .VL_BC_ICMS = ValAC(NumAC(r("VLR_BASE_ICMS"))), .ALIQ_ICMS = ValAC(NumAC(r("ALIQ_ICMS"))),
-                        .VL_ICMS = ValAC(NumAC(r("VLR_ICMS"))), .VL_BC_ICMS_ST = ValAC(0), .ALIQ_ST = ValAC(0), .VL_ICMS_ST = ValAC(0), .IND_APUR = "0",
-                        .CST_IPI = "", .COD_ENQ = "", .VL_BC_IPI = ValAC(0), .ALIQ_IPI = ValAC(0), .VL_IPI = ValAC(NumAC(r("VLR_IPI"))),
-                        .CST_PIS = TxtAC(r("CST_PIS")), .VL_BC_PIS = ValAC(NumAC(r("VLR_BASE_PIS"))), .ALIQ_PIS = ValAC(NumAC(r("ALIQ_PIS")), 4),
-                        .QUANT_BC_PIS = "", .ALIQ_PIS_QUANT = "", .VL_PIS = ValAC(NumAC(r("VLR_PIS"))), .CST_COFINS = TxtAC(r("CST_COFINS")),
-                        .VL_BC_COFINS = ValAC(NumAC(r("VLR_BASE_COFINS"))), .ALIQ_COFINS = ValAC(NumAC(r("ALIQ_COFINS")), 4), .QUANT_BC_COFINS = "",
-                        .ALIQ_COFINS_QUANT = "", .VL_COFINS = ValAC(NumAC(r("VLR_COFINS"))), .COD_CTA = CodCta})
+                    C100.C170.Add(New RegC170 With {.CodNf = Key, .NUM_ITEM = TextoCampo(r("CD_IT")), .COD_ITEM = TextoCampo(r("CD_PROD")), .DESCR_COMPL = TextoCampo(r("DS_PROD")),
+                        .QTD = ValorSped(NumeroCampo(r("QTD")), 5), .UNID = If(TextoCampo(r("UNID")) = "", "UN", TextoCampo(r("UNID"))), .VL_ITEM = ValorSped(NumeroCampo(r("VLR_TOT_IT"))),
+                        .VL_DESC = ValorSped(NumeroCampo(r("VLR_DESC_IT"))), .IND_MOV = "0", .CST_ICMS = TextoCampo(r("CST_ICMS")), .CFOP = TextoCampo(r("CFOP")),
+                        .COD_NAT = TextoCampo(r("CD_NT_OP")), .VL_BC_ICMS = ValorSped(NumeroCampo(r("VLR_BASE_ICMS"))), .ALIQ_ICMS = ValorSped(NumeroCampo(r("ALIQ_ICMS"))),
+                        .VL_ICMS = ValorSped(NumeroCampo(r("VLR_ICMS"))), .VL_BC_ICMS_ST = ValorSped(0), .ALIQ_ST = ValorSped(0), .VL_ICMS_ST = ValorSped(0), .IND_APUR = "0",
+                        .CST_IPI = "", .COD_ENQ = "", .VL_BC_IPI = ValorSped(0), .ALIQ_IPI = ValorSped(0), .VL_IPI = ValorSped(NumeroCampo(r("VLR_IPI"))),
+                        .CST_PIS = TextoCampo(r("CST_PIS")), .VL_BC_PIS = ValorSped(NumeroCampo(r("VLR_BASE_PIS"))), .ALIQ_PIS = ValorSped(NumeroCampo(r("ALIQ_PIS")), 4),
+                        .QUANT_BC_PIS = "", .ALIQ_PIS_QUANT = "", .VL_PIS = ValorSped(NumeroCampo(r("VLR_PIS"))), .CST_COFINS = TextoCampo(r("CST_COFINS")),
+                        .VL_BC_COFINS = ValorSped(NumeroCampo(r("VLR_BASE_COFINS"))), .ALIQ_COFINS = ValorSped(NumeroCampo(r("ALIQ_COFINS")), 4), .QUANT_BC_COFINS = "",
+                        .ALIQ_COFINS_QUANT = "", .VL_COFINS = ValorSped(NumeroCampo(r("VLR_COFINS"))), .COD_CTA = CodCta})
                 Next
             End If
             RegSped.C100.Add(C100)
@@ -319,41 +317,18 @@ Partial Module Dados
 
     Private Function LinhasAC(ByVal Sql As String, ByVal DtIni As Date, ByVal DtFim As Date) As List(Of DataRow)
         Dim Rs As New DataSet
-        Dim Param As New List(Of Parametros) From {
-            New Parametros With {.Campo = "@DTINI", .ValorCampo = DtIni.ToString("dd/MM/yyyy", CultureInfo.InvariantCulture), .TipoCampos = TipoCampos.Data},
-            New Parametros With {.Campo = "@DTFIM", .ValorCampo = DtFim.ToString("dd/MM/yyyy", CultureInfo.InvariantCulture), .TipoCampos = TipoCampos.Data}}
-        If Not RetornaRegistro(Rs, Sql, Param) Then Return New List(Of DataRow)
+        If Not RetornaRegistro(Rs, Sql, ParametrosPeriodo(DtIni, DtFim)) Then Return New List(Of DataRow)
         Return Rs.Tables(0).Rows.Cast(Of DataRow).ToList
     End Function
 
     ''' <summary>Participant code as block 0 writes it in 0150: "F" and the supplier, "C" and the customer.</summary>
     Private Function PartAC(ByVal Fornecedor As Boolean, ByVal Codigo As Object) As String
-        If TxtAC(Codigo) = "" Then Return ""
-        Return If(Fornecedor, "F", "C") & TxtAC(Codigo)
-    End Function
-
-    Private Function NumAC(ByVal V As Object) As Decimal
-        If V Is Nothing OrElse IsDBNull(V) Then Return 0D
-        Return Convert.ToDecimal(V, CultureInfo.InvariantCulture)
-    End Function
-
-    Private Function TxtAC(ByVal V As Object) As String
-        If V Is Nothing OrElse IsDBNull(V) Then Return ""
-        If TypeOf V Is Decimal Then Return CDec(V).ToString(CultureInfo.InvariantCulture)
-        Return V.ToString.Trim
-    End Function
-
-    Private Function DataAC(ByVal V As Object) As String
-        If V Is Nothing OrElse IsDBNull(V) Then Return ""
-        Return Convert.ToDateTime(V, CultureInfo.InvariantCulture).ToString("ddMMyyyy")
-    End Function
-
-    Private Function ValAC(ByVal V As Decimal, Optional ByVal Casas As Integer = 2) As String
-        Return V.ToString("0." & New String("0"c, Casas), CulturaAC)
+        If TextoCampo(Codigo) = "" Then Return ""
+        Return If(Fornecedor, "F", "C") & TextoCampo(Codigo)
     End Function
 
     Private Function SomaAC(ByVal Linhas As IEnumerable(Of DataRow), ByVal Coluna As String) As Decimal
-        Return Linhas.Sum(Function(r) NumAC(r(Coluna)))
+        Return Linhas.Sum(Function(r) NumeroCampo(r(Coluna)))
     End Function
 
     ''' <summary>Prod value net of discount, for the records that have no discount field.</summary>

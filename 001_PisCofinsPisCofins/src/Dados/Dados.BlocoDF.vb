@@ -10,23 +10,23 @@ Partial Module Dados
             If Nota <> Row("CD_FILIAL").ToString & "/" & Row("CD_NF").ToString Then
                 Nota = Row("CD_FILIAL").ToString & "/" & Row("CD_NF").ToString
                 Doc = New Registros.RegD100 With {
-                    .IND_OPER = "0", .IND_EMIT = "1", .COD_PART = ParticipanteDF(Row("CD_FORN")), .COD_MOD = TextoDF(Row("MODELO")),
-                    .COD_SIT = "00", .SER = TextoDF(Row("SERIE")), .SUBSER = "", .NUM_DOC = TextoDF(Row("NF_NF")),
-                    .CHV_CTE = TextoDF(Row("CHV_NFE")), .DT_DOC = DataDF(Row("DT_EMI")), .DT_A_P = DataDF(Row("DT_ENT")),
-                    .TP_CTe = "", .CHV_CTE_REF = "", .VL_DOC = ValorDF(Row("VLR_TOT_NF")), .VL_DESC = ValorDF(Row("VLR_DESC")),
-                    .IND_FRT = TextoDF(Row("TP_FRETE")), .VL_SERV = ValorDF(Row("VLR_TOT_NF")),
-                    .VL_BC_ICMS = ValorDF(Row("BASE_ICMS_NF")), .VL_ICMS = ValorDF(Row("ICMS_NF")), .VL_NT = ValorDF(0),
+                    .IND_OPER = "0", .IND_EMIT = "1", .COD_PART = ParticipanteDF(Row("CD_FORN")), .COD_MOD = TextoCampo(Row("MODELO")),
+                    .COD_SIT = "00", .SER = TextoCampo(Row("SERIE")), .SUBSER = "", .NUM_DOC = TextoCampo(Row("NF_NF")),
+                    .CHV_CTE = TextoCampo(Row("CHV_NFE")), .DT_DOC = DataSped(Row("DT_EMI")), .DT_A_P = DataSped(Row("DT_ENT")),
+                    .TP_CTe = "", .CHV_CTE_REF = "", .VL_DOC = ValorSped(Row("VLR_TOT_NF")), .VL_DESC = ValorSped(Row("VLR_DESC")),
+                    .IND_FRT = TextoCampo(Row("TP_FRETE")), .VL_SERV = ValorSped(Row("VLR_TOT_NF")),
+                    .VL_BC_ICMS = ValorSped(Row("BASE_ICMS_NF")), .VL_ICMS = ValorSped(Row("ICMS_NF")), .VL_NT = ValorSped(0),
                     .COD_INF = "", .COD_CTA = CodCta, .COD_FILIAL = Row("CD_FILIAL").ToString}
                 RegSped.D100.Add(Doc)
             End If
             Doc.D101.Add(New Registros.RegD101 With {
-                .IND_NAT_FRT = TextoDF(Row("IND_NAT_FRT")), .VL_ITEM = ValorDF(Row("VLR_TOT_IT")), .CST_PIS = TextoDF(Row("CST_PIS")),
-                .NAT_BC_CRED = TextoDF(Row("NAT_BC_CRED")), .VL_BC_PIS = ValorDF(Row("VLR_BASE_PIS")),
-                .ALIQ_PIS = ValorDF(Row("ALIQ_PIS"), 4), .VL_PIS = ValorDF(Row("VLR_PIS")), .COD_CTA = CodCta})
+                .IND_NAT_FRT = TextoCampo(Row("IND_NAT_FRT")), .VL_ITEM = ValorSped(Row("VLR_TOT_IT")), .CST_PIS = TextoCampo(Row("CST_PIS")),
+                .NAT_BC_CRED = TextoCampo(Row("NAT_BC_CRED")), .VL_BC_PIS = ValorSped(Row("VLR_BASE_PIS")),
+                .ALIQ_PIS = ValorSped(Row("ALIQ_PIS"), 4), .VL_PIS = ValorSped(Row("VLR_PIS")), .COD_CTA = CodCta})
             Doc.D105.Add(New Registros.RegD105 With {
-                .IND_NAT_FRT = TextoDF(Row("IND_NAT_FRT")), .VL_ITEM = ValorDF(Row("VLR_TOT_IT")), .CST_COFINS = TextoDF(Row("CST_COFINS")),
-                .NAT_BC_CRED = TextoDF(Row("NAT_BC_CRED")), .VL_BC_COFINS = ValorDF(Row("VLR_BASE_COFINS")),
-                .ALIQ_COFINS = ValorDF(Row("ALIQ_COFINS"), 4), .VL_COFINS = ValorDF(Row("VLR_COFINS")), .COD_CTA = CodCta})
+                .IND_NAT_FRT = TextoCampo(Row("IND_NAT_FRT")), .VL_ITEM = ValorSped(Row("VLR_TOT_IT")), .CST_COFINS = TextoCampo(Row("CST_COFINS")),
+                .NAT_BC_CRED = TextoCampo(Row("NAT_BC_CRED")), .VL_BC_COFINS = ValorSped(Row("VLR_BASE_COFINS")),
+                .ALIQ_COFINS = ValorSped(Row("ALIQ_COFINS"), 4), .VL_COFINS = ValorSped(Row("VLR_COFINS")), .COD_CTA = CodCta})
         Next
     End Sub
 
@@ -40,23 +40,23 @@ Partial Module Dados
             If Doc Is Nothing OrElse Doc.CodNf <> Row("CD_FILIAL").ToString & "/" & Row("CD_NF").ToString Then
                 Doc = New Registros.RegD500 With {
                     .CodNf = Row("CD_FILIAL").ToString & "/" & Row("CD_NF").ToString, .IND_OPER = "0", .IND_EMIT = "1", .COD_PART = ParticipanteDF(Row("CD_FORN")),
-                    .COD_MOD = TextoDF(Row("MODELO")), .COD_SIT = "00", .SER = TextoDF(Row("SERIE")), .SUBSER = "",
-                    .NUM_DOC = TextoDF(Row("NF_NF")), .DT_DOC = DataDF(Row("DT_EMI")), .DT_A_P = DataDF(Row("DT_ENT")),
-                    .VL_DOC = ValorDF(Row("VLR_TOT_NF")), .VL_DESC = ValorDF(Row("VLR_DESC")), .VL_SERV = ValorDF(Row("VLR_TOT_NF")),
-                    .VL_SERV_NT = ValorDF(0), .VL_TERC = ValorDF(0), .VL_DA = ValorDF(0),
-                    .VL_BC_ICMS = ValorDF(Row("BASE_ICMS_NF")), .VL_ICMS = ValorDF(Row("ICMS_NF")), .COD_INF = "",
-                    .VL_PIS = ValorDF(Row("PIS_NF")), .VL_COFINS = ValorDF(Row("COFINS_NF")), .CHV_NFE = TextoDF(Row("CHV_NFE")),
+                    .COD_MOD = TextoCampo(Row("MODELO")), .COD_SIT = "00", .SER = TextoCampo(Row("SERIE")), .SUBSER = "",
+                    .NUM_DOC = TextoCampo(Row("NF_NF")), .DT_DOC = DataSped(Row("DT_EMI")), .DT_A_P = DataSped(Row("DT_ENT")),
+                    .VL_DOC = ValorSped(Row("VLR_TOT_NF")), .VL_DESC = ValorSped(Row("VLR_DESC")), .VL_SERV = ValorSped(Row("VLR_TOT_NF")),
+                    .VL_SERV_NT = ValorSped(0), .VL_TERC = ValorSped(0), .VL_DA = ValorSped(0),
+                    .VL_BC_ICMS = ValorSped(Row("BASE_ICMS_NF")), .VL_ICMS = ValorSped(Row("ICMS_NF")), .COD_INF = "",
+                    .VL_PIS = ValorSped(Row("PIS_NF")), .VL_COFINS = ValorSped(Row("COFINS_NF")), .CHV_NFE = TextoCampo(Row("CHV_NFE")),
                     .COD_FILIAL = Row("CD_FILIAL").ToString}
                 RegSped.D500.Add(Doc)
             End If
             Doc.D501.Add(New Registros.RegD501 With {
-                .CST_PIS = TextoDF(Row("CST_PIS")), .VL_ITEM = ValorDF(Row("VLR_TOT_IT")), .NAT_BC_CRED = TextoDF(Row("NAT_BC_CRED")),
-                .VL_BC_PIS = ValorDF(Row("VLR_BASE_PIS")), .ALIQ_PIS = ValorDF(Row("ALIQ_PIS"), 4),
-                .VL_PIS = ValorDF(Row("VLR_PIS")), .COD_CTA = CodCta})
+                .CST_PIS = TextoCampo(Row("CST_PIS")), .VL_ITEM = ValorSped(Row("VLR_TOT_IT")), .NAT_BC_CRED = TextoCampo(Row("NAT_BC_CRED")),
+                .VL_BC_PIS = ValorSped(Row("VLR_BASE_PIS")), .ALIQ_PIS = ValorSped(Row("ALIQ_PIS"), 4),
+                .VL_PIS = ValorSped(Row("VLR_PIS")), .COD_CTA = CodCta})
             Doc.D505.Add(New Registros.RegD505 With {
-                .CST_COFINS = TextoDF(Row("CST_COFINS")), .VL_ITEM = ValorDF(Row("VLR_TOT_IT")), .NAT_BC_CRED = TextoDF(Row("NAT_BC_CRED")),
-                .VL_BC_COFINS = ValorDF(Row("VLR_BASE_COFINS")), .ALIQ_COFINS = ValorDF(Row("ALIQ_COFINS"), 4),
-                .VL_COFINS = ValorDF(Row("VLR_COFINS")), .COD_CTA = CodCta})
+                .CST_COFINS = TextoCampo(Row("CST_COFINS")), .VL_ITEM = ValorSped(Row("VLR_TOT_IT")), .NAT_BC_CRED = TextoCampo(Row("NAT_BC_CRED")),
+                .VL_BC_COFINS = ValorSped(Row("VLR_BASE_COFINS")), .ALIQ_COFINS = ValorSped(Row("ALIQ_COFINS"), 4),
+                .VL_COFINS = ValorSped(Row("VLR_COFINS")), .COD_CTA = CodCta})
         Next
     End Sub
 
@@ -70,14 +70,14 @@ Partial Module Dados
         For Each Row As DataRow In LinhasBlocoF("CTB_EFD_F100", CodFil, DtIni, DtFim)
             If Lidas.Contains(Row("CD_FILIAL").ToString) Then Continue For
             RegSped.F100.Add(New Registros.RegF100 With {
-                .IND_OPER = TextoDF(Row("IND_OPER")), .COD_PART = TextoDF(Row("COD_PART")), .COD_ITEM = TextoDF(Row("COD_ITEM")),
-                .DT_OPER = DataDF(Row("DT_OPER")), .VL_OPER = ValorDF(Row("VL_OPER")),
-                .CST_PIS = TextoDF(Row("CST_PIS")), .VL_BC_PIS = ValorDF(Row("VL_BC_PIS")), .ALIQ_PIS = ValorDF(Row("ALIQ_PIS"), 4),
-                .VL_PIS = ValorDF(Row("VL_PIS")), .CST_COFINS = TextoDF(Row("CST_COFINS")), .VL_BC_COFINS = ValorDF(Row("VL_BC_COFINS")),
-                .ALIQ_COFINS = ValorDF(Row("ALIQ_COFINS"), 4), .VL_COFINS = ValorDF(Row("VL_COFINS")),
-                .NAT_BC_CRED = TextoDF(Row("NAT_BC_CRED")), .IND_ORIG_CRED = TextoDF(Row("IND_ORIG_CRED")),
-                .COD_CTA = TextoDF(Row("COD_CTA")), .COD_CCUS = TextoDF(Row("COD_CCUS")),
-                .DESC_DOC_OPER = TextoDF(Row("DESC_DOC_OPER")), .COD_FILIAL = Row("CD_FILIAL").ToString})
+                .IND_OPER = TextoCampo(Row("IND_OPER")), .COD_PART = TextoCampo(Row("COD_PART")), .COD_ITEM = TextoCampo(Row("COD_ITEM")),
+                .DT_OPER = DataSped(Row("DT_OPER")), .VL_OPER = ValorSped(Row("VL_OPER")),
+                .CST_PIS = TextoCampo(Row("CST_PIS")), .VL_BC_PIS = ValorSped(Row("VL_BC_PIS")), .ALIQ_PIS = ValorSped(Row("ALIQ_PIS"), 4),
+                .VL_PIS = ValorSped(Row("VL_PIS")), .CST_COFINS = TextoCampo(Row("CST_COFINS")), .VL_BC_COFINS = ValorSped(Row("VL_BC_COFINS")),
+                .ALIQ_COFINS = ValorSped(Row("ALIQ_COFINS"), 4), .VL_COFINS = ValorSped(Row("VL_COFINS")),
+                .NAT_BC_CRED = TextoCampo(Row("NAT_BC_CRED")), .IND_ORIG_CRED = TextoCampo(Row("IND_ORIG_CRED")),
+                .COD_CTA = TextoCampo(Row("COD_CTA")), .COD_CCUS = TextoCampo(Row("COD_CCUS")),
+                .DESC_DOC_OPER = TextoCampo(Row("DESC_DOC_OPER")), .COD_FILIAL = Row("CD_FILIAL").ToString})
         Next
     End Sub
 
@@ -89,14 +89,14 @@ Partial Module Dados
         For Each Row As DataRow In LinhasBlocoF("CTB_EFD_F120", CodFil, DtIni, DtFim)
             If Lidas.Contains(Row("CD_FILIAL").ToString) Then Continue For
             RegSped.F120.Add(New Registros.RegF120 With {
-                .NAT_BC_CRED = TextoDF(Row("NAT_BC_CRED")), .IDENT_BEM_IMOB = TextoDF(Row("IDENT_BEM_IMOB")),
-                .IND_ORIG_CRED = TextoDF(Row("IND_ORIG_CRED")), .IND_UTIL_BEM_IMOB = TextoDF(Row("IND_UTIL_BEM_IMOB")),
-                .VL_OPER_DEP = ValorDF(Row("VL_OPER_DEP")), .PARC_OPER_NAO_BC_CRED = ValorDF(Row("PARC_OPER_NAO_BC_CRED")),
-                .CST_PIS = TextoDF(Row("CST_PIS")), .VL_BC_PIS = ValorDF(Row("VL_BC_PIS")), .ALIQ_PIS = ValorDF(Row("ALIQ_PIS"), 4),
-                .VL_PIS = ValorDF(Row("VL_PIS")), .CST_COFINS = TextoDF(Row("CST_COFINS")), .VL_BC_COFINS = ValorDF(Row("VL_BC_COFINS")),
-                .ALIQ_COFINS = ValorDF(Row("ALIQ_COFINS"), 4), .VL_COFINS = ValorDF(Row("VL_COFINS")),
-                .COD_CTA = TextoDF(Row("COD_CTA")), .COD_CCUS = TextoDF(Row("COD_CCUS")),
-                .DESC_BEM_IMOB = TextoDF(Row("DESC_BEM_IMOB")), .COD_FILIAL = Row("CD_FILIAL").ToString})
+                .NAT_BC_CRED = TextoCampo(Row("NAT_BC_CRED")), .IDENT_BEM_IMOB = TextoCampo(Row("IDENT_BEM_IMOB")),
+                .IND_ORIG_CRED = TextoCampo(Row("IND_ORIG_CRED")), .IND_UTIL_BEM_IMOB = TextoCampo(Row("IND_UTIL_BEM_IMOB")),
+                .VL_OPER_DEP = ValorSped(Row("VL_OPER_DEP")), .PARC_OPER_NAO_BC_CRED = ValorSped(Row("PARC_OPER_NAO_BC_CRED")),
+                .CST_PIS = TextoCampo(Row("CST_PIS")), .VL_BC_PIS = ValorSped(Row("VL_BC_PIS")), .ALIQ_PIS = ValorSped(Row("ALIQ_PIS"), 4),
+                .VL_PIS = ValorSped(Row("VL_PIS")), .CST_COFINS = TextoCampo(Row("CST_COFINS")), .VL_BC_COFINS = ValorSped(Row("VL_BC_COFINS")),
+                .ALIQ_COFINS = ValorSped(Row("ALIQ_COFINS"), 4), .VL_COFINS = ValorSped(Row("VL_COFINS")),
+                .COD_CTA = TextoCampo(Row("COD_CTA")), .COD_CCUS = TextoCampo(Row("COD_CCUS")),
+                .DESC_BEM_IMOB = TextoCampo(Row("DESC_BEM_IMOB")), .COD_FILIAL = Row("CD_FILIAL").ToString})
         Next
     End Sub
 
@@ -120,7 +120,7 @@ Partial Module Dados
             " AND N.DT_ENT BETWEEN @DtIni AND @DtFim AND M.TP_MOV IN (29,47,63) AND M.FLAG_NAO_GERAR_ARQ_SPED = 0" &
             " AND " & If(Comunicacao, "", "NOT ") & "ISNULL(N.MODELO,'') IN ('21','22')" &
             " ORDER BY N.CD_FILIAL, N.CD_NF, I.CD_IT"
-        RetornaRegistro(Ds, Sql, ParametrosPeriodoDF(DtIni, DtFim))
+        RetornaRegistro(Ds, Sql, ParametrosPeriodo(DtIni, DtFim))
         Return Ds.Tables(0).Rows
     End Function
 
@@ -128,32 +128,12 @@ Partial Module Dados
     Private Function LinhasBlocoF(ByVal Tabela As String, ByVal CodFil As String, ByVal DtIni As Date, ByVal DtFim As Date) As DataRowCollection
         Dim Ds As New DataSet
         RetornaRegistro(Ds, "SELECT * FROM " & Tabela & " WHERE CD_EMP = 1 AND CD_FILIAL IN ( " & CodFil & ")" &
-                        " AND DT_OPER BETWEEN @DtIni AND @DtFim ORDER BY CD_FILIAL, DT_OPER", ParametrosPeriodoDF(DtIni, DtFim))
+                        " AND DT_OPER BETWEEN @DtIni AND @DtFim ORDER BY CD_FILIAL, DT_OPER", ParametrosPeriodo(DtIni, DtFim))
         Return Ds.Tables(0).Rows
-    End Function
-
-    Private Function ParametrosPeriodoDF(ByVal DtIni As Date, ByVal DtFim As Date) As List(Of Parametros)
-        Return New List(Of Parametros) From {
-            New Parametros With {.Campo = "@DtIni", .ValorCampo = DtIni.ToString("dd/MM/yyyy"), .TipoCampos = TipoCampos.Data},
-            New Parametros With {.Campo = "@DtFim", .ValorCampo = DtFim.ToString("dd/MM/yyyy"), .TipoCampos = TipoCampos.Data}}
-    End Function
-
-    ''' <summary>An amount as the file writes it: comma decimals, 2 places (rates 4).</summary>
-    Private Function ValorDF(ByVal Valor As Object, Optional ByVal Casas As Integer = 2) As String
-        If IsDBNull(Valor) Then Valor = 0
-        Return CDec(Valor).ToString("F" & Casas, Globalization.CultureInfo.GetCultureInfo("pt-BR"))
     End Function
 
     ''' <summary>The supplier as block 0's 0150 codes it: "F" and its code.</summary>
     Private Function ParticipanteDF(ByVal CdForn As Object) As String
         Return If(IsDBNull(CdForn), "", "F" & CdForn.ToString)
-    End Function
-
-    Private Function TextoDF(ByVal Valor As Object) As String
-        Return If(IsDBNull(Valor), "", Valor.ToString.Trim)
-    End Function
-
-    Private Function DataDF(ByVal Valor As Object) As String
-        Return If(IsDBNull(Valor), "", CDate(Valor).ToString("ddMMyyyy"))
     End Function
 End Module

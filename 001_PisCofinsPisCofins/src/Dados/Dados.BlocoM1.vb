@@ -6,40 +6,39 @@ Imports PisCofins.PisCofins.Registros
 ''' summed from the same entry and exit documents that blocks C, D and F write.
 ''' </summary>
 Partial Module Dados
-    Private ReadOnly CulturaM1 As New Globalization.CultureInfo("pt-BR")
 
     ''' <summary>Credits of the non-cumulative branches' entries with a credit CST, at AliqPis/AliqCofins.</summary>
     Public Sub RegistrosM100_M500(ByVal CodFil As String, ByVal DtIni As Date, ByVal DtFim As Date)
         Dim Rs As DataSet = Nothing
-        If RetornaRegistro(Rs, SqlBasesCreditoM1(CodFil, "PIS"), ParametrosPeriodoM1(DtIni, DtFim)) Then
+        If RetornaRegistro(Rs, SqlBasesCreditoM1(CodFil, "PIS"), ParametrosPeriodo(DtIni, DtFim)) Then
             Dim Total As Decimal = 0
-            Dim M100 As New RegM100 With {.COD_CRED = "101", .IND_CRED_ORI = "0", .ALIQ_PIS = AliqM1(AliqPis), .QUANT_BC_PIS = "", .ALIQ_PIS_QUANT = "",
-                .VL_AJUS_ACRES = ValorM1(0), .VL_AJUS_REDUC = ValorM1(0), .VL_CRED_DIF = ValorM1(0), .IND_DESC_CRED = "0", .M105 = New List(Of RegM105)}
+            Dim M100 As New RegM100 With {.COD_CRED = "101", .IND_CRED_ORI = "0", .ALIQ_PIS = ValorSped(AliqPis, 4), .QUANT_BC_PIS = "", .ALIQ_PIS_QUANT = "",
+                .VL_AJUS_ACRES = ValorSped(0), .VL_AJUS_REDUC = ValorSped(0), .VL_CRED_DIF = ValorSped(0), .IND_DESC_CRED = "0", .M105 = New List(Of RegM105)}
             For Each Linha As DataRow In Rs.Tables(0).Rows
                 Dim Base As Decimal = CDec(Linha("BASE"))
                 Total += Base
-                M100.M105.Add(New RegM105 With {.NAT_BC_CRED = Linha("NAT_BC_CRED").ToString, .CST_PIS = Linha("CST").ToString, .VL_BC_PIS_TOT = ValorM1(Base),
-                    .VL_BC_PIS_CUM = "", .VL_BC_PIS_NC = ValorM1(Base), .VL_BC_PIS = ValorM1(Base), .QUANT_BC_PIS_TOT = "", .QUANT_BC_PIS = "", .DESC_CRED = ""})
+                M100.M105.Add(New RegM105 With {.NAT_BC_CRED = Linha("NAT_BC_CRED").ToString, .CST_PIS = Linha("CST").ToString, .VL_BC_PIS_TOT = ValorSped(Base),
+                    .VL_BC_PIS_CUM = "", .VL_BC_PIS_NC = ValorSped(Base), .VL_BC_PIS = ValorSped(Base), .QUANT_BC_PIS_TOT = "", .QUANT_BC_PIS = "", .DESC_CRED = ""})
             Next
             Dim Credito As Decimal = Math.Round(Total * CDec(AliqPis) / 100, 2)
-            M100.VL_BC_PIS = ValorM1(Total) : M100.VL_CRED = ValorM1(Credito) : M100.VL_CRED_DISP = ValorM1(Credito)
-            M100.VL_CRED_DESC = ValorM1(0) : M100.SLD_CRED = ValorM1(Credito)
+            M100.VL_BC_PIS = ValorSped(Total) : M100.VL_CRED = ValorSped(Credito) : M100.VL_CRED_DISP = ValorSped(Credito)
+            M100.VL_CRED_DESC = ValorSped(0) : M100.SLD_CRED = ValorSped(Credito)
             RegSped.M100.Add(M100)
         End If
 
-        If RetornaRegistro(Rs, SqlBasesCreditoM1(CodFil, "COFINS"), ParametrosPeriodoM1(DtIni, DtFim)) Then
+        If RetornaRegistro(Rs, SqlBasesCreditoM1(CodFil, "COFINS"), ParametrosPeriodo(DtIni, DtFim)) Then
             Dim Total As Decimal = 0
-            Dim M500 As New RegM500 With {.COD_CRED = "101", .IND_CRED_ORI = "0", .ALIQ_COFINS = AliqM1(AliqCofins), .QUANT_BC_COFINS = "", .ALIQ_COFINS_QUANT = "",
-                .VL_AJUS_ACRES = ValorM1(0), .VL_AJUS_REDUC = ValorM1(0), .VL_CRED_DIFER = ValorM1(0), .IND_DESC_CRED = "0", .M505 = New List(Of RegM505)}
+            Dim M500 As New RegM500 With {.COD_CRED = "101", .IND_CRED_ORI = "0", .ALIQ_COFINS = ValorSped(AliqCofins, 4), .QUANT_BC_COFINS = "", .ALIQ_COFINS_QUANT = "",
+                .VL_AJUS_ACRES = ValorSped(0), .VL_AJUS_REDUC = ValorSped(0), .VL_CRED_DIFER = ValorSped(0), .IND_DESC_CRED = "0", .M505 = New List(Of RegM505)}
             For Each Linha As DataRow In Rs.Tables(0).Rows
                 Dim Base As Decimal = CDec(Linha("BASE"))
                 Total += Base
-                M500.M505.Add(New RegM505 With {.NAT_BC_CRED = Linha("NAT_BC_CRED").ToString, .CST_COFINS = Linha("CST").ToString, .VL_BC_COFINS_TOT = ValorM1(Base),
-                    .VL_BC_COFINS_CUM = "", .VL_BC_COFINS_NC = ValorM1(Base), .VL_BC_COFINS = ValorM1(Base), .QUANT_BC_COFINS_TOT = "", .QUANT_BC_COFINS = "", .DESC_CRED = ""})
+                M500.M505.Add(New RegM505 With {.NAT_BC_CRED = Linha("NAT_BC_CRED").ToString, .CST_COFINS = Linha("CST").ToString, .VL_BC_COFINS_TOT = ValorSped(Base),
+                    .VL_BC_COFINS_CUM = "", .VL_BC_COFINS_NC = ValorSped(Base), .VL_BC_COFINS = ValorSped(Base), .QUANT_BC_COFINS_TOT = "", .QUANT_BC_COFINS = "", .DESC_CRED = ""})
             Next
             Dim Credito As Decimal = Math.Round(Total * CDec(AliqCofins) / 100, 2)
-            M500.VL_BC_COFINS = ValorM1(Total) : M500.VL_CRED = ValorM1(Credito) : M500.VL_CRED_DISP = ValorM1(Credito)
-            M500.VL_CRED_DESC = ValorM1(0) : M500.SLD_CRED = ValorM1(Credito)
+            M500.VL_BC_COFINS = ValorSped(Total) : M500.VL_CRED = ValorSped(Credito) : M500.VL_CRED_DISP = ValorSped(Credito)
+            M500.VL_CRED_DESC = ValorSped(0) : M500.SLD_CRED = ValorSped(Credito)
             RegSped.M500.Add(M500)
         End If
     End Sub
@@ -54,35 +53,35 @@ Partial Module Dados
         Dim M200 As New RegM200 With {.M205 = New List(Of RegM205), .M210 = New List(Of RegM210), .M220 = New List(Of RegM220), .M620 = New List(Of RegM620)}
         Dim Cont As Decimal() = {0, 0}
         Dim Rs As DataSet = Nothing
-        If RetornaRegistro(Rs, SqlReceitaTributadaM1(CodFil, "PIS"), ParametrosPeriodoM1(DtIni, DtFim)) Then
+        If RetornaRegistro(Rs, SqlReceitaTributadaM1(CodFil, "PIS"), ParametrosPeriodo(DtIni, DtFim)) Then
             For Each Linha As DataRow In Rs.Tables(0).Rows
                 Dim Cumulativo As Integer = IIf(CInt(Linha("REGIME")) = 1, 1, 0)
                 Dim Base As Decimal = CDec(Linha("BASE"))
                 Dim Valor As Decimal = Math.Round(Base * CDec(AliqPis) / 100, 2)
                 Cont(Cumulativo) += Valor
-                M200.M210.Add(New RegM210 With {.COD_CONT = IIf(Cumulativo = 1, "51", "01"), .VL_REC_BRT = ValorM1(CDec(Linha("RECEITA"))), .VL_BC_CONT = ValorM1(Base),
-                    .VL_AJUS_ACRES_BC_PIS = ValorM1(0), .VL_AJUS_REDUC_BC_PIS = ValorM1(0), .VL_BC_CONT_AJUS = ValorM1(Base), .ALIQ_PIS = AliqM1(AliqPis),
-                    .QUANT_BC_PIS = "", .ALIQ_PIS_QUANT = "", .VL_CONT_APUR = ValorM1(Valor), .VL_AJUS_ACRES = ValorM1(0), .VL_AJUS_REDUC = ValorM1(0),
-                    .VL_CONT_DIFER = ValorM1(0), .VL_CONT_DIFER_ANT = ValorM1(0), .VL_CONT_PER = ValorM1(Valor)})
+                M200.M210.Add(New RegM210 With {.COD_CONT = IIf(Cumulativo = 1, "51", "01"), .VL_REC_BRT = ValorSped(CDec(Linha("RECEITA"))), .VL_BC_CONT = ValorSped(Base),
+                    .VL_AJUS_ACRES_BC_PIS = ValorSped(0), .VL_AJUS_REDUC_BC_PIS = ValorSped(0), .VL_BC_CONT_AJUS = ValorSped(Base), .ALIQ_PIS = ValorSped(AliqPis, 4),
+                    .QUANT_BC_PIS = "", .ALIQ_PIS_QUANT = "", .VL_CONT_APUR = ValorSped(Valor), .VL_AJUS_ACRES = ValorSped(0), .VL_AJUS_REDUC = ValorSped(0),
+                    .VL_CONT_DIFER = ValorSped(0), .VL_CONT_DIFER_ANT = ValorSped(0), .VL_CONT_PER = ValorSped(Valor)})
             Next
         End If
 
         Dim Desconto As Decimal = 0
         For Each M100 As RegM100 In RegSped.M100
-            Dim Parte As Decimal = Math.Min(Decimal.Parse(M100.VL_CRED_DISP, CulturaM1), Cont(0) - Desconto)
-            M100.VL_CRED_DESC = ValorM1(Parte)
-            M100.SLD_CRED = ValorM1(Decimal.Parse(M100.VL_CRED_DISP, CulturaM1) - Parte)
+            Dim Parte As Decimal = Math.Min(Decimal.Parse(M100.VL_CRED_DISP, CulturaSped), Cont(0) - Desconto)
+            M100.VL_CRED_DESC = ValorSped(Parte)
+            M100.SLD_CRED = ValorSped(Decimal.Parse(M100.VL_CRED_DISP, CulturaSped) - Parte)
             Desconto += Parte
         Next
         With M200
-            .VL_TOT_CONT_NC_PER = ValorM1(Cont(0)) : .VL_TOT_CRED_DESC = ValorM1(Desconto) : .VL_TOT_CRED_DESC_ANT = ValorM1(0)
-            .VL_TOT_CONT_NC_DEV = ValorM1(Cont(0) - Desconto) : .VL_RET_NC = ValorM1(0) : .VL_OUT_DED_NC = ValorM1(0)
-            .VL_CONT_NC_REC = ValorM1(Cont(0) - Desconto) : .VL_TOT_CONT_CUM_PER = ValorM1(Cont(1)) : .VL_RET_CUM = ValorM1(0)
-            .VL_OUT_DED_CUM = ValorM1(0) : .VL_CONT_CUM_REC = ValorM1(Cont(1)) : .VL_TOT_CONT_REC = ValorM1(Cont(0) - Desconto + Cont(1))
+            .VL_TOT_CONT_NC_PER = ValorSped(Cont(0)) : .VL_TOT_CRED_DESC = ValorSped(Desconto) : .VL_TOT_CRED_DESC_ANT = ValorSped(0)
+            .VL_TOT_CONT_NC_DEV = ValorSped(Cont(0) - Desconto) : .VL_RET_NC = ValorSped(0) : .VL_OUT_DED_NC = ValorSped(0)
+            .VL_CONT_NC_REC = ValorSped(Cont(0) - Desconto) : .VL_TOT_CONT_CUM_PER = ValorSped(Cont(1)) : .VL_RET_CUM = ValorSped(0)
+            .VL_OUT_DED_CUM = ValorSped(0) : .VL_CONT_CUM_REC = ValorSped(Cont(1)) : .VL_TOT_CONT_REC = ValorSped(Cont(0) - Desconto + Cont(1))
         End With
         ' Codes of revenue of the amount to pay: 6912 non-cumulative, 8109 cumulative.
-        If Cont(0) - Desconto > 0 Then M200.M205.Add(New RegM205 With {.NUM_CAMPO = "08", .COD_REC = "691201", .VL_DEBITO = ValorM1(Cont(0) - Desconto)})
-        If Cont(1) > 0 Then M200.M205.Add(New RegM205 With {.NUM_CAMPO = "12", .COD_REC = "810902", .VL_DEBITO = ValorM1(Cont(1))})
+        If Cont(0) - Desconto > 0 Then M200.M205.Add(New RegM205 With {.NUM_CAMPO = "08", .COD_REC = "691201", .VL_DEBITO = ValorSped(Cont(0) - Desconto)})
+        If Cont(1) > 0 Then M200.M205.Add(New RegM205 With {.NUM_CAMPO = "12", .COD_REC = "810902", .VL_DEBITO = ValorSped(Cont(1))})
         RegSped.M200.Add(M200)
         ContadorM200 += 1 + M200.M205.Count + M200.M210.Count
     End Sub
@@ -92,35 +91,35 @@ Partial Module Dados
         Dim M600 As New RegM600 With {.M605 = New List(Of RegM605), .M610 = New List(Of RegM610), .M620 = New List(Of RegM620)}
         Dim Cont As Decimal() = {0, 0}
         Dim Rs As DataSet = Nothing
-        If RetornaRegistro(Rs, SqlReceitaTributadaM1(CodFil, "COFINS"), ParametrosPeriodoM1(DtIni, DtFim)) Then
+        If RetornaRegistro(Rs, SqlReceitaTributadaM1(CodFil, "COFINS"), ParametrosPeriodo(DtIni, DtFim)) Then
             For Each Linha As DataRow In Rs.Tables(0).Rows
                 Dim Cumulativo As Integer = IIf(CInt(Linha("REGIME")) = 1, 1, 0)
                 Dim Base As Decimal = CDec(Linha("BASE"))
                 Dim Valor As Decimal = Math.Round(Base * CDec(AliqCofins) / 100, 2)
                 Cont(Cumulativo) += Valor
-                M600.M610.Add(New RegM610 With {.COD_CONT = IIf(Cumulativo = 1, "51", "01"), .VL_REC_BRT = ValorM1(CDec(Linha("RECEITA"))), .VL_BC_CONT = ValorM1(Base),
-                    .VL_AJUS_ACRES_BC_PIS = ValorM1(0), .VL_AJUS_REDUC_BC_PIS = ValorM1(0), .VL_BC_CONT_AJUS = ValorM1(Base), .ALIQ_COFINS = AliqM1(AliqCofins),
-                    .QUANT_BC_COFINS = "", .ALIQ_COFINS_QUANT = "", .VL_CONT_APUR = ValorM1(Valor), .VL_AJUS_ACRES = ValorM1(0), .VL_AJUS_REDUC = ValorM1(0),
-                    .VL_CONT_DIFER = ValorM1(0), .VL_CONT_DIFER_ANT = ValorM1(0), .VL_CONT_PER = ValorM1(Valor)})
+                M600.M610.Add(New RegM610 With {.COD_CONT = IIf(Cumulativo = 1, "51", "01"), .VL_REC_BRT = ValorSped(CDec(Linha("RECEITA"))), .VL_BC_CONT = ValorSped(Base),
+                    .VL_AJUS_ACRES_BC_PIS = ValorSped(0), .VL_AJUS_REDUC_BC_PIS = ValorSped(0), .VL_BC_CONT_AJUS = ValorSped(Base), .ALIQ_COFINS = ValorSped(AliqCofins, 4),
+                    .QUANT_BC_COFINS = "", .ALIQ_COFINS_QUANT = "", .VL_CONT_APUR = ValorSped(Valor), .VL_AJUS_ACRES = ValorSped(0), .VL_AJUS_REDUC = ValorSped(0),
+                    .VL_CONT_DIFER = ValorSped(0), .VL_CONT_DIFER_ANT = ValorSped(0), .VL_CONT_PER = ValorSped(Valor)})
             Next
         End If
 
         Dim Desconto As Decimal = 0
         For Each M500 As RegM500 In RegSped.M500
-            Dim Parte As Decimal = Math.Min(Decimal.Parse(M500.VL_CRED_DISP, CulturaM1), Cont(0) - Desconto)
-            M500.VL_CRED_DESC = ValorM1(Parte)
-            M500.SLD_CRED = ValorM1(Decimal.Parse(M500.VL_CRED_DISP, CulturaM1) - Parte)
+            Dim Parte As Decimal = Math.Min(Decimal.Parse(M500.VL_CRED_DISP, CulturaSped), Cont(0) - Desconto)
+            M500.VL_CRED_DESC = ValorSped(Parte)
+            M500.SLD_CRED = ValorSped(Decimal.Parse(M500.VL_CRED_DISP, CulturaSped) - Parte)
             Desconto += Parte
         Next
         With M600
-            .VL_TOT_CONT_NC_PER = ValorM1(Cont(0)) : .VL_TOT_CRED_DESC = ValorM1(Desconto) : .VL_TOT_CRED_DESC_ANT = ValorM1(0)
-            .VL_TOT_CONT_NC_DEV = ValorM1(Cont(0) - Desconto) : .VL_RET_NC = ValorM1(0) : .VL_OUT_DED_NC = ValorM1(0)
-            .VL_CONT_NC_REC = ValorM1(Cont(0) - Desconto) : .VL_TOT_CONT_CUM_PER = ValorM1(Cont(1)) : .VL_RET_CUM = ValorM1(0)
-            .VL_OUT_DED_CUM = ValorM1(0) : .VL_CONT_CUM_REC = ValorM1(Cont(1)) : .VL_TOT_CONT_REC = ValorM1(Cont(0) - Desconto + Cont(1))
+            .VL_TOT_CONT_NC_PER = ValorSped(Cont(0)) : .VL_TOT_CRED_DESC = ValorSped(Desconto) : .VL_TOT_CRED_DESC_ANT = ValorSped(0)
+            .VL_TOT_CONT_NC_DEV = ValorSped(Cont(0) - Desconto) : .VL_RET_NC = ValorSped(0) : .VL_OUT_DED_NC = ValorSped(0)
+            .VL_CONT_NC_REC = ValorSped(Cont(0) - Desconto) : .VL_TOT_CONT_CUM_PER = ValorSped(Cont(1)) : .VL_RET_CUM = ValorSped(0)
+            .VL_OUT_DED_CUM = ValorSped(0) : .VL_CONT_CUM_REC = ValorSped(Cont(1)) : .VL_TOT_CONT_REC = ValorSped(Cont(0) - Desconto + Cont(1))
         End With
         ' Codes of revenue of the amount to pay: 5856 non-cumulative, 2172 cumulative.
-        If Cont(0) - Desconto > 0 Then M600.M605.Add(New RegM605 With {.NUM_CAMPO = "08", .COD_REC = "585601", .VL_DEBITO = ValorM1(Cont(0) - Desconto)})
-        If Cont(1) > 0 Then M600.M605.Add(New RegM605 With {.NUM_CAMPO = "12", .COD_REC = "217201", .VL_DEBITO = ValorM1(Cont(1))})
+        If Cont(0) - Desconto > 0 Then M600.M605.Add(New RegM605 With {.NUM_CAMPO = "08", .COD_REC = "585601", .VL_DEBITO = ValorSped(Cont(0) - Desconto)})
+        If Cont(1) > 0 Then M600.M605.Add(New RegM605 With {.NUM_CAMPO = "12", .COD_REC = "217201", .VL_DEBITO = ValorSped(Cont(1))})
         RegSped.M600.Add(M600)
     End Sub
 
@@ -131,11 +130,11 @@ Partial Module Dados
         Dim M400 As RegM400 = Nothing
         For Each Linha As DataRow In Rs.Tables(0).Rows
             If M400 Is Nothing OrElse M400.CST_PIS <> Linha("CST").ToString Then
-                M400 = New RegM400 With {.CST_PIS = Linha("CST").ToString, .VL_TOT_REC = ValorM1(0), .COD_CTA = CodCta, .DESC_COMPL = "", .M410 = New List(Of RegM410)}
+                M400 = New RegM400 With {.CST_PIS = Linha("CST").ToString, .VL_TOT_REC = ValorSped(0), .COD_CTA = CodCta, .DESC_COMPL = "", .M410 = New List(Of RegM410)}
                 RegSped.M400.Add(M400)
             End If
-            M400.VL_TOT_REC = ValorM1(Decimal.Parse(M400.VL_TOT_REC, CulturaM1) + CDec(Linha("VALOR")))
-            M400.M410.Add(New RegM410 With {.NAT_REC = Linha("NAT_REC").ToString, .VL_REC = ValorM1(CDec(Linha("VALOR"))), .COD_CTA = CodCta, .DESC_COMPL = ""})
+            M400.VL_TOT_REC = ValorSped(Decimal.Parse(M400.VL_TOT_REC, CulturaSped) + CDec(Linha("VALOR")))
+            M400.M410.Add(New RegM410 With {.NAT_REC = Linha("NAT_REC").ToString, .VL_REC = ValorSped(CDec(Linha("VALOR"))), .COD_CTA = CodCta, .DESC_COMPL = ""})
         Next
     End Sub
 
@@ -146,11 +145,11 @@ Partial Module Dados
         Dim M800 As RegM800 = Nothing
         For Each Linha As DataRow In Rs.Tables(0).Rows
             If M800 Is Nothing OrElse M800.CST_COFINS <> Linha("CST").ToString Then
-                M800 = New RegM800 With {.CST_COFINS = Linha("CST").ToString, .VL_TOT_REC = ValorM1(0), .COD_CTA = CodCta, .DESC_COMPL = "", .M810 = New List(Of RegM810)}
+                M800 = New RegM800 With {.CST_COFINS = Linha("CST").ToString, .VL_TOT_REC = ValorSped(0), .COD_CTA = CodCta, .DESC_COMPL = "", .M810 = New List(Of RegM810)}
                 RegSped.M800.Add(M800)
             End If
-            M800.VL_TOT_REC = ValorM1(Decimal.Parse(M800.VL_TOT_REC, CulturaM1) + CDec(Linha("VALOR")))
-            M800.M810.Add(New RegM810 With {.NAT_REC = Linha("NAT_REC").ToString, .VL_REC = ValorM1(CDec(Linha("VALOR"))), .COD_CTA = CodCta, .DESC_COMPL = ""})
+            M800.VL_TOT_REC = ValorSped(Decimal.Parse(M800.VL_TOT_REC, CulturaSped) + CDec(Linha("VALOR")))
+            M800.M810.Add(New RegM810 With {.NAT_REC = Linha("NAT_REC").ToString, .VL_REC = ValorSped(CDec(Linha("VALOR"))), .COD_CTA = CodCta, .DESC_COMPL = ""})
         Next
     End Sub
 
@@ -161,9 +160,9 @@ Partial Module Dados
         For Each Linha As DataRow In Rs.Tables(0).Rows
             Dim Apurado As Decimal = CDec(Linha("CREDITO")), Saldo As Decimal = CDec(Linha("SALDO"))
             RegSped.R1100.Add(New Reg1100 With {.PER_APU_CRED = PeriodoM1(Linha), .ORIG_CRED = "01", .CNPJ_SUC = "", .COD_CRED = Linha("COD_CRED").ToString,
-                .VL_CRED_APU = ValorM1(Apurado), .VL_CRED_EXT_APU = ValorM1(0), .VL_TOT_CRED_APU = ValorM1(Apurado), .VL_CRED_DESC_PA_ANT = ValorM1(Apurado - Saldo),
-                .VL_CRED_PER_PA_ANT = ValorM1(0), .VL_CRED_DCOMP_PA_ANT = ValorM1(0), .SD_CRED_DISP_EFD = ValorM1(Saldo), .VL_CRED_DESC_EFD = ValorM1(0),
-                .VL_CRED_PER_EFD = ValorM1(0), .VL_CRED_DCOMP_EFD = ValorM1(0), .VL_CRED_TRANS = ValorM1(0), .VL_CRED_OUT = ValorM1(0), .SLD_CRED_FIM = ValorM1(Saldo)})
+                .VL_CRED_APU = ValorSped(Apurado), .VL_CRED_EXT_APU = ValorSped(0), .VL_TOT_CRED_APU = ValorSped(Apurado), .VL_CRED_DESC_PA_ANT = ValorSped(Apurado - Saldo),
+                .VL_CRED_PER_PA_ANT = ValorSped(0), .VL_CRED_DCOMP_PA_ANT = ValorSped(0), .SD_CRED_DISP_EFD = ValorSped(Saldo), .VL_CRED_DESC_EFD = ValorSped(0),
+                .VL_CRED_PER_EFD = ValorSped(0), .VL_CRED_DCOMP_EFD = ValorSped(0), .VL_CRED_TRANS = ValorSped(0), .VL_CRED_OUT = ValorSped(0), .SLD_CRED_FIM = ValorSped(Saldo)})
             Contador1100 += 1
         Next
     End Sub
@@ -175,9 +174,9 @@ Partial Module Dados
         For Each Linha As DataRow In Rs.Tables(0).Rows
             Dim Apurado As Decimal = CDec(Linha("CREDITO")), Saldo As Decimal = CDec(Linha("SALDO"))
             RegSped.R1500.Add(New Reg1500 With {.PER_APU_CRED = PeriodoM1(Linha), .ORIG_CRED = "01", .CNPJ_SUC = "", .COD_CRED = Linha("COD_CRED").ToString,
-                .VL_CRED_APU = ValorM1(Apurado), .VL_CRED_EXT_APU = ValorM1(0), .VL_TOT_CRED_APU = ValorM1(Apurado), .VL_CRED_DESC_PA_ANT = ValorM1(Apurado - Saldo),
-                .VL_CRED_PER_PA_ANT = ValorM1(0), .VL_CRED_DCOMP_PA_ANT = ValorM1(0), .SD_CRED_DISP_EFD = ValorM1(Saldo), .VL_CRED_DESC_EFD = ValorM1(0),
-                .VL_CRED_PER_EFD = ValorM1(0), .VL_CRED_DCOMP_EFD = ValorM1(0), .VL_CRED_TRANS = ValorM1(0), .VL_CRED_OUT = ValorM1(0), .SLD_CRED_FIM = ValorM1(Saldo)})
+                .VL_CRED_APU = ValorSped(Apurado), .VL_CRED_EXT_APU = ValorSped(0), .VL_TOT_CRED_APU = ValorSped(Apurado), .VL_CRED_DESC_PA_ANT = ValorSped(Apurado - Saldo),
+                .VL_CRED_PER_PA_ANT = ValorSped(0), .VL_CRED_DCOMP_PA_ANT = ValorSped(0), .SD_CRED_DISP_EFD = ValorSped(Saldo), .VL_CRED_DESC_EFD = ValorSped(0),
+                .VL_CRED_PER_EFD = ValorSped(0), .VL_CRED_DCOMP_EFD = ValorSped(0), .VL_CRED_TRANS = ValorSped(0), .VL_CRED_OUT = ValorSped(0), .SLD_CRED_FIM = ValorSped(Saldo)})
             Contador1500 += 1
         Next
     End Sub
@@ -191,17 +190,17 @@ Partial Module Dados
         Sql &= " FROM EST_NF_ENT N INNER JOIN EST_NF_ENT_IT I ON I.CD_EMP = N.CD_EMP AND I.CD_FILIAL = N.CD_FILIAL AND I.CD_NF = N.CD_NF"
         Sql &= " INNER JOIN PRC_FILIAL P ON P.CD_EMP = N.CD_EMP AND P.CD_FILIAL = N.CD_FILIAL"
         Sql &= " INNER JOIN GLB_MOV_OP M ON M.CD_MOV_OP = N.CD_NT_MOV"
-        Sql &= " WHERE N.CD_EMP = 1 AND N.CD_FILIAL IN ( " & CodFil & ") AND N.DT_ENT BETWEEN @DT_INI AND @DT_FIM"
+        Sql &= " WHERE N.CD_EMP = 1 AND N.CD_FILIAL IN ( " & CodFil & ") AND N.DT_ENT BETWEEN @DtIni AND @DtFim"
         Sql &= " AND ISNULL(P.TP_REGIME_APURAC_PIS_COFINS,0) = 0 AND M.FLAG_NAO_GERAR_ARQ_SPED = 0 AND I.VLR_BASE_" & Tributo & " > 0"
         Sql &= " UNION ALL"
         Sql &= " SELECT F.NAT_BC_CRED, F.CST_" & Tributo & ", F.VL_BC_" & Tributo & " FROM CTB_EFD_F100 F"
         Sql &= " INNER JOIN PRC_FILIAL P ON P.CD_EMP = F.CD_EMP AND P.CD_FILIAL = F.CD_FILIAL"
-        Sql &= " WHERE F.CD_EMP = 1 AND F.CD_FILIAL IN ( " & CodFil & ") AND F.DT_OPER BETWEEN @DT_INI AND @DT_FIM"
+        Sql &= " WHERE F.CD_EMP = 1 AND F.CD_FILIAL IN ( " & CodFil & ") AND F.DT_OPER BETWEEN @DtIni AND @DtFim"
         Sql &= " AND ISNULL(P.TP_REGIME_APURAC_PIS_COFINS,0) = 0 AND F.IND_OPER = '0'"
         Sql &= " UNION ALL"
         Sql &= " SELECT F.NAT_BC_CRED, F.CST_" & Tributo & ", F.VL_BC_" & Tributo & " FROM CTB_EFD_F120 F"
         Sql &= " INNER JOIN PRC_FILIAL P ON P.CD_EMP = F.CD_EMP AND P.CD_FILIAL = F.CD_FILIAL"
-        Sql &= " WHERE F.CD_EMP = 1 AND F.CD_FILIAL IN ( " & CodFil & ") AND F.DT_OPER BETWEEN @DT_INI AND @DT_FIM"
+        Sql &= " WHERE F.CD_EMP = 1 AND F.CD_FILIAL IN ( " & CodFil & ") AND F.DT_OPER BETWEEN @DtIni AND @DtFim"
         Sql &= " AND ISNULL(P.TP_REGIME_APURAC_PIS_COFINS,0) = 0"
         Sql &= " ) R WHERE CST BETWEEN '50' AND '66' AND BASE > 0 GROUP BY NAT_BC_CRED, CST ORDER BY NAT_BC_CRED, CST"
         Return Sql
@@ -215,17 +214,17 @@ Partial Module Dados
         Sql &= " FROM EST_NF_SAI N INNER JOIN EST_NF_SAI_IT I ON I.CD_EMP = N.CD_EMP AND I.CD_FILIAL = N.CD_FILIAL AND I.CD_NF = N.CD_NF"
         Sql &= " INNER JOIN PRC_FILIAL P ON P.CD_EMP = N.CD_EMP AND P.CD_FILIAL = N.CD_FILIAL"
         Sql &= " INNER JOIN GLB_MOV_OP M ON M.CD_MOV_OP = N.CD_NT_MOV LEFT JOIN EST_PRODUTO PR ON PR.CD_PROD = I.CD_PROD"
-        Sql &= " WHERE N.CD_EMP = 1 AND N.CD_FILIAL IN ( " & CodFil & ") AND N.DT_EMI_NF BETWEEN @DT_INI AND @DT_FIM"
+        Sql &= " WHERE N.CD_EMP = 1 AND N.CD_FILIAL IN ( " & CodFil & ") AND N.DT_EMI_NF BETWEEN @DtIni AND @DtFim"
         Sql &= " AND N.STS_NF = 0 AND M.FLAG_NAO_GERAR_ARQ_SPED = 0"
         Sql &= " UNION ALL"
         Sql &= " SELECT ISNULL(P.TP_REGIME_APURAC_PIS_COFINS,0), V.CST_" & Tributo & ", ISNULL(PR.NAT_REC,'999'), V.VLR_TOT_IT, V.VLR_BASE_" & Tributo
         Sql &= " FROM V_PDV_VD_IT V INNER JOIN PRC_FILIAL P ON P.CD_EMP = V.CD_EMP AND P.CD_FILIAL = V.CD_FILIAL"
         Sql &= " LEFT JOIN EST_PRODUTO PR ON PR.CD_PROD = V.CD_PROD"
-        Sql &= " WHERE V.CD_EMP = 1 AND V.CD_FILIAL IN ( " & CodFil & ") AND V.DT_VD BETWEEN @DT_INI AND @DT_FIM"
+        Sql &= " WHERE V.CD_EMP = 1 AND V.CD_FILIAL IN ( " & CodFil & ") AND V.DT_VD BETWEEN @DtIni AND @DtFim"
         Sql &= " UNION ALL"
         Sql &= " SELECT ISNULL(P.TP_REGIME_APURAC_PIS_COFINS,0), F.CST_" & Tributo & ", '999', F.VL_OPER, F.VL_BC_" & Tributo & " FROM CTB_EFD_F100 F"
         Sql &= " INNER JOIN PRC_FILIAL P ON P.CD_EMP = F.CD_EMP AND P.CD_FILIAL = F.CD_FILIAL"
-        Sql &= " WHERE F.CD_EMP = 1 AND F.CD_FILIAL IN ( " & CodFil & ") AND F.DT_OPER BETWEEN @DT_INI AND @DT_FIM AND F.IND_OPER <> '0'"
+        Sql &= " WHERE F.CD_EMP = 1 AND F.CD_FILIAL IN ( " & CodFil & ") AND F.DT_OPER BETWEEN @DtIni AND @DtFim AND F.IND_OPER <> '0'"
         Return Sql
     End Function
 
@@ -256,16 +255,10 @@ Partial Module Dados
         Return Sql
     End Function
 
-    Private Function ParametrosPeriodoM1(ByVal DtIni As Date, ByVal DtFim As Date) As List(Of Parametros)
-        Return New List(Of Parametros) From {
-            New Parametros With {.Campo = "@DT_INI", .ValorCampo = DtIni.ToString("dd/MM/yyyy"), .TipoCampos = TipoCampos.Data},
-            New Parametros With {.Campo = "@DT_FIM", .ValorCampo = DtFim.ToString("dd/MM/yyyy"), .TipoCampos = TipoCampos.Data}}
-    End Function
-
     ' The period's dates and, for CTB_PIS_COFINS_M400_M800, its year and month as the form's M001
     ' query takes them (year of the start, month of the end).
     Private Function ParametrosReceitaM1(ByVal DtIni As Date, ByVal DtFim As Date) As List(Of Parametros)
-        Dim Lista As List(Of Parametros) = ParametrosPeriodoM1(DtIni, DtFim)
+        Dim Lista As List(Of Parametros) = ParametrosPeriodo(DtIni, DtFim)
         Lista.Add(New Parametros With {.Campo = "@ANO", .ValorCampo = DtIni.Year, .TipoCampos = TipoCampos.NumeroInt})
         Lista.Add(New Parametros With {.Campo = "@MES", .ValorCampo = DtFim.Month, .TipoCampos = TipoCampos.NumeroInt})
         Return Lista
@@ -281,15 +274,5 @@ Partial Module Dados
     ' Period of origin of a carried credit, MMYYYY.
     Private Function PeriodoM1(ByVal Linha As DataRow) As String
         Return CInt(Linha("MES_ORIGEM")).ToString("00") & CInt(Linha("ANO_ORIGEM")).ToString("0000")
-    End Function
-
-    ''' <summary>Amount as the file writes it: two decimals, decimal comma.</summary>
-    Private Function ValorM1(ByVal Valor As Decimal) As String
-        Return Valor.ToString("0.00", CulturaM1)
-    End Function
-
-    ''' <summary>Rate as the file writes it: four decimals, decimal comma.</summary>
-    Private Function AliqM1(ByVal Aliq As Double) As String
-        Return Aliq.ToString("0.0000", CulturaM1)
     End Function
 End Module
