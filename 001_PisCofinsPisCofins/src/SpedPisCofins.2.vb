@@ -675,11 +675,13 @@ Partial Public Class SpedPisCofins
                                 Dim nRow1 = RsTemp.NewRow
                                 nRow1.Item("Reg") = "9900"
                                 nRow1.Item("REG_BLC") = RegC491.REG.Trim
-                                ' The C491 row is created once, on the first C491 line, with
-                                ' QtdeRegC491 as its final value. It is never raised per line, and
-                                ' it is created only when QtdeRegC491 is above zero.
+                                ' QtdeRegC491 is the caller's running count of C491 over the
+                                ' branches written so far; the row follows it on each call, and is
+                                ' created only when QtdeRegC491 is above zero.
                                 nRow1.Item("QTD_REG_BLC") = QtdeRegC491
                                 RsTemp.Rows.Add(nRow1)
+                            Else
+                                drow1(0).Item("QTD_REG_BLC") = QtdeRegC491
                             End If
                         End If
                         ContadorRegistroC += 1
@@ -709,6 +711,8 @@ Partial Public Class SpedPisCofins
                                 ' Same rule as C491, using QtdeRegC495.
                                 nRow1.Item("QTD_REG_BLC") = QtdeRegC495
                                 RsTemp.Rows.Add(nRow1)
+                            Else
+                                drow1(0).Item("QTD_REG_BLC") = QtdeRegC495
                             End If
                         End If
                         ContadorRegistroC += 1

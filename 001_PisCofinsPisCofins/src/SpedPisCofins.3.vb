@@ -112,11 +112,10 @@ Partial Public Class SpedPisCofins
                     NewRow = RsTemp.NewRow
                     NewRow("Reg") = "9900"
                     NewRow("REG_BLC") = reg_D100.REG.Trim
-                    ' Taken from the size of the D100 collection the first time a D100 is written,
-                    ' and never incremented after that. This differs from
-                    ' D101/D105/D500/D501/D505, which count one per line.
-                    NewRow("QTD_REG_BLC") = _moEPCD.D100.Count
+                    NewRow("QTD_REG_BLC") = 1
                     RsTemp.Rows.Add(NewRow)
+                Else
+                    Rows(0)("QTD_REG_BLC") += 1
                 End If
 
                 For Each reg_D101 As RegD101 In reg_D100.D101

@@ -338,10 +338,10 @@ Partial Public Class SpedPisCofins
                 Row = RsTemp.NewRow()
                 Row("Reg") = "9900"
                 Row("REG_BLC") = "0450"
-                ' 0450 is reported with a count of 1, and only when no 0450 row exists yet. An
-                ' existing row is never incremented.
                 Row("QTD_REG_BLC") = 1
                 RsTemp.Rows.Add(Row)
+            Else
+                AuxRows(0)("QTD_REG_BLC") += 1
             End If
             ContadorRegistro0 += 1
         End If

@@ -103,6 +103,17 @@ Public Class BlocoACTests
             Assert.Equal(Caso.Item2, RegSped.C100.Count)
         Next
         Assert.Equal({"59", "500", "K5", "20,00", "0,33"}, {RegSped.C100(1).COD_MOD, RegSped.C100(1).NUM_DOC, RegSped.C100(1).CHV_NFE, RegSped.C100(1).VL_DOC, RegSped.C100(1).C170(0).VL_PIS})
+        ' "Consumidor final" ticked: the NFC-e without the client's CPF/CNPJ goes without participant.
+        UI(Sub()
+               Form.CHK_CONS_FINAL_NFCE.Checked = True
+               Try
+                   RegSped = New Escrituracao_PisCofins_Digital()
+                   Notas_Bloco_C_100_NFC_e("51", CDate(Periodo), CDate(Fim), 0, 0)
+               Finally
+                   Form.CHK_CONS_FINAL_NFCE.Checked = False
+               End Try
+           End Sub)
+        Assert.Equal("", RegSped.C100.Single().COD_PART)
         Dim Linhas = BlocoC(True, False)
         Assert.Equal({"|C490|01032024|31032024|2D|", "|C491|51|01|5102|30,00|30,00|1,6500|||0,50||", "|C495|51|01|5102|30,00|30,00|7,6000|||2,28||"},
                      Linhas.Where(Function(l) l.StartsWith("|C4")).ToArray)

@@ -140,6 +140,22 @@ Public Class BlocoM1Tests
         End Try
     End Sub
 
+    ' Both branches with movement of every kind (tests/dados-duas-filiais.sql) and entries
+    ' consolidated: the 0450, D100 and C491/C495 rows of 9900 count the lines of both branches.
+    <Fact>
+    Public Sub P5_Gerar_duas_filiais_com_movimento_conta_cada_filial()
+        DadosExemplo()
+        Exec(IO.File.ReadAllText(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../dados-duas-filiais.sql")))
+        UI(Sub() Form.CHK_CONSOLID_ENT.Checked = True)
+        Try
+            Dim Linhas = Gerar()
+            Assert.Equal(2, Linhas.Count(Function(l) l.StartsWith("|C491|")))
+            ConfereContagens(Linhas)
+        Finally
+            UI(Sub() Form.CHK_CONSOLID_ENT.Checked = False)
+        End Try
+    End Sub
+
     Private Shared Sub DadosExemplo()
         LimpaBanco()
         Exec(IO.File.ReadAllText(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../db/dados-exemplo.sql")))

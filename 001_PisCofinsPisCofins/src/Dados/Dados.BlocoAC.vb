@@ -286,7 +286,7 @@ Partial Module Dados
             ' Consumer sales: with "Consumidor final" ticked, a client whose CPF/CNPJ is not of a valid
             ' length is written as a final consumer (no participant).
             Dim CpfCnpj As String = RetiraCaracteresEspeciais(TextoCampo(Cab("CPF_CNPJ")))
-            If TextoCampo(Cab("ORIGEM")) = "V" AndAlso FRM_PISCOFINS.CHK_CONS_FINAL_NFCE.Checked AndAlso CpfCnpj.Length <> 11 AndAlso CpfCnpj.Length <> 14 Then C100.COD_PART = ""
+            If TextoCampo(Cab("ORIGEM")) = "V" AndAlso FRM_PISCOFINS.CHK_CONS_FINAL_NFCE.Checked AndAlso Len(CpfCnpj) <> 11 AndAlso Len(CpfCnpj) <> 14 Then C100.COD_PART = ""
             If C100.COD_MOD = "65" Then
                 For Each Grp In Doc.GroupBy(Function(r) TextoCampo(r("CFOP")) & "|" & TextoCampo(r("CST_PIS")) & "|" & TextoCampo(r("ALIQ_PIS")) & "|" & TextoCampo(r("CST_COFINS")) & "|" & TextoCampo(r("ALIQ_COFINS")))
                     Dim r0 As DataRow = Grp.First
