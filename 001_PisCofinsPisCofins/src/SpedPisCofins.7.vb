@@ -14,8 +14,8 @@ Partial Public Class SpedPisCofins
     ''' counter. RsTemp collects the 9900 summary rows: Reg, REG_BLC (a register code) and
     ''' QTD_REG_BLC (its line count). The block 9 summary is written only when FinalArquivo is
     ''' nonzero. Collections enumerated without a Nothing check must be non-null: R0140, R0150,
-    ''' R0200, R0400, R0500, A100, C010, C100, C500, D100, D500, M100, M110, M200, M400, M500, M510 and
-    ''' M800.
+    ''' R0200, R0400, R0500, A100, C010, C100, C500, D100, D500, F100, M100, M110, M200, M400, M500,
+    ''' M510 and M800.
     ''' </summary>
     Public Sub GerarArquivoTexto_Todos_Blocos(ByVal _moEPCD As Escrituracao_PisCofins_Digital, ByVal StrFilial As String, ByVal FinalArquivo As Integer, ByVal QtdeFiliais_C As Integer, ByVal QtdeReg150 As Long, ByVal QtdeReg200 As Long, ByVal QtdeReg400 As Long, ByVal QtdeFiliais_A As Integer)
         Dim t_DT_FIM As String = ""
@@ -288,7 +288,6 @@ Partial Public Class SpedPisCofins
             End If
             ContadorRegistro0 += 1
         Next
-        ' 0205, 0206, 0208, 0450 and 0600 add to ContadorRegistro0 but create no 9900 row.
         If _moEPCD.R0205 IsNot Nothing Then
             linha.Append("|" & _moEPCD.R0205.REG.Trim & "|")
             linha.Append(_moEPCD.R0205.DESCR_ANT_ITEM.Trim & "|")
@@ -300,6 +299,7 @@ Partial Public Class SpedPisCofins
             arquivo.Write(linha)
             linha.Remove(0, linha.Length)
             ContadorRegistro0 += 1
+            SomaRegistro9900(_moEPCD.R0205.REG)
         End If
         If _moEPCD.R0206 IsNot Nothing Then
             linha.Append("|" & _moEPCD.R0206.REG.Trim & "|")
@@ -309,6 +309,7 @@ Partial Public Class SpedPisCofins
             arquivo.Write(linha)
             linha.Remove(0, linha.Length)
             ContadorRegistro0 += 1
+            SomaRegistro9900(_moEPCD.R0206.REG)
         End If
 
         If _moEPCD.R0208 IsNot Nothing Then
@@ -321,6 +322,7 @@ Partial Public Class SpedPisCofins
             arquivo.Write(linha)
             linha.Remove(0, linha.Length)
             ContadorRegistro0 += 1
+            SomaRegistro9900(_moEPCD.R0208.REG)
         End If
 
         For Each Reg0400 As Reg0400 In _moEPCD.R0400
@@ -354,6 +356,7 @@ Partial Public Class SpedPisCofins
             arquivo.Write(linha)
             linha.Remove(0, linha.Length)
             ContadorRegistro0 += 1
+            SomaRegistro9900(_moEPCD.R0450.REG)
         End If
         For Each Reg0500 As Reg0500 In _moEPCD.R0500
             linha.Append("|" & Reg0500.REG.Trim & "|")
@@ -391,6 +394,7 @@ Partial Public Class SpedPisCofins
             arquivo.Write(linha)
             linha.Remove(0, linha.Length)
             ContadorRegistro0 += 1
+            SomaRegistro9900(_moEPCD.R0600.REG)
         End If
         If _moEPCD.R0990 IsNot Nothing Then
             ' The counter is incremented before it is written so the 0990 record counts itself.
@@ -519,6 +523,7 @@ Partial Public Class SpedPisCofins
                 linha.Remove(0, linha.Length)
 
                 ContadorRegistroA += 1
+                SomaRegistro9900(_moEPCD.A110.REG)
             End If
             If _moEPCD.A111 IsNot Nothing Then
                 linha.Append("|" & _moEPCD.A111.REG.Trim & "|")
@@ -530,6 +535,7 @@ Partial Public Class SpedPisCofins
                 linha.Remove(0, linha.Length)
 
                 ContadorRegistroA += 1
+                SomaRegistro9900(_moEPCD.A111.REG)
             End If
             If _moEPCD.A120 IsNot Nothing Then
                 linha.Append("|" & _moEPCD.A120.REG.Trim & "|")
@@ -547,6 +553,7 @@ Partial Public Class SpedPisCofins
                 linha.Remove(0, linha.Length)
 
                 ContadorRegistroA += 1
+                SomaRegistro9900(_moEPCD.A120.REG)
             End If
             ' A170 lines come from this A100's own collection, not from a shared one.
             For Each RegA170 As RegA170 In RegA100.A170
@@ -869,6 +876,7 @@ Partial Public Class SpedPisCofins
                 linha.Remove(0, linha.Length)
 
                 ContadorRegistroC += 1
+                SomaRegistro9900(_moEPCD.C198.REG)
             End If
             If _moEPCD.C199 IsNot Nothing Then
                 linha.Append("|" & _moEPCD.C199.REG.Trim & "|")
@@ -883,6 +891,7 @@ Partial Public Class SpedPisCofins
                 linha.Remove(0, linha.Length)
 
                 ContadorRegistroC += 1
+                SomaRegistro9900(_moEPCD.C199.REG)
             End If
             If _moEPCD.C188 IsNot Nothing Then
                 linha.Append("|" & _moEPCD.C188.REG.Trim & "|")
@@ -894,6 +903,7 @@ Partial Public Class SpedPisCofins
                 linha.Remove(0, linha.Length)
 
                 ContadorRegistroC += 1
+                SomaRegistro9900(_moEPCD.C188.REG)
             End If
             If _moEPCD.C380 IsNot Nothing Then
                 linha.Append("|" & _moEPCD.C380.REG.Trim & "|")
@@ -910,6 +920,7 @@ Partial Public Class SpedPisCofins
                 linha.Remove(0, linha.Length)
 
                 ContadorRegistroC += 1
+                SomaRegistro9900(_moEPCD.C380.REG)
             End If
             If _moEPCD.C381 IsNot Nothing Then
                 linha.Append("|" & _moEPCD.C381.REG.Trim & "|")
@@ -928,6 +939,7 @@ Partial Public Class SpedPisCofins
                 linha.Remove(0, linha.Length)
 
                 ContadorRegistroC += 1
+                SomaRegistro9900(_moEPCD.C381.REG)
             End If
 
             If _moEPCD.C385 IsNot Nothing Then
@@ -947,6 +959,7 @@ Partial Public Class SpedPisCofins
                 linha.Remove(0, linha.Length)
 
                 ContadorRegistroC += 1
+                SomaRegistro9900(_moEPCD.C385.REG)
             End If
             If _moEPCD.C395 IsNot Nothing Then
                 linha.Append("|" & _moEPCD.C395.REG.Trim & "|")
@@ -963,6 +976,7 @@ Partial Public Class SpedPisCofins
                 linha.Remove(0, linha.Length)
 
                 ContadorRegistroC += 1
+                SomaRegistro9900(_moEPCD.C395.REG)
             End If
             If _moEPCD.C396 IsNot Nothing Then
                 linha.Append("|" & _moEPCD.C396.REG.Trim & "|")
@@ -985,6 +999,7 @@ Partial Public Class SpedPisCofins
                 linha.Remove(0, linha.Length)
 
                 ContadorRegistroC += 1
+                SomaRegistro9900(_moEPCD.C396.REG)
             End If
             If IsNothing(_moEPCD.C400) = False Then
                 ' C400 is not filtered, so every C010 writes every C400 line.
@@ -1126,6 +1141,7 @@ Partial Public Class SpedPisCofins
                 arquivo.Write(linha)
                 linha.Remove(0, linha.Length)
                 ContadorRegistroC += 1
+                SomaRegistro9900(_moEPCD.C489.REG)
 
             End If
             If _moEPCD.C490 IsNot Nothing Then
@@ -1138,6 +1154,7 @@ Partial Public Class SpedPisCofins
                 arquivo.Write(linha)
                 linha.Remove(0, linha.Length)
                 ContadorRegistroC += 1
+                SomaRegistro9900(_moEPCD.C490.REG)
 
             End If
             arquivo.Flush()
@@ -1152,6 +1169,7 @@ Partial Public Class SpedPisCofins
                 arquivo.Write(linha)
                 linha.Remove(0, linha.Length)
                 ContadorRegistroC += 1
+                SomaRegistro9900(_moEPCD.C499.REG)
 
             End If
             ' C500 is not filtered, so each C010 writes every C500 together with its C501 and
@@ -1261,6 +1279,7 @@ Partial Public Class SpedPisCofins
                 linha.Remove(0, linha.Length)
 
                 ContadorRegistroC += 1
+                SomaRegistro9900(_moEPCD.C509.REG)
 
             End If
             If _moEPCD.C600 IsNot Nothing Then
@@ -1292,6 +1311,7 @@ Partial Public Class SpedPisCofins
                 linha.Remove(0, linha.Length)
 
                 ContadorRegistroC += 1
+                SomaRegistro9900(_moEPCD.C600.REG)
             End If
             If _moEPCD.C601 IsNot Nothing Then
                 linha.Append("|" & _moEPCD.C601.REG.Trim & "|")
@@ -1307,6 +1327,7 @@ Partial Public Class SpedPisCofins
                 linha.Remove(0, linha.Length)
 
                 ContadorRegistroC += 1
+                SomaRegistro9900(_moEPCD.C601.REG)
             End If
             If _moEPCD.C605 IsNot Nothing Then
                 linha.Append("|" & _moEPCD.C605.REG.Trim & "|")
@@ -1322,6 +1343,7 @@ Partial Public Class SpedPisCofins
                 linha.Remove(0, linha.Length)
 
                 ContadorRegistroC += 1
+                SomaRegistro9900(_moEPCD.C605.REG)
             End If
 
             If _moEPCD.C609 IsNot Nothing Then
@@ -1333,6 +1355,7 @@ Partial Public Class SpedPisCofins
                 arquivo.Write(linha)
                 linha.Remove(0, linha.Length)
                 ContadorRegistroC += 1
+                SomaRegistro9900(_moEPCD.C609.REG)
 
             End If
             ' Counts the C010 line written at the top of this iteration, once per C010.
@@ -1531,6 +1554,7 @@ Partial Public Class SpedPisCofins
                     linha.Remove(0, linha.Length)
 
                     ContadorRegistroD += 1
+                    SomaRegistro9900(_moEPCD.D111.REG)
                 End If
                 If _moEPCD.D200 IsNot Nothing Then
                     linha.Append("|" & _moEPCD.D200.REG.Trim & "|")
@@ -1579,6 +1603,7 @@ Partial Public Class SpedPisCofins
                     linha.Remove(0, linha.Length)
 
                     ContadorRegistroD += 1
+                    SomaRegistro9900(_moEPCD.D201.REG)
                 End If
                 If _moEPCD.D205 IsNot Nothing Then
                     linha.Append("|" & _moEPCD.D205.REG.Trim & "|")
@@ -1594,6 +1619,7 @@ Partial Public Class SpedPisCofins
                     linha.Remove(0, linha.Length)
 
                     ContadorRegistroD += 1
+                    SomaRegistro9900(_moEPCD.D205.REG)
                 End If
                 If _moEPCD.D209 IsNot Nothing Then
                     linha.Append("|" & _moEPCD.D209.REG.Trim & "|")
@@ -1605,6 +1631,7 @@ Partial Public Class SpedPisCofins
                     linha.Remove(0, linha.Length)
 
                     ContadorRegistroD += 1
+                    SomaRegistro9900(_moEPCD.D209.REG)
 
                 End If
                 If _moEPCD.D300 IsNot Nothing Then
@@ -1633,6 +1660,7 @@ Partial Public Class SpedPisCofins
                     linha.Remove(0, linha.Length)
 
                     ContadorRegistroD += 1
+                    SomaRegistro9900(_moEPCD.D300.REG)
 
                 End If
                 If _moEPCD.D309 IsNot Nothing Then
@@ -1646,6 +1674,7 @@ Partial Public Class SpedPisCofins
                     linha.Remove(0, linha.Length)
 
                     ContadorRegistroD += 1
+                    SomaRegistro9900(_moEPCD.D309.REG)
 
                 End If
                 If _moEPCD.D350 IsNot Nothing Then
@@ -1679,6 +1708,7 @@ Partial Public Class SpedPisCofins
                     linha.Remove(0, linha.Length)
 
                     ContadorRegistroD += 1
+                    SomaRegistro9900(_moEPCD.D350.REG)
 
 
                 End If
@@ -1693,6 +1723,7 @@ Partial Public Class SpedPisCofins
                     linha.Remove(0, linha.Length)
 
                     ContadorRegistroD += 1
+                    SomaRegistro9900(_moEPCD.D359.REG)
 
                 End If
                 For Each RegD500 As RegD500 In _moEPCD.D500
@@ -1812,6 +1843,7 @@ Partial Public Class SpedPisCofins
                     arquivo.Write(linha)
                     linha.Remove(0, linha.Length)
                     ContadorRegistroD += 1
+                    SomaRegistro9900(_moEPCD.D509.REG)
 
 
                 End If
@@ -1841,6 +1873,7 @@ Partial Public Class SpedPisCofins
                     arquivo.Write(linha)
                     linha.Remove(0, linha.Length)
                     ContadorRegistroD += 1
+                    SomaRegistro9900(_moEPCD.D600.REG)
 
                 End If
                 If _moEPCD.D601 IsNot Nothing Then
@@ -1860,6 +1893,7 @@ Partial Public Class SpedPisCofins
                     linha.Remove(0, linha.Length)
 
                     ContadorRegistroD += 1
+                    SomaRegistro9900(_moEPCD.D601.REG)
 
                 End If
                 If _moEPCD.D605 IsNot Nothing Then
@@ -1879,6 +1913,7 @@ Partial Public Class SpedPisCofins
                     linha.Remove(0, linha.Length)
 
                     ContadorRegistroD += 1
+                    SomaRegistro9900(_moEPCD.D605.REG)
 
                 End If
                 If _moEPCD.D609 IsNot Nothing Then
@@ -1890,6 +1925,7 @@ Partial Public Class SpedPisCofins
                     arquivo.Write(linha)
                     linha.Remove(0, linha.Length)
                     ContadorRegistroD += 1
+                    SomaRegistro9900(_moEPCD.D609.REG)
 
                 End If
 
@@ -1947,21 +1983,48 @@ Partial Public Class SpedPisCofins
 
                 arquivo.Flush()
                 arquivo.Write(linha)
+                linha.Remove(0, linha.Length)
                 ContadorRegistroF += 1
+                SomaRegistro9900(RegF010.REG)
 
-                If _moEPCD.F100 IsNot Nothing Then
+                ' Each F100 is written under the F010 of its own branch, as GerarArquivoTexto_Bloco_F does.
+                For Each RegF100 As RegF100 In _moEPCD.F100.Where(Function(a) a.COD_FILIAL = RegF010.COD_FILIAL)
+                    linha.Append("|" & RegF100.REG.Trim & "|")
+                    linha.Append(RegF100.IND_OPER.Trim & "|")
+                    linha.Append(RegF100.COD_PART.Trim & "|")
+                    linha.Append(RegF100.COD_ITEM.Trim & "|")
+                    linha.Append(RegF100.DT_OPER.Trim & "|")
+                    linha.Append(RegF100.VL_OPER.Trim & "|")
+                    linha.Append(RegF100.CST_PIS.Trim & "|")
+                    linha.Append(RegF100.VL_BC_PIS.Trim & "|")
+                    linha.Append(RegF100.ALIQ_PIS.Trim & "|")
+                    linha.Append(RegF100.VL_PIS.Trim & "|")
+                    linha.Append(RegF100.CST_COFINS.Trim & "|")
+                    linha.Append(RegF100.VL_BC_COFINS.Trim & "|")
+                    linha.Append(RegF100.ALIQ_COFINS.Trim & "|")
+                    linha.Append(RegF100.VL_COFINS.Trim & "|")
+                    linha.Append(RegF100.NAT_BC_CRED.Trim & "|")
+                    linha.Append(RegF100.IND_ORIG_CRED.Trim & "|")
+                    linha.Append(RegF100.COD_CTA.Trim & "|")
+                    linha.Append(RegF100.COD_CCUS.Trim & "|")
+                    linha.Append(RegF100.DESC_DOC_OPER.Trim & "|" & Environment.NewLine.ToString)
 
                     arquivo.Flush()
                     arquivo.Write(linha)
-
+                    linha.Remove(0, linha.Length)
                     ContadorRegistroF += 1
-                End If
+                    SomaRegistro9900(RegF100.REG)
+                Next
                 If _moEPCD.F111 IsNot Nothing Then
                     linha.Append("|" & _moEPCD.F111.REG.Trim & "|")
                     linha.Append(_moEPCD.F111.NUM_PROC.Trim & "|")
                     linha.Append(_moEPCD.F111.IND_PROC.Trim & "|" & Environment.NewLine.ToString)
 
+                    arquivo.Flush()
+                    arquivo.Write(linha)
+                    linha.Remove(0, linha.Length)
                     ContadorRegistroF += 1
+                    SomaRegistro9900(_moEPCD.F111.REG)
                 End If
 
                 If _moEPCD.F129 IsNot Nothing Then
@@ -1971,8 +2034,10 @@ Partial Public Class SpedPisCofins
 
                     arquivo.Flush()
                     arquivo.Write(linha)
+                    linha.Remove(0, linha.Length)
 
                     ContadorRegistroF += 1
+                    SomaRegistro9900(_moEPCD.F129.REG)
                 End If
                 If _moEPCD.F130 IsNot Nothing Then
                     linha.Append("|" & _moEPCD.F130.REG.Trim & "|")
@@ -1999,7 +2064,9 @@ Partial Public Class SpedPisCofins
 
                     arquivo.Flush()
                     arquivo.Write(linha)
+                    linha.Remove(0, linha.Length)
                     ContadorRegistroF += 1
+                    SomaRegistro9900(_moEPCD.F130.REG)
                 End If
                 If _moEPCD.F139 IsNot Nothing Then
                     linha.Append("|" & _moEPCD.F139.REG.Trim & "|")
@@ -2008,7 +2075,9 @@ Partial Public Class SpedPisCofins
 
                     arquivo.Flush()
                     arquivo.Write(linha)
+                    linha.Remove(0, linha.Length)
                     ContadorRegistroF += 1
+                    SomaRegistro9900(_moEPCD.F139.REG)
 
                 End If
                 If _moEPCD.F150 IsNot Nothing Then
@@ -2029,7 +2098,9 @@ Partial Public Class SpedPisCofins
 
                     arquivo.Flush()
                     arquivo.Write(linha)
+                    linha.Remove(0, linha.Length)
                     ContadorRegistroF += 1
+                    SomaRegistro9900(_moEPCD.F150.REG)
                 End If
 
                 If _moEPCD.F200 IsNot Nothing Then
@@ -2058,7 +2129,9 @@ Partial Public Class SpedPisCofins
 
                     arquivo.Flush()
                     arquivo.Write(linha)
+                    linha.Remove(0, linha.Length)
                     ContadorRegistroF += 1
+                    SomaRegistro9900(_moEPCD.F200.REG)
                 End If
                 If _moEPCD.F205 IsNot Nothing Then
                     linha.Append("|" & _moEPCD.F205.REG.Trim & "|")
@@ -2082,7 +2155,9 @@ Partial Public Class SpedPisCofins
 
                     arquivo.Flush()
                     arquivo.Write(linha)
+                    linha.Remove(0, linha.Length)
                     ContadorRegistroF += 1
+                    SomaRegistro9900(_moEPCD.F205.REG)
                 End If
                 If _moEPCD.F210 IsNot Nothing Then
                     linha.Append("|" & _moEPCD.F210.REG.Trim & "|")
@@ -2099,7 +2174,9 @@ Partial Public Class SpedPisCofins
 
                     arquivo.Flush()
                     arquivo.Write(linha)
+                    linha.Remove(0, linha.Length)
                     ContadorRegistroF += 1
+                    SomaRegistro9900(_moEPCD.F210.REG)
                 End If
                 If _moEPCD.F211 IsNot Nothing Then
                     linha.Append("|" & _moEPCD.F211.REG.Trim & "|")
@@ -2108,7 +2185,9 @@ Partial Public Class SpedPisCofins
 
                     arquivo.Flush()
                     arquivo.Write(linha)
+                    linha.Remove(0, linha.Length)
                     ContadorRegistroF += 1
+                    SomaRegistro9900(_moEPCD.F211.REG)
                 End If
                 If _moEPCD.F600 IsNot Nothing Then
                     linha.Append("|" & _moEPCD.F600.REG.Trim & "|")
@@ -2123,7 +2202,11 @@ Partial Public Class SpedPisCofins
                     linha.Append(_moEPCD.F600.VL_RET_COFINS.Trim & "|")
                     linha.Append(_moEPCD.F600.IND_DEC.Trim & "|" & Environment.NewLine.ToString)
 
+                    arquivo.Flush()
+                    arquivo.Write(linha)
+                    linha.Remove(0, linha.Length)
                     ContadorRegistroF += 1
+                    SomaRegistro9900(_moEPCD.F600.REG)
                 End If
                 If _moEPCD.F700 IsNot Nothing Then
 
@@ -2138,7 +2221,9 @@ Partial Public Class SpedPisCofins
 
                     arquivo.Flush()
                     arquivo.Write(linha)
+                    linha.Remove(0, linha.Length)
                     ContadorRegistroF += 1
+                    SomaRegistro9900(_moEPCD.F700.REG)
 
                 End If
                 If _moEPCD.F800 IsNot Nothing Then
@@ -2155,7 +2240,9 @@ Partial Public Class SpedPisCofins
 
                     arquivo.Flush()
                     arquivo.Write(linha)
+                    linha.Remove(0, linha.Length)
                     ContadorRegistroF += 1
+                    SomaRegistro9900(_moEPCD.F800.REG)
                 End If
             Next
         End If
@@ -2319,8 +2406,8 @@ Partial Public Class SpedPisCofins
             linha.Remove(0, linha.Length)
 
             ContadorRegistroM += 1
-            ' M210 lines are this M200's own children and are counted in the M210 row. The
-            ' M200 line itself adds to ContadorRegistroM only.
+            SomaRegistro9900(RegM200.REG)
+            ' M210 lines are this M200's own children and are counted in the M210 row.
             For Each RegM210 As RegM210 In RegM200.M210
                 linha.Append("|" & RegM210.REG.Trim & "|")
                 linha.Append(RegM210.COD_CONT.Trim & "|")
@@ -2369,6 +2456,7 @@ Partial Public Class SpedPisCofins
             linha.Remove(0, linha.Length)
 
             ContadorRegistroM += 1
+            SomaRegistro9900(_moEPCD.M211.REG)
         End If
         If _moEPCD.M220 IsNot Nothing Then
 
@@ -2384,6 +2472,7 @@ Partial Public Class SpedPisCofins
             arquivo.Write(linha)
             linha.Remove(0, linha.Length)
             ContadorRegistroM += 1
+            SomaRegistro9900(_moEPCD.M220.REG)
 
         End If
         If _moEPCD.M230 IsNot Nothing Then
@@ -2399,6 +2488,7 @@ Partial Public Class SpedPisCofins
             arquivo.Write(linha)
             linha.Remove(0, linha.Length)
             ContadorRegistroM += 1
+            SomaRegistro9900(_moEPCD.M230.REG)
 
         End If
         If _moEPCD.M300 IsNot Nothing Then
@@ -2415,6 +2505,7 @@ Partial Public Class SpedPisCofins
             arquivo.Write(linha)
             linha.Remove(0, linha.Length)
             ContadorRegistroM += 1
+            SomaRegistro9900(_moEPCD.M300.REG)
         End If
         If _moEPCD.M350 IsNot Nothing Then
             linha.Append("|" & _moEPCD.M350.REG.Trim & "|")
@@ -2428,6 +2519,7 @@ Partial Public Class SpedPisCofins
             arquivo.Write(linha)
             linha.Remove(0, linha.Length)
             ContadorRegistroM += 1
+            SomaRegistro9900(_moEPCD.M350.REG)
 
         End If
         For Each RegM400 As RegM400 In _moEPCD.M400
@@ -2597,6 +2689,7 @@ Partial Public Class SpedPisCofins
             linha.Remove(0, linha.Length)
 
             ContadorRegistroM += 1
+            SomaRegistro9900(_moEPCD.M610.REG)
         End If
         If _moEPCD.M611 IsNot Nothing Then
 
@@ -2612,6 +2705,7 @@ Partial Public Class SpedPisCofins
             linha.Remove(0, linha.Length)
 
             ContadorRegistroM += 1
+            SomaRegistro9900(_moEPCD.M611.REG)
         End If
         If _moEPCD.M620 IsNot Nothing Then
 
@@ -2627,6 +2721,7 @@ Partial Public Class SpedPisCofins
             arquivo.Write(linha)
             linha.Remove(0, linha.Length)
             ContadorRegistroM += 1
+            SomaRegistro9900(_moEPCD.M620.REG)
 
         End If
         If _moEPCD.M630 IsNot Nothing Then
@@ -2642,6 +2737,7 @@ Partial Public Class SpedPisCofins
             arquivo.Write(linha)
             linha.Remove(0, linha.Length)
             ContadorRegistroM += 1
+            SomaRegistro9900(_moEPCD.M630.REG)
         End If
         If _moEPCD.M700 IsNot Nothing Then
             linha.Append("|" & _moEPCD.M700.REG.Trim & "|")
@@ -2657,6 +2753,7 @@ Partial Public Class SpedPisCofins
             arquivo.Write(linha)
             linha.Remove(0, linha.Length)
             ContadorRegistroM += 1
+            SomaRegistro9900(_moEPCD.M700.REG)
 
         End If
 
@@ -2764,6 +2861,7 @@ Partial Public Class SpedPisCofins
                 arquivo.Write(linha)
                 linha.Remove(0, linha.Length)
                 ContadorRegistro1 += 1
+                SomaRegistro9900(RegR1010.REG)
 
             Next
         End If
@@ -2777,6 +2875,7 @@ Partial Public Class SpedPisCofins
             arquivo.Write(linha)
             linha.Remove(0, linha.Length)
             ContadorRegistro1 += 1
+            SomaRegistro9900(_moEPCD.R1020.REG)
         End If
         If _moEPCD.R1101 IsNot Nothing Then
             linha.Append("|" & _moEPCD.R1101.REG.Trim & "|")
@@ -2806,6 +2905,7 @@ Partial Public Class SpedPisCofins
             arquivo.Write(linha)
             linha.Remove(0, linha.Length)
             ContadorRegistro1 += 1
+            SomaRegistro9900(_moEPCD.R1101.REG)
         End If
         If _moEPCD.R1102 IsNot Nothing Then
             linha.Append("|" & _moEPCD.R1102.REG.Trim & "|")
@@ -2813,7 +2913,11 @@ Partial Public Class SpedPisCofins
             linha.Append(_moEPCD.R1102.VL_CRED_PIS_NT_MI.Trim & "|")
             linha.Append(_moEPCD.R1102.VL_CRED_PIS_EXP.Trim & "|" & Environment.NewLine.ToString)
 
+            arquivo.Flush()
+            arquivo.Write(linha)
+            linha.Remove(0, linha.Length)
             ContadorRegistro1 += 1
+            SomaRegistro9900(_moEPCD.R1102.REG)
         End If
         If _moEPCD.R1200 IsNot Nothing Then
             linha.Append("|" & _moEPCD.R1200.REG.Trim & "|")
@@ -2832,6 +2936,7 @@ Partial Public Class SpedPisCofins
             arquivo.Write(linha)
             linha.Remove(0, linha.Length)
             ContadorRegistro1 += 1
+            SomaRegistro9900(_moEPCD.R1200.REG)
 
         End If
         If _moEPCD.R1210 IsNot Nothing Then
@@ -2851,6 +2956,7 @@ Partial Public Class SpedPisCofins
             arquivo.Write(linha)
             linha.Remove(0, linha.Length)
             ContadorRegistro1 += 1
+            SomaRegistro9900(_moEPCD.R1210.REG)
 
         End If
         If _moEPCD.R1220 IsNot Nothing Then
@@ -2860,7 +2966,11 @@ Partial Public Class SpedPisCofins
             linha.Append(_moEPCD.R1220.COD_CRED.Trim & "|")
             linha.Append(_moEPCD.R1220.VL_CRED.Trim & "|" & Environment.NewLine.ToString)
 
+            arquivo.Flush()
+            arquivo.Write(linha)
+            linha.Remove(0, linha.Length)
             ContadorRegistro1 += 1
+            SomaRegistro9900(_moEPCD.R1220.REG)
 
         End If
         If _moEPCD.R1300 IsNot Nothing Then
@@ -2878,6 +2988,7 @@ Partial Public Class SpedPisCofins
             linha.Remove(0, linha.Length)
 
             ContadorRegistro1 += 1
+            SomaRegistro9900(_moEPCD.R1300.REG)
         End If
         If _moEPCD.R1501 IsNot Nothing Then
             linha.Append("|" & _moEPCD.R1501.REG.Trim & "|")
@@ -2907,6 +3018,7 @@ Partial Public Class SpedPisCofins
             arquivo.Write(linha)
             linha.Remove(0, linha.Length)
             ContadorRegistro1 += 1
+            SomaRegistro9900(_moEPCD.R1501.REG)
 
         End If
         If _moEPCD.R1502 IsNot Nothing Then
@@ -2920,6 +3032,7 @@ Partial Public Class SpedPisCofins
             linha.Remove(0, linha.Length)
 
             ContadorRegistro1 += 1
+            SomaRegistro9900(_moEPCD.R1502.REG)
         End If
 
         If _moEPCD.R1600 IsNot Nothing Then
@@ -2939,6 +3052,7 @@ Partial Public Class SpedPisCofins
             arquivo.Write(linha)
             linha.Remove(0, linha.Length)
             ContadorRegistro1 += 1
+            SomaRegistro9900(_moEPCD.R1600.REG)
 
         End If
         If _moEPCD.R1610 IsNot Nothing Then
@@ -2959,6 +3073,7 @@ Partial Public Class SpedPisCofins
             linha.Remove(0, linha.Length)
 
             ContadorRegistro1 += 1
+            SomaRegistro9900(_moEPCD.R1610.REG)
         End If
         If _moEPCD.R1620 IsNot Nothing Then
             linha.Append("|" & _moEPCD.R1620.REG.Trim & "|")
@@ -2972,6 +3087,7 @@ Partial Public Class SpedPisCofins
             linha.Remove(0, linha.Length)
 
             ContadorRegistro1 += 1
+            SomaRegistro9900(_moEPCD.R1620.REG)
         End If
         If _moEPCD.R1700 IsNot Nothing Then
             linha.Append("|" & _moEPCD.R1700.REG.Trim & "|")
@@ -2988,6 +3104,7 @@ Partial Public Class SpedPisCofins
             linha.Remove(0, linha.Length)
 
             ContadorRegistro1 += 1
+            SomaRegistro9900(_moEPCD.R1700.REG)
         End If
         If _moEPCD.R1800 IsNot Nothing Then
             linha.Append("|" & _moEPCD.R1800.REG.Trim & "|")
@@ -3005,6 +3122,7 @@ Partial Public Class SpedPisCofins
             linha.Remove(0, linha.Length)
 
             ContadorRegistro1 += 1
+            SomaRegistro9900(_moEPCD.R1800.REG)
 
         End If
         If _moEPCD.R1809 IsNot Nothing Then
@@ -3016,6 +3134,7 @@ Partial Public Class SpedPisCofins
             arquivo.Write(linha)
             linha.Remove(0, linha.Length)
             ContadorRegistro1 += 1
+            SomaRegistro9900(_moEPCD.R1809.REG)
         End If
         If _moEPCD.R1990 IsNot Nothing Then
             ' Adds one for the 1990 line itself.
@@ -3141,6 +3260,23 @@ Partial Public Class SpedPisCofins
         ' exception anywhere above skips this line and leaves the lines written so far in
         ' arquivo.
         RsTemp.Dispose()
+    End Sub
+
+    ''' <summary>
+    ''' Adds one line of the record type Reg to its 9900 row in RsTemp; the first line makes the row
+    ''' with 1.
+    ''' </summary>
+    Private Sub SomaRegistro9900(ByVal Reg As String)
+        Dim VrRows As DataRow() = RsTemp.Select("REG_BLC ='" & Reg.Trim & "'")
+        If VrRows.Length = 0 Then
+            Dim LinDados As DataRow = RsTemp.NewRow
+            LinDados.Item("Reg") = "9900"
+            LinDados.Item("REG_BLC") = Reg.Trim
+            LinDados.Item("QTD_REG_BLC") = 1
+            RsTemp.Rows.Add(LinDados)
+        Else
+            VrRows(0)("QTD_REG_BLC") += 1
+        End If
     End Sub
 
 

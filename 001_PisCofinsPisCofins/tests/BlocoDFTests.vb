@@ -82,4 +82,33 @@ Public Class BlocoDFTests
                       "|F100|1|P2|IT2|20032024|400,00|01|400,00|1,6500|6,60|01|400,00|7,6000|30,40|||3.1.1||RECEITA|",
                       "|F990|7|"}, Linhas)
     End Sub
+
+    ' Job P7: one call with two F010, each with its F100, and single records of blocks 0 and 1
+    ' (1102 was never written): each comes out once, with a 9900 row for each record type.
+    <Fact>
+    Public Sub P7_TodosBlocos_F100_sob_seu_F010_e_registros_unicos_contados()
+        Dim Linhas = Escreve(Periodo, Fim, Sub(Sped)
+                                 RegSped.R0206 = New Registros.Reg0206 With {.COD_COMB = "910101001"}
+                                 RegSped.R0450 = New Registros.Reg0450 With {.COD_INF = "1", .TXT = "OBS"}
+                                 RegSped.R0990 = New Registros.Reg0990
+                                 RegSped.F001 = New Registros.RegF001 With {.IND_MOV = "0"}
+                                 For Each Filial In {"62", "63"}
+                                     RegSped.F010.Add(New Registros.RegF010 With {.CNPJ = "62222222000" & Filial, .COD_FILIAL = Filial})
+                                     RegSped.F100.Add(New Registros.RegF100 With {.IND_OPER = "0", .COD_PART = "P" & Filial, .COD_ITEM = "", .DT_OPER = "15032024", .VL_OPER = Filial & ",00",
+                                         .CST_PIS = "50", .VL_BC_PIS = "1,00", .ALIQ_PIS = "1,6500", .VL_PIS = "0,02", .CST_COFINS = "50", .VL_BC_COFINS = "1,00", .ALIQ_COFINS = "7,6000",
+                                         .VL_COFINS = "0,08", .NAT_BC_CRED = "13", .IND_ORIG_CRED = "0", .COD_CTA = "", .COD_CCUS = "", .DESC_DOC_OPER = "ALUGUEL", .COD_FILIAL = Filial})
+                                 Next
+                                 RegSped.F990 = New Registros.RegF990
+                                 RegSped.R1020 = New Registros.Reg1020 With {.NUM_PROC = "123", .IND_NAT_ACAO = "01", .DT_DEC_ADM = "01012024"}
+                                 RegSped.R1102 = New Registros.Reg1102 With {.VL_CRED_PIS_TRIB_MI = "1,00", .VL_CRED_PIS_NT_MI = "0,00", .VL_CRED_PIS_EXP = "0,00"}
+                                 RegSped.R1990 = New Registros.Reg1990
+                                 Finalizadoras()
+                                 Sped.GerarArquivoTexto_Todos_Blocos(RegSped, "", 1, 2, 0, 0, 0, 0)
+                             End Sub)
+        Assert.Equal({"|F001|0|", "|F010|6222222200062|", "|F100|0|P62||15032024|62,00|50|1,00|1,6500|0,02|50|1,00|7,6000|0,08|13|0|||ALUGUEL|",
+                      "|F010|6222222200063|", "|F100|0|P63||15032024|63,00|50|1,00|1,6500|0,02|50|1,00|7,6000|0,08|13|0|||ALUGUEL|", "|F990|6|"},
+                     Linhas.Where(Function(l) l(1) = "F"c))
+        Assert.Contains("|1102|1,00|0,00|0,00|", Linhas)
+        ConfereContagens(Linhas)
+    End Sub
 End Class
