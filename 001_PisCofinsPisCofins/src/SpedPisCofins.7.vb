@@ -372,16 +372,7 @@ Partial Public Class SpedPisCofins
             arquivo.Flush()
             arquivo.Write(linha)
             linha.Remove(0, linha.Length)
-            VrRows = RsTemp.Select("REG_BLC ='" & Reg0500.REG.Trim & "'")
-            If VrRows.Length = 0 Then
-                LinDados = RsTemp.NewRow
-                LinDados.Item("Reg") = "9900"
-                LinDados.Item("REG_BLC") = Reg0500.REG.Trim
-                LinDados.Item("QTD_REG_BLC") = 1
-                RsTemp.Rows.Add(LinDados)
-            Else
-                VrRows(0)("QTD_REG_BLC") += 1
-            End If
+            SomaRegistro9900(Reg0500.REG)
             ContadorRegistro0 += 1
         Next
         If _moEPCD.R0600 IsNot Nothing Then
@@ -3260,23 +3251,6 @@ Partial Public Class SpedPisCofins
         ' exception anywhere above skips this line and leaves the lines written so far in
         ' arquivo.
         RsTemp.Dispose()
-    End Sub
-
-    ''' <summary>
-    ''' Adds one line of the record type Reg to its 9900 row in RsTemp; the first line makes the row
-    ''' with 1.
-    ''' </summary>
-    Private Sub SomaRegistro9900(ByVal Reg As String)
-        Dim VrRows As DataRow() = RsTemp.Select("REG_BLC ='" & Reg.Trim & "'")
-        If VrRows.Length = 0 Then
-            Dim LinDados As DataRow = RsTemp.NewRow
-            LinDados.Item("Reg") = "9900"
-            LinDados.Item("REG_BLC") = Reg.Trim
-            LinDados.Item("QTD_REG_BLC") = 1
-            RsTemp.Rows.Add(LinDados)
-        Else
-            VrRows(0)("QTD_REG_BLC") += 1
-        End If
     End Sub
 
 

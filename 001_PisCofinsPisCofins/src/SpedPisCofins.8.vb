@@ -76,6 +76,23 @@ Partial Public Class SpedPisCofins
         ContadorRegistro9 = 0
     End Sub
 
+    ''' <summary>
+    ''' Adds one line of the record type Reg to its 9900 row in RsTemp; the first line makes the row
+    ''' with 1.
+    ''' </summary>
+    Private Sub SomaRegistro9900(ByVal Reg As String)
+        Dim VrRows As DataRow() = RsTemp.Select("REG_BLC ='" & Reg.Trim & "'")
+        If VrRows.Length = 0 Then
+            Dim LinDados As DataRow = RsTemp.NewRow
+            LinDados.Item("Reg") = "9900"
+            LinDados.Item("REG_BLC") = Reg.Trim
+            LinDados.Item("QTD_REG_BLC") = 1
+            RsTemp.Rows.Add(LinDados)
+        Else
+            VrRows(0)("QTD_REG_BLC") += 1
+        End If
+    End Sub
+
 End Class
 
 Namespace Global.PisCofins

@@ -405,14 +405,7 @@ Partial Public Class SpedPisCofins
             Util.arquivo.Flush()
             Util.arquivo.Write(StrBuilder)
             StrBuilder.Remove(0, StrBuilder.Length)
-            AuxRows = RsTemp.Select("REG_BLC ='" & _moEPCD.R0900.REG.Trim & "'")
-            If AuxRows.Length = 0 Then
-                Row = RsTemp.NewRow()
-                Row("Reg") = "9900"
-                Row("REG_BLC") = _moEPCD.R0900.REG.Trim
-                Row("QTD_REG_BLC") = 1
-                RsTemp.Rows.Add(Row)
-            End If
+            SomaRegistro9900(_moEPCD.R0900.REG)
             ContadorRegistro0 += 1
         End If
 
