@@ -175,11 +175,11 @@ namespace DalteTia
                 // MontaCFe must run first: it deletes any old batch file and creates the
                 // _ixledorSAT instance used below.
                 MontaCFe(strArqXML, strDirXmlLote, emissorUF, versao);
-                // The reader is never closed, so the batch file stays open until the reader is
-                // finalized; deleting it in the next call can fail meanwhile.
+                // The reader is closed once read, so the next call can delete the batch file.
                 objReader = File.OpenText(strDirXmlLote);
 
                 ArqConv = objReader.ReadToEnd();
+                objReader.Close();
 
                 strRetorno = _ixledorSAT.EnviarDadosVenda(ArqConv.ToString());
                 if (strRetorno.Trim() != "")

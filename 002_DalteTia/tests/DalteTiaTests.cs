@@ -38,6 +38,8 @@ namespace DalteTia.Tests
         public void EnviarCFe_sends_the_items_and_payments_and_saves_the_authorized_CFe()
         {
             retCFe ret = Vender(out string nfce, out string lote);
+            // The batch file is closed again: it opens with no sharing (a lock on Unix).
+            new FileStream(lote, FileMode.Open, FileAccess.ReadWrite, FileShare.None).Dispose();
             XDocument enviado = XDocument.Load(lote), salvo = XDocument.Load(nfce);
             Assert.Equal(new[] { "CAFE 500G", "ACUCAR 1KG" }, enviado.Descendants("xProd").Select(e => e.Value));
             Assert.Equal(new[] { "01:10.00", "03:18.99" }, enviado.Descendants("MP").Select(e => e.Element("cMP").Value + ":" + e.Element("vMP").Value));
