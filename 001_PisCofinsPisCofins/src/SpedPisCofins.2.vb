@@ -53,7 +53,7 @@ Partial Public Class SpedPisCofins
         End If
         With _moEPCD
             ' Everything from here to the count at the end of this loop runs once per branch, in
-            ' the order of .C010.
+            ' the order of .C010, but for the unfiltered groups written under the first one.
             For Each RegC010 In .C010
                 ' FilterC's methods are passed to Where in the loops below. Where runs its
                 ' predicate lazily, while the For Each enumerates. Any FilterC state those methods
@@ -260,13 +260,13 @@ Partial Public Class SpedPisCofins
                         ContadorRegistroC += 1
                     Next
                 Next
+                ' Unlike C100, the groups from here to the end of the branch loop read _moEPCD
+                ' directly and apply no branch filter. That covers C180 and C190, the C380 to
+                ' C609 singletons, and the C400, C490 and C500 groups. They are written once a
+                ' call, under its first C010 (the form passes one C010 a call).
+                If RegC010 Is .C010.First Then
                 'REGISTRO 180
                 If Not (_moEPCD.C180 Is Nothing) Then
-                    ' Unlike C100, the groups from here to the end of the branch loop read _moEPCD
-                    ' directly and apply no branch filter. That covers C180 and C190, the C380 to
-                    ' C609 singletons, and the C400, C490 and C500 groups. Because they sit inside
-                    ' the C010 loop, with several branches each one is written again, and counted
-                    ' again, under every branch.
                     For Each Reg180 In _moEPCD.C180
                         StrLine.Append("|" & Reg180.REG.Trim & "|")
                         StrLine.Append(Reg180.COD_MOD.Trim & "|")
@@ -434,8 +434,7 @@ Partial Public Class SpedPisCofins
 
                 End If
                 ' C380, C381, C385, C395, C396, C600, C601, C605 and C609 are single objects, each
-                ' written once per branch when present. They add to ContadorRegistroC, but this
-                ' method creates or raises no 9900 row for them.
+                ' written once when present, counted in ContadorRegistroC and in their 9900 rows.
                 If Not (_moEPCD.C380 Is Nothing) Then
                     StrLine.Append("|" & _moEPCD.C380.REG.Trim & "|")
                     StrLine.Append(_moEPCD.C380.COD_MOD.Trim & "|")
@@ -449,6 +448,7 @@ Partial Public Class SpedPisCofins
                     arquivo.Write(StrLine)
                     StrLine.Remove(0, StrLine.Length)
                     ContadorRegistroC += 1
+                    SomaRegistro9900(_moEPCD.C380.REG)
 
                 End If
                 'REGISTRO 381
@@ -468,6 +468,7 @@ Partial Public Class SpedPisCofins
                     arquivo.Write(StrLine)
                     StrLine.Remove(0, StrLine.Length)
                     ContadorRegistroC += 1
+                    SomaRegistro9900(_moEPCD.C381.REG)
                 End If
                 'REGISTRO 385
                 If Not (_moEPCD.C385 Is Nothing) Then
@@ -485,6 +486,7 @@ Partial Public Class SpedPisCofins
                     arquivo.Write(StrLine)
                     StrLine.Remove(0, StrLine.Length)
                     ContadorRegistroC += 1
+                    SomaRegistro9900(_moEPCD.C385.REG)
                 End If
                 'REGISTRO 395
                 If Not (_moEPCD.C395 Is Nothing) Then
@@ -500,6 +502,7 @@ Partial Public Class SpedPisCofins
                     arquivo.Write(StrLine)
                     StrLine.Remove(0, StrLine.Length)
                     ContadorRegistroC += 1
+                    SomaRegistro9900(_moEPCD.C395.REG)
                 End If
                 'REGISTRO 396
                 If Not (_moEPCD.C396 Is Nothing) Then
@@ -522,6 +525,7 @@ Partial Public Class SpedPisCofins
                     arquivo.Write(StrLine)
                     StrLine.Remove(0, StrLine.Length)
                     ContadorRegistroC += 1
+                    SomaRegistro9900(_moEPCD.C396.REG)
                 End If
                 'REGISTROS 400, 405, 481 E 485
                 If Not IsNothing(_moEPCD.C400) Then
@@ -933,6 +937,7 @@ Partial Public Class SpedPisCofins
                     arquivo.Write(StrLine)
                     StrLine.Remove(0, StrLine.Length)
                     ContadorRegistroC += 1
+                    SomaRegistro9900(_moEPCD.C600.REG)
                 End If
                 'REGISTRO 601
                 If Not (_moEPCD.C601 Is Nothing) Then
@@ -947,6 +952,7 @@ Partial Public Class SpedPisCofins
                     arquivo.Write(StrLine)
                     StrLine.Remove(0, StrLine.Length)
                     ContadorRegistroC += 1
+                    SomaRegistro9900(_moEPCD.C601.REG)
                 End If
                 'REGISTRO 605
                 If Not (_moEPCD.C605 Is Nothing) Then
@@ -961,6 +967,7 @@ Partial Public Class SpedPisCofins
                     arquivo.Write(StrLine)
                     StrLine.Remove(0, StrLine.Length)
                     ContadorRegistroC += 1
+                    SomaRegistro9900(_moEPCD.C605.REG)
                 End If
 
                 If Not (_moEPCD.C609 Is Nothing) Then
@@ -971,6 +978,8 @@ Partial Public Class SpedPisCofins
                     arquivo.Write(StrLine)
                     StrLine.Remove(0, StrLine.Length)
                     ContadorRegistroC += 1
+                    SomaRegistro9900(_moEPCD.C609.REG)
+                End If
                 End If
                 ' This increment counts the current branch's C010 line. That line is written at
                 ' the top of the loop without a count, so the count is added here, after all of

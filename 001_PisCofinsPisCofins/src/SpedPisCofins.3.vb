@@ -76,7 +76,7 @@ Partial Public Class SpedPisCofins
                 RsTemp.Rows.Add(NewRow)
             End If
 
-            For Each reg_D100 As RegD100 In _moEPCD.D100
+            For Each reg_D100 As RegD100 In _moEPCD.D100.Where(Function(a) a.COD_FILIAL = CStr(varcodfil))
                 VarLinha.Append("|" & reg_D100.REG.Trim & "|")
                 VarLinha.Append(reg_D100.IND_OPER.Trim & "|")
                 VarLinha.Append(reg_D100.IND_EMIT.Trim & "|")
@@ -181,7 +181,7 @@ Partial Public Class SpedPisCofins
                 Next
             Next
 
-            For Each reg_D500 As RegD500 In _moEPCD.D500
+            For Each reg_D500 As RegD500 In _moEPCD.D500.Where(Function(a) a.COD_FILIAL = CStr(varcodfil))
                 VarLinha.Append("|" & reg_D500.REG.Trim & "|")
                 VarLinha.Append(reg_D500.IND_OPER.Trim & "|")
                 VarLinha.Append(reg_D500.IND_EMIT.Trim & "|")

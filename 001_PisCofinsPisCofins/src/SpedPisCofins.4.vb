@@ -47,9 +47,9 @@ Partial Public Class SpedPisCofins
             ' value must not contain a quote.
             dr = RsTemp.Select("REG_BLC ='" & _moEPCD.F001.REG.Trim & "'")
 
-            ' A "9900" row is added only the first time a record type is seen. Later occurrences
-            ' do not update it, so QTD_REG_BLC must already hold the final total when the row is
-            ' created.
+            ' For F001, F010, F100, F120 and F990 a "9900" row is added only the first time the
+            ' record type is seen, so QTD_REG_BLC must already hold the final total then. The
+            ' single records F111 to F800 add one to theirs for each line (SomaRegistro9900).
             If dr.Length = 0 Then
                 RowControle = RsTemp.NewRow()
                 RowControle("Reg") = "9900"
@@ -151,7 +151,11 @@ Partial Public Class SpedPisCofins
                 Texto.Append("" & "|" & _moEPCD.F111.REG.Trim & "|")
                 Texto.Append(_moEPCD.F111.NUM_PROC.Trim & "|")
                 Texto.Append(_moEPCD.F111.IND_PROC.Trim & "|" & System.Environment.NewLine.ToString())
+                arquivo.Flush()
+                arquivo.Write(Texto)
+                Texto.Remove(0, Texto.Length)
                 ContadorRegistroF += 1
+                SomaRegistro9900(_moEPCD.F111.REG)
             End If
 
             ' F120
@@ -206,6 +210,7 @@ Partial Public Class SpedPisCofins
                 Texto.Remove(0, Texto.Length)
                 ' Complement lines are counted like any other line, so F990 includes them.
                 ContadorRegistroF += 1
+                SomaRegistro9900(_moEPCD.F129.REG)
             End If
 
             If _moEPCD.F130 IsNot Nothing Then
@@ -236,6 +241,7 @@ Partial Public Class SpedPisCofins
                 arquivo.Write(Texto)
                 Texto.Remove(0, Texto.Length)
                 ContadorRegistroF += 1
+                SomaRegistro9900(_moEPCD.F130.REG)
             End If
 
             If _moEPCD.F139 IsNot Nothing Then
@@ -248,6 +254,7 @@ Partial Public Class SpedPisCofins
                 arquivo.Write(Texto)
                 Texto.Remove(0, Texto.Length)
                 ContadorRegistroF += 1
+                SomaRegistro9900(_moEPCD.F139.REG)
             End If
 
             If _moEPCD.F150 IsNot Nothing Then
@@ -272,6 +279,7 @@ Partial Public Class SpedPisCofins
                 Texto.Remove(0, Texto.Length)
 
                 ContadorRegistroF += 1
+                SomaRegistro9900(_moEPCD.F150.REG)
             End If
 
             If _moEPCD.F200 IsNot Nothing Then
@@ -304,6 +312,7 @@ Partial Public Class SpedPisCofins
                 Texto.Remove(0, Texto.Length)
 
                 ContadorRegistroF += 1
+                SomaRegistro9900(_moEPCD.F200.REG)
             End If
 
             If _moEPCD.F205 IsNot Nothing Then
@@ -332,6 +341,7 @@ Partial Public Class SpedPisCofins
                 Texto.Remove(0, Texto.Length)
 
                 ContadorRegistroF += 1
+                SomaRegistro9900(_moEPCD.F205.REG)
             End If
 
             If _moEPCD.F210 IsNot Nothing Then
@@ -353,6 +363,7 @@ Partial Public Class SpedPisCofins
                 Texto.Remove(0, Texto.Length)
 
                 ContadorRegistroF += 1
+                SomaRegistro9900(_moEPCD.F210.REG)
             End If
 
             If _moEPCD.F211 IsNot Nothing Then
@@ -366,6 +377,7 @@ Partial Public Class SpedPisCofins
                 Texto.Remove(0, Texto.Length)
 
                 ContadorRegistroF += 1
+                SomaRegistro9900(_moEPCD.F211.REG)
             End If
 
             If _moEPCD.F600 IsNot Nothing Then
@@ -381,8 +393,12 @@ Partial Public Class SpedPisCofins
                 Texto.Append(_moEPCD.F600.VL_RET_PIS.Trim & "|")
                 Texto.Append(_moEPCD.F600.VL_RET_COFINS.Trim & "|")
                 Texto.Append(_moEPCD.F600.IND_DEC.Trim & "|" & System.Environment.NewLine.ToString())
+                arquivo.Flush()
+                arquivo.Write(Texto)
+                Texto.Remove(0, Texto.Length)
 
                 ContadorRegistroF += 1
+                SomaRegistro9900(_moEPCD.F600.REG)
             End If
 
             If _moEPCD.F700 IsNot Nothing Then
@@ -400,6 +416,7 @@ Partial Public Class SpedPisCofins
                 arquivo.Write(Texto)
                 Texto.Remove(0, Texto.Length)
                 ContadorRegistroF += 1
+                SomaRegistro9900(_moEPCD.F700.REG)
             End If
 
             If _moEPCD.F800 IsNot Nothing Then
@@ -419,6 +436,7 @@ Partial Public Class SpedPisCofins
                 Texto.Remove(0, Texto.Length)
 
                 ContadorRegistroF += 1
+                SomaRegistro9900(_moEPCD.F800.REG)
             End If
         Next
 

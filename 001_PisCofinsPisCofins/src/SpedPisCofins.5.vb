@@ -342,9 +342,9 @@ Partial Public Class SpedPisCofins
             arquivo.Flush()
             arquivo.Write(txt)
             txt.Remove(0, txt.Length)
-            ' The counter rises here for M211 just as for the tallied records, so the M990 total
-            ' includes it.
+            ' M211 is counted and tallied like the repeating records, in M990 and in 9900.
             ContadorRegistroM += 1
+            SomaRegistro9900(_moEPCD.M211.REG)
         End If
 
         If Not _moEPCD.M230 Is Nothing Then
@@ -362,6 +362,7 @@ Partial Public Class SpedPisCofins
             arquivo.Write(txt)
             txt.Remove(0, txt.Length)
             ContadorRegistroM += 1
+            SomaRegistro9900(_moEPCD.M230.REG)
         End If
 
 
@@ -380,6 +381,7 @@ Partial Public Class SpedPisCofins
             arquivo.Write(txt)
             txt.Remove(0, txt.Length)
             ContadorRegistroM += 1
+            SomaRegistro9900(_moEPCD.M300.REG)
         End If
         ''''''''''''''''''''''''''''''''''REGISTRO ""M350"   
         If Not _moEPCD.M350 Is Nothing Then
@@ -394,6 +396,7 @@ Partial Public Class SpedPisCofins
             arquivo.Write(txt)
             txt.Remove(0, txt.Length)
             ContadorRegistroM += 1
+            SomaRegistro9900(_moEPCD.M350.REG)
         End If
 
         ' Each M400 line is followed directly by its own M410 lines, which are tallied and counted
@@ -709,7 +712,7 @@ Partial Public Class SpedPisCofins
         Next
 
 
-        ' M611, M620, M630 and M700 are single optional records counted toward M990 like M211.
+        ' M611, M620, M630 and M700 are single optional records counted and tallied like M211.
         ' When Nothing, they add no line and no count.
         If Not _moEPCD.M611 Is Nothing Then
             ''''''''''''''''''''''''''''''''''REGISTRO ""M611"   EXCLUSAO DA BASE DE CÁLCULO POR RATEIO DO CRÉDITO PRESUMIDO DAS 
@@ -725,6 +728,7 @@ Partial Public Class SpedPisCofins
             arquivo.Write(txt)
             txt.Remove(0, txt.Length)
             ContadorRegistroM += 1
+            SomaRegistro9900(_moEPCD.M611.REG)
         End If
 
         ' This top-level M620 is a separate object from the M620 children under each M600. It is
@@ -744,6 +748,7 @@ Partial Public Class SpedPisCofins
             arquivo.Write(txt)
             txt.Remove(0, txt.Length)
             ContadorRegistroM += 1
+            SomaRegistro9900(_moEPCD.M620.REG)
         End If
 
         If Not _moEPCD.M630 Is Nothing Then
@@ -761,6 +766,7 @@ Partial Public Class SpedPisCofins
             arquivo.Write(txt)
             txt.Remove(0, txt.Length)
             ContadorRegistroM += 1
+            SomaRegistro9900(_moEPCD.M630.REG)
         End If
 
         If Not _moEPCD.M700 Is Nothing Then
@@ -778,6 +784,7 @@ Partial Public Class SpedPisCofins
             arquivo.Write(txt)
             txt.Remove(0, txt.Length)
             ContadorRegistroM += 1
+            SomaRegistro9900(_moEPCD.M700.REG)
         End If
 
         ' Each M800 line is followed directly by its own M810 lines, so these groups end the data

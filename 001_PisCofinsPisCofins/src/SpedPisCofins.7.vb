@@ -855,8 +855,9 @@ Partial Public Class SpedPisCofins
 
                 Next
             Next
-            ' C198 through C609 sit inside the C010 loop but come from _moEPCD, so every C010
-            ' writes them again.
+            ' C198 through C609 sit inside the C010 loop but come from _moEPCD, with no branch of
+            ' their own: they are written once, under the first C010.
+            If Reg010 Is _moEPCD.C010.First Then
             If _moEPCD.C198 IsNot Nothing Then
                 linha.Append("|" & _moEPCD.C198.REG.Trim & "|")
                 linha.Append(_moEPCD.C198.NUM_PROC.Trim & "|")
@@ -993,7 +994,6 @@ Partial Public Class SpedPisCofins
                 SomaRegistro9900(_moEPCD.C396.REG)
             End If
             If IsNothing(_moEPCD.C400) = False Then
-                ' C400 is not filtered, so every C010 writes every C400 line.
                 For Each RegC400 As RegC400 In _moEPCD.C400
                     ' COD_FILIAL_FINAL is set from this C400 before its C405, C481 and C485
                     ' filters are enumerated. All three use ExeFiltroC400 and read _Reg100 as
@@ -1163,8 +1163,7 @@ Partial Public Class SpedPisCofins
                 SomaRegistro9900(_moEPCD.C499.REG)
 
             End If
-            ' C500 is not filtered, so each C010 writes every C500 together with its C501 and
-            ' C505 children.
+            ' Each C500 is written with its C501 and C505 children.
             For Each RegC500 As RegC500 In _moEPCD.C500
                 linha.Append("|" & RegC500.REG.Trim & "|")
                 linha.Append(RegC500.COD_PART.Trim & "|")
@@ -1263,7 +1262,7 @@ Partial Public Class SpedPisCofins
             If _moEPCD.C509 IsNot Nothing Then
                 linha.Append("|" & _moEPCD.C509.REG.Trim & "|")
                 linha.Append(_moEPCD.C509.NUM_PROC.Trim & "|")
-                linha.Append(_moEPCD.C509.NUM_PROC & "|" & Environment.NewLine.ToString)
+                linha.Append(_moEPCD.C509.IND_PROC & "|" & Environment.NewLine.ToString)
 
                 arquivo.Flush()
                 arquivo.Write(linha)
@@ -1349,6 +1348,7 @@ Partial Public Class SpedPisCofins
                 SomaRegistro9900(_moEPCD.C609.REG)
 
             End If
+            End If
             ' Counts the C010 line written at the top of this iteration, once per C010.
             ContadorRegistroC += 1
         Next
@@ -1428,7 +1428,7 @@ Partial Public Class SpedPisCofins
                 ContadorRegistroD += 1
                 ' D100 is the whole collection, not one tied to this D010, so each D010
                 ' repeats every D100 line and its D101 and D105 children.
-                For Each RegD100 As RegD100 In _moEPCD.D100
+                For Each RegD100 As RegD100 In _moEPCD.D100.Where(Function(a) a.COD_FILIAL = RegD010.COD_FILIAL)
                     linha.Append("|" & RegD100.REG.Trim & "|")
                     linha.Append(RegD100.IND_OPER.Trim & "|")
                     linha.Append(RegD100.IND_EMIT.Trim & "|")
@@ -1717,7 +1717,7 @@ Partial Public Class SpedPisCofins
                     SomaRegistro9900(_moEPCD.D359.REG)
 
                 End If
-                For Each RegD500 As RegD500 In _moEPCD.D500
+                For Each RegD500 As RegD500 In _moEPCD.D500.Where(Function(a) a.COD_FILIAL = RegD010.COD_FILIAL)
                     linha.Append("|" & RegD500.REG.Trim & "|")
                     linha.Append(RegD500.IND_OPER.Trim & "|")
                     linha.Append(RegD500.IND_EMIT.Trim & "|")
@@ -1733,7 +1733,6 @@ Partial Public Class SpedPisCofins
                     linha.Append(RegD500.VL_DESC.Trim & "|")
                     linha.Append(RegD500.VL_SERV.Trim & "|")
                     linha.Append(RegD500.VL_SERV_NT.Trim & "|")
-                    linha.Append(RegD500.VL_PIS.Trim & "|")
                     linha.Append(RegD500.VL_TERC.Trim & "|")
                     linha.Append(RegD500.VL_DA.Trim & "|")
                     linha.Append(RegD500.VL_BC_ICMS.Trim & "|")

@@ -52,8 +52,8 @@ Partial Public Class SpedPisCofins
             Microsoft.VisualBasic.FileSystem.Kill(Arquivo_teste)
         End If
 
-        ' ASCII encoding writes any non-ASCII character as "?".
-        Arquivo = New System.IO.StreamWriter(Arquivo_teste, True, System.Text.Encoding.ASCII)
+        ' Latin-1 (ISO-8859-1), the SPED files' encoding, keeps accented characters.
+        Arquivo = New System.IO.StreamWriter(Arquivo_teste, True, System.Text.Encoding.GetEncoding("ISO-8859-1"))
 
         Util.arquivo.Flush()
         Arquivo.Write(Texto)
@@ -118,7 +118,7 @@ Namespace Global.PisCofins
             End If
 
             ' Left open; callers write through the arquivo property and must close it.
-            Arq = New StreamWriter(LocalArquivo, True, System.Text.Encoding.ASCII)
+            Arq = New StreamWriter(LocalArquivo, True, System.Text.Encoding.GetEncoding("ISO-8859-1"))
 
 
         End Sub

@@ -152,4 +152,25 @@ Public Class BlocoACTests
         Assert.Equal({"|C001|0|", "|C010|51111111000100|2|", "|C100|200|", "|C170|52|", "|C010|52111111000100|2|", "|C100|201|", "|C170|51|", "|C990|8|"},
                      Linhas.Select(Function(l) If(l.StartsWith("|C100|"), "|C100|" & l.Split("|"c)(8) & "|", If(l.StartsWith("|C170|"), "|C170|" & l.Split("|"c)(3) & "|", l))).ToArray)
     End Sub
+
+    ' A caller's one block C call with two C010: C180 and C609 carry no branch and come out once,
+    ' under the first C010, each with its 9900 row.
+    <Fact>
+    Public Sub BlocoC_registros_sem_filial_uma_vez_com_9900()
+        Dim Linhas = Escreve(Periodo, Fim, Sub(Sped)
+                                 RegSped.C001 = New Registros.RegC001 With {.IND_MOV = 0}
+                                 For Each Filial In {51, 52}
+                                     RegSped.C010.Add(New Registros.RegC010 With {.CNPJ = Filial & "111111000100", .IND_ESCRI = 2, .COD_FILIAL = Filial})
+                                 Next
+                                 RegSped.C180.Add(New Registros.RegC180 With {.COD_MOD = "65", .DT_DOC_INI = "01032024", .DT_DOC_FIN = "31032024", .COD_ITEM = "1", .COD_NCM = "", .EX_IPI = ""})
+                                 RegSped.C609 = New Registros.RegC609 With {.NUM_PROC = "1", .IND_PROC = "9"}
+                                 RegSped.C990 = New Registros.RegC990
+                                 Sped.GerarArquivoTexto_Bloco_C(RegSped, "", 0, 2)
+                                 Finalizadoras()
+                                 Sped.GerarArquivoTexto_Bloco_9(RegSped, , 1, 0)
+                             End Sub)
+        Assert.Equal({"|C001|0|", "|C010|51111111000100|2|", "|C180|65|01032024|31032024|1|||0|", "|C609|1|9|", "|C010|52111111000100|2|", "|C990|6|"},
+                     Linhas.Where(Function(l) l(1) = "C"c))
+        ConfereContagens(Linhas)
+    End Sub
 End Class

@@ -11,8 +11,7 @@ Public Class BlocoDFTests
 
     ' Branch 61: a freight CT-e (model 57, TP_MOV 29) and a telecom bill (model 22, TP_MOV 63) in March,
     ' a freight entry of April, and a March freight entry whose movement is flagged to skip SPED.
-    <Fact>
-    Public Sub BlocoD_frete_e_telecom_do_periodo()
+    Private Shared Sub DadosD()
         LimpaBanco()
         Exec("INSERT INTO GLB_MOV_OP (CD_MOV_OP, TP_MOV, FLAG_NAO_GERAR_ARQ_SPED) VALUES (61,29,0);" &
              "INSERT INTO GLB_MOV_OP (CD_MOV_OP, TP_MOV, FLAG_NAO_GERAR_ARQ_SPED) VALUES (62,63,0);" &
@@ -26,11 +25,17 @@ Public Class BlocoDFTests
              "INSERT INTO EST_NF_ENT_IT (CD_EMP, CD_FILIAL, CD_NF, CD_IT, VLR_TOT_IT, NAT_BC_CRED, CST_PIS, VLR_BASE_PIS, ALIQ_PIS, VLR_PIS, CST_COFINS, VLR_BASE_COFINS, ALIQ_COFINS, VLR_COFINS, VLR_BASE_ICMS, VLR_ICMS) VALUES (1,61,2,2,80,'13','50',80,1.65,1.32,'50',80,7.6,6.08,80,20);" &
              "INSERT INTO EST_NF_ENT_IT (CD_EMP, CD_FILIAL, CD_NF, CD_IT, VLR_TOT_IT, CST_PIS, VLR_BASE_PIS, VLR_PIS) VALUES (1,61,3,1,900,'50',900,14.85);" &
              "INSERT INTO EST_NF_ENT_IT (CD_EMP, CD_FILIAL, CD_NF, CD_IT, VLR_TOT_IT, CST_PIS, VLR_BASE_PIS, VLR_PIS) VALUES (1,61,4,1,700,'50',700,11.55)")
+    End Sub
+
+    <Fact>
+    Public Sub BlocoD_frete_e_telecom_do_periodo()
+        DadosD()
         Dim Linhas = Escreve(Periodo, Fim, Sub(Sped)
                                  RegSped.D001 = New Registros.RegD001 With {.IND_MOV = 0}
                                  Sped.GerarArquivoTexto_Bloco_D(RegSped, "", 0, 1)
                                  RegSped = New Escrituracao_PisCofins_Digital()
                                  RegSped.D010.Add(New Registros.RegD010 With {.CNPJ = "61111111000161", .COD_FILIAL = 61})
+                                 FiliL_Rep_Agrup = 61
                                  Notas_Bloco_D_100("61", CDate(Periodo), CDate(Fim))
                                  Notas_Bloco_D_500("61", CDate(Periodo), CDate(Fim))
                                  Sped.GerarArquivoTexto_Bloco_D(RegSped, "", 0, 1)
@@ -48,6 +53,62 @@ Public Class BlocoDFTests
                       "|D505|50|120,00|13|120,00|7,6000|9,12||",
                       "|D505|50|80,00|13|80,00|7,6000|6,08||",
                       "|D990|11|"}, Linhas)
+    End Sub
+
+    ' A caller's one call with two D010 (branch 64 has a CT-e too): each D100 and D500 comes out once,
+    ' under its own D010, through block D's writer and through GerarArquivoTexto_Todos_Blocos, whose
+    ' D500 has the layout's 22 fields and whose C509 gives the process and its indicator.
+    <Fact>
+    Public Sub BlocoD_documentos_de_cada_filial_sob_seu_D010()
+        DadosD()
+        Exec("INSERT INTO EST_NF_ENT (CD_EMP, CD_FILIAL, CD_NF, NF_NF, SERIE, MODELO, CD_NT_MOV, CD_FORN, DT_EMI, DT_ENT, TP_FRETE, VLR_TOT_NF, VLR_DESC) VALUES (1,64,5,900,'1','57',61,9,'2024-03-04','2024-03-05',1,50,0);" &
+             "INSERT INTO EST_NF_ENT_IT (CD_EMP, CD_FILIAL, CD_NF, CD_IT, VLR_TOT_IT, CST_PIS, VLR_BASE_PIS, VLR_PIS) VALUES (1,64,5,1,50,'50',50,0.83)")
+        Dim Documentos = Function(Gera As Action(Of SpedPisCofins)) Escreve(Periodo, Fim, Sub(Sped)
+                                                                                          RegSped.D001 = New Registros.RegD001 With {.IND_MOV = "0"}
+                                                                                          For Each Filial In {61, 64}
+                                                                                              FiliL_Rep_Agrup = Filial
+                                                                                              RegSped.D010.Add(New Registros.RegD010 With {.CNPJ = Filial & "111111000161", .COD_FILIAL = Filial})
+                                                                                              Notas_Bloco_D_100(CStr(Filial), CDate(Periodo), CDate(Fim))
+                                                                                              Notas_Bloco_D_500(CStr(Filial), CDate(Periodo), CDate(Fim))
+                                                                                          Next
+                                                                                          RegSped.D990 = New Registros.RegD990
+                                                                                          Gera(Sped)
+                                                                                      End Sub)
+        Dim Resumo = Function(Linhas As String()) Linhas.Where(Function(l) l.StartsWith("|D010|") OrElse l.StartsWith("|D100|") OrElse l.StartsWith("|D500|")) _
+                                                        .Select(Function(l) If(l.StartsWith("|D010|"), l, l.Substring(0, 6) & l.Split("|"c)(9) & "|")).ToArray()
+        Dim Esperado = {"|D010|61111111000161|", "|D100|123|", "|D500|456|", "|D010|64111111000161|", "|D100|900|"}
+        Assert.Equal(Esperado, Resumo(Documentos(Sub(Sped) Sped.GerarArquivoTexto_Bloco_D(RegSped, "", 0, 2))))
+        Dim Todos = Documentos(Sub(Sped)
+                                   RegSped.C010.Add(New Registros.RegC010 With {.CNPJ = "61111111000161", .IND_ESCRI = 2, .COD_FILIAL = 61})
+                                   RegSped.C509 = New Registros.RegC509 With {.NUM_PROC = "123", .IND_PROC = "9"}
+                                   Sped.GerarArquivoTexto_Todos_Blocos(RegSped, "", 0, 1, 0, 0, 0, 0)
+                               End Sub)
+        Assert.Equal(Esperado, Resumo(Todos))
+        Assert.Contains("|D500|0|1|F8|22|00|U||456|09032024|10032024|210,00|10,00|210,00|0,00|0,00|0,00|200,00|50,00||3,30|15,20|", Todos)
+        Assert.Contains("|C509|123|9|", Todos)
+    End Sub
+
+    ' Block F's single records F111 and F600, with no F990 in the same call: both lines are written,
+    ' each with its 9900 row.
+    <Fact>
+    Public Sub BlocoF_registros_unicos_escritos_e_contados()
+        Dim Linhas = Escreve(Periodo, Fim, Sub(Sped)
+                                 RegSped.F001 = New Registros.RegF001 With {.IND_MOV = 0}
+                                 Sped.GerarArquivoTexto_Bloco_F(RegSped, "", 0, 1)
+                                 RegSped = New Escrituracao_PisCofins_Digital()
+                                 RegSped.F010.Add(New Registros.RegF010 With {.CNPJ = "62222222000162", .COD_FILIAL = 62})
+                                 RegSped.F111 = New Registros.RegF111 With {.NUM_PROC = "123", .IND_PROC = "9"}
+                                 RegSped.F600 = New Registros.RegF600 With {.IND_NAT_RET = "01", .DT_RET = "15032024", .VL_BC_RET = "100,00", .VL_RET = "4,65", .COD_REC = "5952",
+                                     .IND_NAT_REC = "0", .CNPJ = "62222222000162", .VL_RET_PIS = "0,65", .VL_RET_COFINS = "3,00", .IND_DEC = "0"}
+                                 Sped.GerarArquivoTexto_Bloco_F(RegSped, "", 0, 1)
+                                 RegSped = New Escrituracao_PisCofins_Digital() With {.F990 = New Registros.RegF990}
+                                 Sped.GerarArquivoTexto_Bloco_F(RegSped, "", 0, 1)
+                                 Finalizadoras()
+                                 Sped.GerarArquivoTexto_Bloco_9(RegSped, , 1, 0)
+                             End Sub)
+        Assert.Equal({"|F001|0|", "|F010|62222222000162|", "|F111|123|9|", "|F600|01|15032024|100,00|4,65|5952|0|62222222000162|0,65|3,00|0|", "|F990|5|"},
+                     Linhas.Where(Function(l) l(1) = "F"c))
+        ConfereContagens(Linhas)
     End Sub
 
     ' Branches 62 and 63 share a CNPJ root and are grouped, so each F010 is read with both codes, as

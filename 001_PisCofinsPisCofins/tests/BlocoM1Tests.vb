@@ -68,6 +68,21 @@ Public Class BlocoM1Tests
                       "|M990|16|"}, Linhas)
     End Sub
 
+    ' Block M's single record M230: counted in M990 and in its own 9900 row.
+    <Fact>
+    Public Sub BlocoM_registro_unico_com_9900()
+        Dim Linhas = Escreve(Sub(Sped)
+                                 RegSped.M001 = New Registros.RegM001 With {.IND_MOV = 0}
+                                 RegSped.M230 = New Registros.RegM230 With {.CNPJ = "71111111000171", .VL_VEND = "10,00", .VL_NAO_RECEB = "10,00", .VL_CONT_DIF = "0,17", .VL_CRED_DIF = "0,00", .COD_CRED = "101"}
+                                 RegSped.M990 = New Registros.RegM990
+                                 Sped.GerarArquivoTexto_Bloco_M(RegSped, ContadorM200)
+                                 Finalizadoras()
+                                 Sped.GerarArquivoTexto_Bloco_9(RegSped, , 1, 0)
+                             End Sub)
+        Assert.Contains("|M990|3|", Linhas)
+        ConfereContagens(Linhas)
+    End Sub
+
     <Fact>
     Public Sub Bloco1_saldos_de_credito_do_grupo_no_mes()
         Exec("DELETE FROM CTB_APURA_PIS_COFINS_SALDO_CRED WHERE CD_GRP_ECON IN (7,8);" &
@@ -92,7 +107,9 @@ Public Class BlocoM1Tests
     <Fact>
     Public Sub P5_Gerar_escreve_o_arquivo_com_as_contagens_certas()
         DadosExemplo()
+        Exec("UPDATE PRC_EMP SET NM_EMP = 'COMÉRCIO SÃO JOÃO'")
         Dim Linhas = Gerar()
+        Assert.Contains("|COMÉRCIO SÃO JOÃO|", Linhas(0))
         Assert.Equal("0ACDFM19", String.Concat(Linhas.Select(Function(l) l(1)).Distinct()))
         ConfereContagens(Linhas)
         Assert.Contains("|M001|0|", Linhas)
@@ -182,6 +199,6 @@ Public Class BlocoM1Tests
     Private Shared Function Gerar(Optional ByVal Ini As String = Periodo, Optional ByVal DtFim As String = Fim) As String()
         Dim Textos = Clica(Ini, DtFim)
         Assert.Equal("Arquivo gerado com sucesso.", Textos(0))
-        Return IO.File.ReadAllLines(Textos(1).Replace("Local do arquivo: ", "").Replace("\", "/"))
+        Return IO.File.ReadAllLines(Textos(1).Replace("Local do arquivo: ", "").Replace("\", "/"), Text.Encoding.GetEncoding("ISO-8859-1"))
     End Function
 End Class

@@ -92,6 +92,48 @@ Public Class StartTests
         Assert.Equal({"Nenhum banco foi selecionado. A aplicação será finalizada."}, Mensagens)
     End Sub
 
+    ' A click on the grid's header or on its empty new row picks no database.
+    <Fact>
+    Public Sub P1_Cabecalho_e_linha_nova_nao_escolhem_banco()
+        UI(Sub()
+               Dim Tela = Global.PisCofins.PisCofins.My.MyProject.Forms.PRC_SELECIONA_BANCO, Grid = Tela.GridBanco
+               Grid.Rows.Clear()
+               Grid.Rows.Add("127.0.0.1", "ERP", "sped", "sped", "0")
+               IndexVetConexao = -1
+               ' The grid's own handler, as the click on those rows raises it.
+               For Each Linha In {-1, Grid.Rows.Count - 1}
+                   GetType(PRC_SELECIONA_BANCO).GetMethod("DataGridView1_CellContentClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Tela, {Grid, New DataGridViewCellEventArgs(0, Linha)})
+               Next
+               Assert.Equal(-1, IndexVetConexao)
+               Grid.Rows.Clear()
+           End Sub)
+    End Sub
+
+    ' The database calls that the start and every job rest on: the table/fields/criteria form reads
+    ' rows, and a list fills without an item-data column; a failed query or a date parameter that
+    ' doesn't convert leaves no transaction open for the next query; a date in a format of the call's
+    ' own leaves FormData as it was; an afternoon hour stays in the afternoon.
+    <Fact>
+    Public Sub P1_Consultas_ao_banco()
+        UI(Sub()
+               Dim Ds As New DataSet
+               Assert.True(RetornaRegistro(Ds, "PRC_GRP_ECON", "NM_GRP_ECON", "STS_GRP_ECON = 0", "NM_GRP_ECON"))
+               Assert.Equal("GRUPO CUMULATIVO", Ds.Tables(0).Rows(0)(0))
+               Dim Lst As New ListBox
+               F.Controls.Add(Lst)
+               CarregaLista(Lst, "PRC_GRP_ECON", "NM_GRP_ECON", , "STS_GRP_ECON = 0", "NM_GRP_ECON")
+               Assert.Equal({"GRUPO CUMULATIVO", "GRUPO UM"}, Itens(Lst))
+               F.Controls.Remove(Lst)
+               Assert.False(RetornaRegistro(Ds, "SELECT CD_GRP_ECON FROM TABELA_QUE_NAO_EXISTE"))
+               Assert.False(RetornaRegistro(Ds, "SELECT CD_GRP_ECON FROM PRC_GRP_ECON WHERE @Dt > 0", New List(Of Parametros) From {New Parametros With {.Campo = "@Dt", .ValorCampo = "31/02/2024", .TipoCampos = TipoCampos.Data}}))
+               Assert.True(RetornaRegistro(Ds, "SELECT CD_GRP_ECON FROM PRC_GRP_ECON"))
+               Dim Formato = FormData
+               Assert.Equal("'2024-03-05'", Retorna_Data("05/03/2024", "yyyy-MM-dd"))
+               Assert.Equal(Formato, FormData)
+               Assert.EndsWith(" 15:30:00'", Retorna_Hora("15:30:00"))
+           End Sub)
+    End Sub
+
     Private Shared Function PRC_SELECIONA_BANCO_Linhas() As Integer
         Dim N As Integer
         UI(Sub() N = Global.PisCofins.PisCofins.My.MyProject.Forms.PRC_SELECIONA_BANCO.GridBanco.Rows.Cast(Of DataGridViewRow).Count(Function(r) Not r.IsNewRow))
@@ -110,6 +152,18 @@ Public Class StartTests
                Assert.Equal("Alíquota Pis Cumulativo = 0,65", F.LBL_ALIQ_PIS.Text)
                Assert.Equal("Alíquota Cofins Cumulativo = 3,00", F.LBL_ALIQ_COFINS.Text)
            End Sub)
+        ' A group without active branches lists none.
+        Exec("INSERT INTO PRC_GRP_ECON (CD_GRP_ECON,NM_GRP_ECON,STS_GRP_ECON) VALUES (4,'GRUPO SEM FILIAIS',0)")
+        Try
+            UI(Sub()
+                   F.Limpar()
+                   F.LST_GRP_ECON.SelectedValue = "4"
+                   Assert.Empty(Itens(F.LST_FILIAIS))
+               End Sub)
+        Finally
+            Exec("DELETE FROM PRC_GRP_ECON WHERE CD_GRP_ECON = 4")
+            UI(Sub() F.Limpar())
+        End Try
     End Sub
 
     <Fact>

@@ -16,7 +16,7 @@ Partial Module Dados
                     .TP_CTe = "", .CHV_CTE_REF = "", .VL_DOC = ValorSped(Row("VLR_TOT_NF")), .VL_DESC = ValorSped(Row("VLR_DESC")),
                     .IND_FRT = TextoCampo(Row("TP_FRETE")), .VL_SERV = ValorSped(Row("VLR_TOT_NF")),
                     .VL_BC_ICMS = ValorSped(Row("BASE_ICMS_NF")), .VL_ICMS = ValorSped(Row("ICMS_NF")), .VL_NT = ValorSped(0),
-                    .COD_INF = "", .COD_CTA = CodCta, .COD_FILIAL = Row("CD_FILIAL").ToString}
+                    .COD_INF = "", .COD_CTA = CodCta, .COD_FILIAL = CStr(FiliL_Rep_Agrup)}
                 RegSped.D100.Add(Doc)
             End If
             Doc.D101.Add(New Registros.RegD101 With {
@@ -46,7 +46,7 @@ Partial Module Dados
                     .VL_SERV_NT = ValorSped(0), .VL_TERC = ValorSped(0), .VL_DA = ValorSped(0),
                     .VL_BC_ICMS = ValorSped(Row("BASE_ICMS_NF")), .VL_ICMS = ValorSped(Row("ICMS_NF")), .COD_INF = "",
                     .VL_PIS = ValorSped(Row("PIS_NF")), .VL_COFINS = ValorSped(Row("COFINS_NF")), .CHV_NFE = TextoCampo(Row("CHV_NFE")),
-                    .COD_FILIAL = Row("CD_FILIAL").ToString}
+                    .COD_FILIAL = CStr(FiliL_Rep_Agrup)}
                 RegSped.D500.Add(Doc)
             End If
             Doc.D501.Add(New Registros.RegD501 With {

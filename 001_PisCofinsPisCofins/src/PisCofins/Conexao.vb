@@ -188,7 +188,7 @@ Module Conexao
 
         Catch ex As Exception
             Critica(ex.ToString)
-            Cnn.Close()
+            If Cnn IsNot Nothing Then Cnn.Close()
             End
         End Try
     End Function
@@ -317,7 +317,7 @@ Module Conexao
 
         Catch ex As Exception
             Critica(ex.ToString)
-            Cnn.Close()
+            If Cnn IsNot Nothing Then Cnn.Close()
             End
         End Try
     End Function
@@ -328,7 +328,7 @@ Module Conexao
                                     Optional ByVal MaxRegistros As Integer = 0) As Boolean
 
 RetornaRegistro:
-        Dim Da As SqlDataAdapter = Nothing
+        Dim Da As New SqlDataAdapter
         Dim Ds As New DataSet
         Dim Comd As New SqlCommand
 
@@ -348,6 +348,8 @@ RetornaRegistro:
             Sql = "SET TRANSACTION ISOLATION LEVEL READ UNCOMMITTED ;" & Sql & ";COMMIT;"
 
             Comd = New SqlCommand(Sql, Cn)
+            ' The batch ends with COMMIT, so it runs in a transaction of its own.
+            Comd.Transaction = Cn.BeginTransaction()
             Da.SelectCommand = Comd
             Da.Fill(Ds)
 
@@ -384,9 +386,9 @@ RetornaRegistro:
         Dim Comd As SqlCommand = Nothing
         Dim Ds As New DataSet
 
+        Dim trn As SqlTransaction = Nothing
         Try
 
-            Dim trn As SqlTransaction
             trn = Cn.BeginTransaction()
 
             Comd = New SqlCommand(Sql, Cn)
@@ -404,6 +406,8 @@ RetornaRegistro:
             Rs = Ds
             Exit Function
         Catch ex As Exception
+            ' The failed query's transaction is ended here, or the next BeginTransaction on Cn fails.
+            If trn IsNot Nothing AndAlso trn.Connection IsNot Nothing Then trn.Rollback()
 
             If Cn.State = ConnectionState.Closed Or Cn.State = ConnectionState.Broken Then
                 If AbreConexao(Cn) Then
@@ -429,7 +433,7 @@ RetornaRegistro:
         Dim Comd As SqlCommand = Nothing
         Dim Ds As New DataSet
         Dim Pt As CultureInfo = CultureInfo.InvariantCulture
-        Dim trn As SqlTransaction
+        Dim trn As SqlTransaction = Nothing
 
         Try
 
@@ -468,6 +472,8 @@ RetornaRegistro:
             Rs = Ds
             Exit Function
         Catch ex As Exception
+            ' The failed query's transaction is ended here, or the next BeginTransaction on Cn fails.
+            If trn IsNot Nothing AndAlso trn.Connection IsNot Nothing Then trn.Rollback()
 
             If Cn.State = ConnectionState.Closed Or Cn.State = ConnectionState.Broken Then
                 If AbreConexao(Cn) Then
@@ -562,6 +568,7 @@ ValorcampoTabela:
             Dia = ChrData & DateTime.Parse(Data).ToString(FormData) & ChrData
         End If
 
+        FormData = aux
         Retorna_Data = Dia
     End Function
 
@@ -576,9 +583,9 @@ ValorcampoTabela:
             End If
         Else
             If Len(Hora) <= 8 Then
-                Retorna_Hora = ChrHora & DateTime.Parse(Today & " " & CStr(Hora)).ToString("MM/dd/yyyy hh:mm:ss") & ChrHora
+                Retorna_Hora = ChrHora & DateTime.Parse(Today & " " & CStr(Hora)).ToString("MM/dd/yyyy HH:mm:ss") & ChrHora
             Else
-                Retorna_Hora = ChrHora & DateTime.Parse(CStr(Hora)).ToString("MM/dd/yyyy hh:mm:ss") & ChrHora
+                Retorna_Hora = ChrHora & DateTime.Parse(CStr(Hora)).ToString("MM/dd/yyyy HH:mm:ss") & ChrHora
             End If
         End If
     End Function

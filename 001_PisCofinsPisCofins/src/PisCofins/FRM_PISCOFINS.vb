@@ -91,7 +91,7 @@ Public Class FRM_PISCOFINS
         ' A single value read over the group's filter decides the rate type and the labels for the
         ' whole group. Value 1 selects the tax types 32/33 rates, and anything else selects the
         ' types 1/2 rates.
-        AtividadeFilial = CInt(ValorcampoTabela(tabela, " ISNULL(TP_REGIME_APURAC_PIS_COFINS,0) TP_REGIME_APURAC_PIS_COFINS ", Criterio))
+        AtividadeFilial = CInt(Val(ValorcampoTabela(tabela, " ISNULL(TP_REGIME_APURAC_PIS_COFINS,0) TP_REGIME_APURAC_PIS_COFINS ", Criterio)))
         LBL_ALIQ_PIS.Text = "" : LBL_ALIQ_COFINS.Text = ""
         If AtividadeFilial = 1 Then
             Cod_Desc_Cta_Pag = ValorcampoTabela("GLB_IMPOSTOS", " PERC_IMP ", "TIPO_IMPOSTO = 32")
@@ -748,11 +748,9 @@ Public Class FRM_PISCOFINS
         Sql &= " FROM CTB_PIS_COFINS_M400_M800"
         Sql &= "  WHERE CD_EMP = 1 "
         Sql &= "  And CD_FILIAL  IN ( " & CodFil & ")"
-        ' The year comes from the start date and the month from the end date, so the period must
-        ' fall within one calendar month. The date fields' LostFocus handling and the Load
-        ' defaults both keep to that.
+        ' The year and the month both come from the start date, as in block 1.
         Sql &= "  And ANO_APURAC = YEAR( " & Retorna_Data(MSK_FT_INI.Text, "MM/dd/yyyy") & ")"
-        Sql &= "  And MES_APURAC = Month (" & Retorna_Data(MSK_DT_FIM.Text, "MM/dd/yyyy") & ")"
+        Sql &= "  And MES_APURAC = Month (" & Retorna_Data(MSK_FT_INI.Text, "MM/dd/yyyy") & ")"
         Sql &= " UNION "
         Sql &= "  SELECT DISTINCT  EST_NF_SAI.CD_EMP"
         Sql &= "  FROM    EST_NF_SAI"

@@ -42,7 +42,8 @@ Module Funcoes
             For Cont = 0 To Rs.Tables(0).Rows.Count - 1
 
                 v_item = Rs.Tables(0).Rows(Cont)(0).ToString()
-                v_itemData = Rs.Tables(0).Rows(Cont)(1).ToString()
+                ' Without an item-data column the displayed text is the item's value too.
+                If Len(CampoItemData) > 0 Then v_itemData = Rs.Tables(0).Rows(Cont)(1).ToString() Else v_itemData = v_item
                 itemLista.Add(New KeyValuePair(Of String, String)(v_itemData, v_item))
 
             Next

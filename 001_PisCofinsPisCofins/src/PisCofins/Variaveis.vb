@@ -106,7 +106,7 @@ Module Variaveis
     Sub EnterP(ByVal o As Object, _
     ByVal e As System.Windows.Forms.KeyPressEventArgs, Optional ByVal PermitirLetrasMinusculas As Boolean = False)
         If e.KeyChar = Convert.ToChar(13) Then SendKeys.Send("{TAB}")
-        If PermitirLetrasMinusculas = True Then
+        If PermitirLetrasMinusculas = False Then
             e.KeyChar = CType(e.KeyChar.ToString.ToUpper, Char)
         End If
     End Sub

@@ -10,11 +10,8 @@ Public Class Reg0990
         End Get
     End Property
 
-    ''' <summary>
-    ''' Write-only from outside: the getter is private, so only this class reads it.
-    ''' </summary>
     Public Property QTD_LIN_0 As Integer
-        Private Get
+        Get
             Return privateQTD_LIN_0
         End Get
         Set(value As Integer)

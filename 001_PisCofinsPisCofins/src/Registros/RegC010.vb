@@ -42,11 +42,7 @@ Namespace Registros
         End Get
     End Property
 
-    ''' <summary>
-    ''' This field has no initializer, unlike the child lists in RegC100. Reading C100 before it is
-    ''' set returns Nothing, and calling Add on it throws a NullReferenceException.
-    ''' </summary>
-    Private privateC100 As System.Collections.Generic.List(Of RegC100)
+    Private privateC100 As New System.Collections.Generic.List(Of RegC100)
     Public Property C100() As System.Collections.Generic.List(Of RegC100)
         Set(ByVal value As System.Collections.Generic.List(Of RegC100))
             privateC100 = value
