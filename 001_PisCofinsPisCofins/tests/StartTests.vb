@@ -125,6 +125,7 @@ Public Class StartTests
                Assert.Equal({"GRUPO CUMULATIVO", "GRUPO UM"}, Itens(Lst))
                F.Controls.Remove(Lst)
                Assert.False(RetornaRegistro(Ds, "SELECT CD_GRP_ECON FROM TABELA_QUE_NAO_EXISTE"))
+               Assert.False(RetornaRegistro(Ds, "TABELA_QUE_NAO_EXISTE", "CD_GRP_ECON"))
                Assert.False(RetornaRegistro(Ds, "SELECT CD_GRP_ECON FROM PRC_GRP_ECON WHERE @Dt > 0", New List(Of Parametros) From {New Parametros With {.Campo = "@Dt", .ValorCampo = "31/02/2024", .TipoCampos = TipoCampos.Data}}))
                Assert.True(RetornaRegistro(Ds, "SELECT CD_GRP_ECON FROM PRC_GRP_ECON"))
                Dim Formato = FormData

@@ -331,6 +331,7 @@ RetornaRegistro:
         Dim Da As New SqlDataAdapter
         Dim Ds As New DataSet
         Dim Comd As New SqlCommand
+        Dim trn As SqlTransaction = Nothing
 
         Try
             Sql = "Select "
@@ -349,7 +350,8 @@ RetornaRegistro:
 
             Comd = New SqlCommand(Sql, Cn)
             ' The batch ends with COMMIT, so it runs in a transaction of its own.
-            Comd.Transaction = Cn.BeginTransaction()
+            trn = Cn.BeginTransaction()
+            Comd.Transaction = trn
             Da.SelectCommand = Comd
             Da.Fill(Ds)
 
@@ -360,6 +362,8 @@ RetornaRegistro:
             Rs = Ds
             Exit Function
         Catch ex As Exception
+            ' The failed query's transaction is ended here, or the next BeginTransaction on Cn fails.
+            If trn IsNot Nothing AndAlso trn.Connection IsNot Nothing Then trn.Rollback()
 
             If Cn.State = ConnectionState.Closed Or Cn.State = ConnectionState.Broken Then
                 If AbreConexao(Cn) Then
