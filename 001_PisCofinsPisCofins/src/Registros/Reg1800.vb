@@ -1,8 +1,4 @@
 Namespace Registros
-''' <summary>
-''' This record sits in the same Registros namespace as the others, even though it is declared in
-''' this file.
-''' </summary>
 <ComClass()>
 Public Class Reg1800
     Public ReadOnly Property REG As String
