@@ -1,6 +1,6 @@
--- Sample data for a first start (see README): INSERTs, one section per issue.
+-- Sample data for a first start (see README): INSERTs, one section per block.
 
--- Block 0 and the start (issue 4): company, accountant, group 1 with branches 1 and 2 (non-cumulative),
+-- Block 0 and the start: company, accountant, group 1 with branches 1 and 2 (non-cumulative),
 -- settings, customers, supplier, products, natures, one account; March 2024 exits in both branches.
 INSERT INTO PRC_EMP (CD_EMP, NM_EMP, CGC, UF, CD_MUN_IBGE, SUFRAMA) VALUES (1, 'COMERCIO EXEMPLO LTDA', '11.111.111/0001-11', 'SP', '3550308', '');
 INSERT INTO PRC_CONTABILISTA (CD_EMP, NM_CONTAB, CPF, CRC, CNPJ, CEP, ENDERECO, NUMERO, COMPL, BAIRRO, FONE, FAX, EMAIL, CD_MUN_IBGE)
@@ -36,7 +36,7 @@ INSERT INTO EST_NF_SAI (CD_EMP, CD_FILIAL, CD_NF, NF_NF, CD_NF_SERIE, CD_NT_MOV,
 INSERT INTO EST_NF_SAI_IT (CD_EMP, CD_FILIAL, CD_NF, CD_IT, CD_PROD, CD_NT_OP, QTD, VLR_TOT_IT, CST_PIS, VLR_BASE_PIS, ALIQ_PIS, VLR_PIS, CST_COFINS, VLR_BASE_COFINS, ALIQ_COFINS, VLR_COFINS)
     VALUES (1, 2, 402, 1, 2, 5102, 8, 80, '01', 80, 1.65, 1.32, '01', 80, 7.6, 6.08);
 
--- Blocks D and F (issue 6): branch 1, March 2024: a freight CT-e and a telecom bill among the entries,
+-- Blocks D and F: branch 1, March 2024: a freight CT-e and a telecom bill among the entries,
 -- one other operation (F100) and one depreciation credit (F120).
 INSERT INTO GLB_MOV_OP (CD_MOV_OP, TP_MOV, TP_MOV_OP_TRANSA, STS_MOV, FLAG_NAO_GERAR_ARQ_SPED) VALUES (29, 29, 0, 0, 0);
 INSERT INTO GLB_MOV_OP (CD_MOV_OP, TP_MOV, TP_MOV_OP_TRANSA, STS_MOV, FLAG_NAO_GERAR_ARQ_SPED) VALUES (63, 63, 0, 0, 0);
@@ -57,7 +57,7 @@ INSERT INTO CTB_EFD_F120 (CD_EMP, CD_FILIAL, DT_OPER, NAT_BC_CRED, IDENT_BEM_IMO
     PARC_OPER_NAO_BC_CRED, CST_PIS, VL_BC_PIS, ALIQ_PIS, VL_PIS, CST_COFINS, VL_BC_COFINS, ALIQ_COFINS, VL_COFINS, COD_CTA, DESC_BEM_IMOB)
     VALUES (1, 1, '2024-03-31', '09', '01', '0', '1', 3000, 0, '50', 3000, 1.65, 49.5, '50', 3000, 7.6, 228, '', 'MAQUINAS DA LOJA');
 
--- Blocks A and C (issue 5): March 2024. Branch 1: a purchase from supplier 1, an NFC-e till (1) with a sale,
+-- Blocks A and C: March 2024. Branch 1: a purchase from supplier 1, an NFC-e till (1) with a sale,
 -- an ECF till (2) with a sale and its summary map; branch 2: a service invoice (TP_MOV 32).
 INSERT INTO EST_NF_SERIE (CD_EMP, CD_NF_SERIE, SERIE, MODELO) VALUES (1, 1, '1', '55');
 INSERT INTO GLB_NT_OP (CD_NT_OP, CFOP, NM_NT_OP) VALUES (1102, '1102', 'COMPRA PARA COMERCIALIZACAO');
@@ -83,7 +83,7 @@ INSERT INTO EST_NF_SAI (CD_EMP, CD_FILIAL, CD_NF, NF_NF, CD_NF_SERIE, CD_NT_MOV,
 INSERT INTO EST_NF_SAI_IT (CD_EMP, CD_FILIAL, CD_NF, CD_IT, CD_PROD, CD_NT_OP, QTD, VLR_TOT_IT, CST_PIS, VLR_BASE_PIS, ALIQ_PIS, VLR_PIS, CST_COFINS, VLR_BASE_COFINS, ALIQ_COFINS, VLR_COFINS)
     VALUES (1, 2, 403, 1, 3, 5102, 1, 150, '01', 150, 1.65, 2.48, '01', 150, 7.6, 11.4);
 
--- Blocks M and 1 (issue 7): branch 1's revenue not taxed entered by hand for March 2024 (M400/M800), and
+-- Blocks M and 1: branch 1's revenue not taxed entered by hand for March 2024 (M400/M800), and
 -- group 1's credit of January 2024 still partly available in March (1100/1500).
 INSERT INTO CTB_PIS_COFINS_M400_M800 (CD_EMP, CD_FILIAL, ANO_APURAC, MES_APURAC, CST_PIS, CST_COFINS, NAT_REC, VLR_REC)
     VALUES (1, 1, 2024, 3, '06', '06', '999', 150);

@@ -73,7 +73,7 @@ Public Class Bloco0Tests
     End Function
 
     <Fact>
-    Public Sub P5_Bloco0_da_filial_no_arquivo()
+    Public Sub Bloco0_da_filial_no_arquivo()
         Dim Linhas = GeraArquivo()
         Assert.Equal({"|0000|006|0|||01032024|31032024|EMPRESA TESTE LTDA|41111111000141|SP|3550308||00|2|",
                       "|0001|0|",
@@ -95,14 +95,14 @@ Public Class Bloco0Tests
     End Sub
 
     <Fact>
-    Public Sub P5_Bloco9_conta_cada_registro_e_o_arquivo()
+    Public Sub Bloco9_conta_cada_registro_e_o_arquivo()
         ConfereContagens(GeraArquivo())
     End Sub
 
-    ' Job P7: a caller fills the records itself (two branches, one account) and one call of
+    ' A caller fills the records itself (two branches, one account) and one call of
     ' GerarArquivoTexto_Todos_Blocos writes the whole file.
     <Fact>
-    Public Sub P7_TodosBlocos_escreve_o_arquivo_inteiro_com_as_contagens_certas()
+    Public Sub TodosBlocos_escreve_o_arquivo_inteiro_com_as_contagens_certas()
         Dim Linhas = Escreve(Ini, Fim, Sub(Sped)
                                            RegSped.R0000 = New Registros.Reg0000 With {.COD_VER = "006", .TIPO_ESCRIT = "0", .IND_SIT_ESP = "", .NUM_REC_ANTERIOR = "", .DT_INI = "01032024", .DT_FIN = "31032024",
                                                .NOME = "EMPRESA", .CNPJ = "41111111000141", .UF = "SP", .COD_MUN = "3550308", .SUFRAMA = "", .IND_NAT_PJ = "00", .IND_ATIV = "2"}

@@ -136,7 +136,7 @@ Public Class BlocoACTests
                       "|A990|6|"}, Linhas)
     End Sub
 
-    ' Job P7: one call writes the whole file; each branch's invoices stay under its own C010.
+    ' One call writes the whole file; each branch's invoices stay under its own C010.
     <Fact>
     Public Sub TodosBlocos_notas_de_cada_filial_sob_seu_C010()
         Dim Linhas = Escreve(Periodo, Fim, Sub(Sped)

@@ -144,10 +144,10 @@ Public Class BlocoDFTests
                       "|F990|7|"}, Linhas)
     End Sub
 
-    ' Job P7: one call with two F010, each with its F100, and single records of blocks 0 and 1
+    ' One call with two F010, each with its F100, and single records of blocks 0 and 1
     ' (1102 was never written): each comes out once, with a 9900 row for each record type.
     <Fact>
-    Public Sub P7_TodosBlocos_F100_sob_seu_F010_e_registros_unicos_contados()
+    Public Sub TodosBlocos_F100_sob_seu_F010_e_registros_unicos_contados()
         Dim Linhas = Escreve(Periodo, Fim, Sub(Sped)
                                  RegSped.R0206 = New Registros.Reg0206 With {.COD_COMB = "910101001"}
                                  RegSped.R0450 = New Registros.Reg0450 With {.COD_INF = "1", .TXT = "OBS"}

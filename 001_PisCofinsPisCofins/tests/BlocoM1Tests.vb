@@ -101,11 +101,11 @@ Public Class BlocoM1Tests
                       "|1990|3|"}, Linhas)
     End Sub
 
-    ' Job P5 from the button, on the sample data (group 1, branches 1 and 2, March 2024): one file with
+    ' Gerar from the button, on the sample data (group 1, branches 1 and 2, March 2024): one file with
     ' blocks 0, A, C, D, F, M, 1 and 9 in order, each x990 and 9900 count equal to the lines written and
     ' 9999 equal to the file's lines; without a carried credit balance block 1 has no movement.
     <Fact>
-    Public Sub P5_Gerar_escreve_o_arquivo_com_as_contagens_certas()
+    Public Sub Gerar_escreve_o_arquivo_com_as_contagens_certas()
         DadosExemplo()
         Exec("UPDATE PRC_EMP SET NM_EMP = 'COMÉRCIO SÃO JOÃO'")
         Dim Linhas = Gerar()
@@ -124,7 +124,7 @@ Public Class BlocoM1Tests
     ' The form's own branches of Gerar: no branch with movement, a period up to 31/10/2017 (no 0500),
     ' a till day without summary map (generation stops with its message).
     <Fact>
-    Public Sub P5_Gerar_sem_movimento_corte_do_0500_e_mapa_resumo_ausente()
+    Public Sub Gerar_sem_movimento_corte_do_0500_e_mapa_resumo_ausente()
         DadosExemplo()
         Assert.Equal({"", "Não há registros para estes parâmetros."}, Clica("01/01/2020", "31/01/2020"))
         Assert.Contains(Gerar(), Function(l) l.StartsWith("|0500|"))
@@ -139,7 +139,7 @@ Public Class BlocoM1Tests
     ' "Gerar Registro 0900" ticked, on the sample data's two branches: one 0900, after the last branch's
     ' records and the 0500, right before 0990, and one 9900 row a record type.
     <Fact>
-    Public Sub P5_Gerar_com_registro_0900()
+    Public Sub Gerar_com_registro_0900()
         DadosExemplo()
         UI(Sub() Form.CHK_FORA_PRAZO.Checked = True)
         Try
@@ -160,7 +160,7 @@ Public Class BlocoM1Tests
     ' Both branches with movement of every kind (tests/dados-duas-filiais.sql) and entries
     ' consolidated: the 0450, D100 and C491/C495 rows of 9900 count the lines of both branches.
     <Fact>
-    Public Sub P5_Gerar_duas_filiais_com_movimento_conta_cada_filial()
+    Public Sub Gerar_duas_filiais_com_movimento_conta_cada_filial()
         DadosExemplo()
         Exec(IO.File.ReadAllText(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../dados-duas-filiais.sql")))
         UI(Sub() Form.CHK_CONSOLID_ENT.Checked = True)

@@ -1,4 +1,4 @@
-''' <summary>Jobs P1-P4 and P6: the start, the form's lists and its own rules.</summary>
+''' <summary>The start, the form's lists and its own rules.</summary>
 <Collection("Form")>
 Public Class StartTests
     ''' <summary>A form of its own, loaded on this class's data (the shared one serves the generation tests).</summary>
@@ -32,7 +32,7 @@ Public Class StartTests
     End Function
 
     <Fact>
-    Public Sub P1_Start_lista_grupos_ativos_e_nome_do_banco()
+    Public Sub Start_lista_grupos_ativos_e_nome_do_banco()
         UI(Sub()
                Assert.Equal({"GRUPO CUMULATIVO", "GRUPO UM"}, Itens(F.LST_GRP_ECON).OrderBy(Function(s) s).ToArray())
                Assert.Contains("Banco Dados : ERP", F.StatusStrip1.Items.Cast(Of ToolStripItem).Select(Function(i) i.Text))
@@ -71,7 +71,7 @@ Public Class StartTests
     End Function
 
     <Fact>
-    Public Sub P1_Varios_servidores_usa_a_linha_escolhida()
+    Public Sub Varios_servidores_usa_a_linha_escolhida()
         Dim Cnn As SqlClient.SqlConnection = Nothing
         Try
             Assert.True(AbreComDoisServidores(1, Cnn))
@@ -84,7 +84,7 @@ Public Class StartTests
     End Sub
 
     <Fact>
-    Public Sub P1_Nenhum_banco_escolhido_encerra()
+    Public Sub Nenhum_banco_escolhido_encerra()
         Dim Cnn As SqlClient.SqlConnection = Nothing
         Mensagens.Clear()
         Assert.False(AbreComDoisServidores(-1, Cnn))
@@ -94,7 +94,7 @@ Public Class StartTests
 
     ' A click on the grid's header or on its empty new row picks no database.
     <Fact>
-    Public Sub P1_Cabecalho_e_linha_nova_nao_escolhem_banco()
+    Public Sub Cabecalho_e_linha_nova_nao_escolhem_banco()
         UI(Sub()
                Dim Tela = Global.PisCofins.PisCofins.My.MyProject.Forms.PRC_SELECIONA_BANCO, Grid = Tela.GridBanco
                Grid.Rows.Clear()
@@ -114,7 +114,7 @@ Public Class StartTests
     ' doesn't convert leaves no transaction open for the next query; a date in a format of the call's
     ' own leaves FormData as it was; an afternoon hour stays in the afternoon.
     <Fact>
-    Public Sub P1_Consultas_ao_banco()
+    Public Sub Consultas_ao_banco()
         UI(Sub()
                Dim Ds As New DataSet
                Assert.True(RetornaRegistro(Ds, "PRC_GRP_ECON", "NM_GRP_ECON", "STS_GRP_ECON = 0", "NM_GRP_ECON"))
@@ -142,7 +142,7 @@ Public Class StartTests
     End Function
 
     <Fact>
-    Public Sub P2_Grupo_lista_filiais_ativas_na_ordem_e_aliquotas_do_regime()
+    Public Sub Grupo_lista_filiais_ativas_na_ordem_e_aliquotas_do_regime()
         UI(Sub()
                F.LST_GRP_ECON.SelectedValue = "1"
                Assert.Equal({"LOJA B", "LOJA A"}, Itens(F.LST_FILIAIS))
@@ -168,7 +168,7 @@ Public Class StartTests
     End Sub
 
     <Fact>
-    Public Sub P3_Todas_as_filiais_marca_e_desmarca()
+    Public Sub Todas_as_filiais_marca_e_desmarca()
         UI(Sub()
                F.LST_GRP_ECON.SelectedValue = "1"
                F.CHK_GRP_ECON.Checked = True
@@ -180,7 +180,7 @@ Public Class StartTests
     End Sub
 
     <Fact>
-    Public Sub P4_Regras_do_formulario()
+    Public Sub Regras_do_formulario()
         UI(Sub()
                F.MSK_FT_INI.Text = "10/02/2024"
                F.MSK_FT_INI.Focus()
@@ -210,7 +210,7 @@ Public Class StartTests
     End Function
 
     <Fact>
-    Public Sub P6_Sair_encerra_o_programa()
+    Public Sub Sair_encerra_o_programa()
         Dim Abertos As List(Of System.Windows.Forms.Form) = Nothing
         UI(Sub()
                Abertos = Application.OpenForms.Cast(Of System.Windows.Forms.Form).Where(Function(x) x.Visible).ToList()
