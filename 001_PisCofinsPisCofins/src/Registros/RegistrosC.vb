@@ -79,15 +79,13 @@ Namespace Registros
 
         Public Property SUBSER() As String
             Get
-                ' SUBSER is backed by privateSUB, whose name differs from the property's. Search
-                ' for both names when tracing this value.
-                Return privateSUB
+                Return privateSUBSER
             End Get
             Set(ByVal Value As String)
-                privateSUB = Value
+                privateSUBSER = Value
             End Set
         End Property
-        Private privateSUB As String
+        Private privateSUBSER As String
 
         Public Property NUM_DOC() As String
             Get
@@ -521,18 +519,15 @@ Namespace Registros
         End Property
         Private privateSER As String
 
-        ''' <summary>
-        ''' As in RegC500, SUBSER is backed by privateSUB.
-        ''' </summary>
         Public Property SUBSER() As String
             Get
-                Return privateSUB
+                Return privateSUBSER
             End Get
             Set(ByVal Value As String)
-                privateSUB = Value
+                privateSUBSER = Value
             End Set
         End Property
-        Private privateSUB As String
+        Private privateSUBSER As String
 
         Public Property COD_CONS() As String
             Get
