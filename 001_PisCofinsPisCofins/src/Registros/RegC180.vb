@@ -144,8 +144,8 @@ Public Class RegC180
     ''' </summary>
     Public Function TotItem() As Decimal
         Dim rTotItem = 0D
-        For Each [NODE] In privateC181
-            rTotItem += CType([NODE], RegC181).VL_ITEM
+        For Each item In privateC181
+            rTotItem += item.VL_ITEM
         Next
         Return rTotItem
     End Function

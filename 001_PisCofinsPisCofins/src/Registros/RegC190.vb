@@ -157,8 +157,8 @@ Public Class RegC190
     ''' </summary>
     Public Function TotItem() As Decimal
         Dim rTotItem = 0D
-        For Each [NODE] In privateC191
-            rTotItem += CType([NODE], RegC191).VL_ITEM
+        For Each item In privateC191
+            rTotItem += item.VL_ITEM
         Next
         Return rTotItem
     End Function
