@@ -19,8 +19,6 @@ namespace DalteTia.Basicos
         //Procedimento utilizado para carregar as dlls necessarias para cada integrador
         public static void LoadResource(IxledorFabricante fabricante, bool is64bits)
         {
-            string retorno = null;
-            retorno = Directory.GetCurrentDirectory();
             var assembly = Assembly.GetExecutingAssembly();
 
             // MONTA O CAMINHO DO RECURSO A SER CARREGADO
