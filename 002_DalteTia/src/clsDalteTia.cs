@@ -412,8 +412,7 @@ namespace DalteTia
             stb.Append(@"	</Componente>");
             stb.Append(@"</Integrador>");
 
-            XmlDocument xmlWSResult = new XmlDocument();
-            xmlWSResult = EnviaXmlIntegrador(stb.ToString(), strTrans, "canc");
+            XmlDocument xmlWSResult = EnviaXmlIntegrador(stb.ToString(), strTrans, "canc");
 
             // Takes the first Resposta element; a reply without one throws NullReferenceException
             // rather than the message below.
@@ -524,8 +523,7 @@ namespace DalteTia
             stb.Append(@"	</Componente>");
             stb.Append(@"</Integrador>");
 
-            XmlDocument xmlWSResult = new XmlDocument();
-            xmlWSResult = EnviaXmlIntegrador(stb.ToString(), strTrans, "cfe");
+            XmlDocument xmlWSResult = EnviaXmlIntegrador(stb.ToString(), strTrans, "cfe");
 
             strRetorno = xmlWSResult.DocumentElement.GetElementsByTagName("Resposta").Item(0).InnerText;
             if (strRetorno.Trim() == "") throw new Exception("NFCe em contingência. \nNão foi retornado nenhuma resposta pelo integrador fiscal.");
@@ -639,8 +637,7 @@ namespace DalteTia
             stb.Append(@"	</Componente>");
             stb.Append(@"</Integrador>");
 
-            XmlDocument xmlWSResult = new XmlDocument();
-            xmlWSResult = EnviaXmlIntegrador(stb.ToString(), _numeroSessao, "pag");
+            XmlDocument xmlWSResult = EnviaXmlIntegrador(stb.ToString(), _numeroSessao, "pag");
 
             // An Erro element anywhere in the reply takes precedence over any Resposta; its Valor
             // child must exist or SelectSingleNode returns null and this throws a
@@ -706,8 +703,7 @@ namespace DalteTia
             stb.Append(@"	</Componente>");
             stb.Append(@"</Integrador>");
 
-            XmlDocument xmlWSResult = new XmlDocument();
-            xmlWSResult = EnviaXmlIntegrador(stb.ToString(), _numeroSessao, "conspag");
+            XmlDocument xmlWSResult = EnviaXmlIntegrador(stb.ToString(), _numeroSessao, "conspag");
 
             if (xmlWSResult.DocumentElement.GetElementsByTagName("Erro").Count > 0)
             {
@@ -820,8 +816,7 @@ namespace DalteTia
             stb.Append(@"	</Componente>");
             stb.Append(@"</Integrador>");
 
-            XmlDocument xmlWSResult = new XmlDocument();
-            xmlWSResult = EnviaXmlIntegrador(stb.ToString(), _numeroSessao, "respfisc");
+            XmlDocument xmlWSResult = EnviaXmlIntegrador(stb.ToString(), _numeroSessao, "respfisc");
 
             if (xmlWSResult.DocumentElement.GetElementsByTagName("Erro").Count > 0)
             {
@@ -937,8 +932,7 @@ namespace DalteTia
             stb.Append(@"	</Componente>");
             stb.Append(@"</Integrador>");
 
-            XmlDocument xmlWSResult = new XmlDocument();
-            xmlWSResult = EnviaXmlIntegrador(stb.ToString(), _numeroSessao, "stspag");
+            XmlDocument xmlWSResult = EnviaXmlIntegrador(stb.ToString(), _numeroSessao, "stspag");
 
             if (xmlWSResult.DocumentElement.GetElementsByTagName("Erro").Count > 0)
             {
