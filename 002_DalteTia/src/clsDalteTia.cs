@@ -181,7 +181,7 @@ namespace DalteTia
                 ArqConv = objReader.ReadToEnd();
                 objReader.Close();
 
-                strRetorno = _ixledorSAT.EnviarDadosVenda(ArqConv.ToString());
+                strRetorno = _ixledorSAT.EnviarDadosVenda(ArqConv);
                 if (strRetorno.Trim() != "")
                 {
                     string[] mtzRetorno = strRetorno.Split('|');
@@ -263,7 +263,7 @@ namespace DalteTia
         string LeRetorno(string[] mtzRetorno, int intCol)
         {
             string strRetorno = string.Empty;
-            if (mtzRetorno.Length > intCol) strRetorno = mtzRetorno[intCol].ToString();
+            if (mtzRetorno.Length > intCol) strRetorno = mtzRetorno[intCol];
             return strRetorno;
         }
 
