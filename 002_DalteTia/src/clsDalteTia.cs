@@ -427,7 +427,7 @@ namespace DalteTia
                 throw new Exception("Não foi possível emitir o cancelamento da NFCe. \nRetorno do Integrador: " + LeRetorno(mtzResp, 6));
             }
 
-            cteXmlRetConsReciCTe = DalteTia.Basicos.clsFuncoes.Base64Decode(LeRetorno(mtzResp, 6));
+            cteXmlRetConsReciCTe = clsFuncoes.Base64Decode(LeRetorno(mtzResp, 6));
 
             return cteXmlRetConsReciCTe;
         }
@@ -534,7 +534,7 @@ namespace DalteTia
                 throw new Exception("Não foi possível emitir a NFCe. \nRetorno do Integrador: " + LeRetorno(mtzResp, 6));
             }
 
-            cteXmlRetConsReciCTe = DalteTia.Basicos.clsFuncoes.Base64Decode(LeRetorno(mtzResp, 6));
+            cteXmlRetConsReciCTe = clsFuncoes.Base64Decode(LeRetorno(mtzResp, 6));
 
             return cteXmlRetConsReciCTe;
         }
