@@ -278,7 +278,7 @@ namespace DalteTia
 
             if (File.Exists(strDirXmlLote)) File.Delete(strDirXmlLote);
 
-            emp.CNPJSoftwareHouse = clsFuncoes.LimpaNumeros(this.CNPJSoftwareHouse); ;
+            emp.CNPJSoftwareHouse = clsFuncoes.LimpaNumeros(this.CNPJSoftwareHouse);
             emp.SignACSAT = this.SignAC;
             emp.CodigoAtivacaoSAT = this.CodigoAtivacao;
             emp.NumeroCaixa = string.Format("{0:000}", this.CodigoCaixa);
