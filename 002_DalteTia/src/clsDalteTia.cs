@@ -322,9 +322,9 @@ namespace DalteTia
             StringBuilder stb = new StringBuilder();
             XmlDocument xd = new XmlDocument();
 
-            string cteXmlRetConsReciCTe = "";
+            string strXmlRetorno = "";
             string strEnvio = "";
-            string strChaveCTe = "";
+            string strChaveNFCe = "";
             string strAutorizador = "";
             string strTrans = "";
             string strVersao = "";
@@ -361,7 +361,7 @@ namespace DalteTia
             strVersao = "4.00";
 
             _CodigoUF = _cUF;
-            strChaveCTe = chNF;
+            strChaveNFCe = chNF;
 
             // dhEmi is parsed with the current culture; a string in another format throws
             // FormatException.
@@ -397,7 +397,7 @@ namespace DalteTia
             stb.Append(@"				</Parametro>");
             stb.Append(@"				<Parametro>");
             stb.Append(@"					<Nome>NumeroNFCe</Nome>");
-            stb.Append(@"					<Valor>" + strChaveCTe + @"</Valor>");
+            stb.Append(@"					<Valor>" + strChaveNFCe + @"</Valor>");
             stb.Append(@"				</Parametro>");
             stb.Append(@"				<Parametro>");
             stb.Append(@"					<Nome>DataHoraNFCeGerado</Nome>");
@@ -427,9 +427,9 @@ namespace DalteTia
                 throw new Exception("Não foi possível emitir o cancelamento da NFCe. \nRetorno do Integrador: " + LeRetorno(mtzResp, 6));
             }
 
-            cteXmlRetConsReciCTe = clsFuncoes.Base64Decode(LeRetorno(mtzResp, 6));
+            strXmlRetorno = clsFuncoes.Base64Decode(LeRetorno(mtzResp, 6));
 
-            return cteXmlRetConsReciCTe;
+            return strXmlRetorno;
         }
         #endregion
         #region EnviarCFeContingencia
@@ -443,9 +443,9 @@ namespace DalteTia
 
             XmlDocument xd = new XmlDocument();
 
-            string cteXmlRetConsReciCTe = "";
+            string strXmlRetorno = "";
             string strEnvio = "";
-            string strChaveCTe = "";
+            string strChaveNFCe = "";
             string strAutorizador = "";
             string strTrans = "";
             string strVersao = "";
@@ -474,7 +474,7 @@ namespace DalteTia
             strVersao = "4.00";
 
             _CodigoUF = _cUF;
-            strChaveCTe = chNF;
+            strChaveNFCe = chNF;
 
             DateTime dtAux = Convert.ToDateTime(dhEmi);
             string strDataEmissao = string.Format("{0:yyyyMMddHHmmss}", dtAux);
@@ -504,7 +504,7 @@ namespace DalteTia
             stb.Append(@"				</Parametro>");
             stb.Append(@"				<Parametro>");
             stb.Append(@"					<Nome>NumeroNFCe</Nome>");
-            stb.Append(@"					<Valor>" + strChaveCTe + @"</Valor>");
+            stb.Append(@"					<Valor>" + strChaveNFCe + @"</Valor>");
             stb.Append(@"				</Parametro>");
             stb.Append(@"				<Parametro>");
             stb.Append(@"					<Nome>DataHoraNFCeGerado</Nome>");
@@ -534,9 +534,9 @@ namespace DalteTia
                 throw new Exception("Não foi possível emitir a NFCe. \nRetorno do Integrador: " + LeRetorno(mtzResp, 6));
             }
 
-            cteXmlRetConsReciCTe = clsFuncoes.Base64Decode(LeRetorno(mtzResp, 6));
+            strXmlRetorno = clsFuncoes.Base64Decode(LeRetorno(mtzResp, 6));
 
-            return cteXmlRetConsReciCTe;
+            return strXmlRetorno;
         }
         #endregion
         #region EnviarPagamento
