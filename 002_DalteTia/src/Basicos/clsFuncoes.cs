@@ -12,7 +12,7 @@ namespace DalteTia.Basicos
 {
     /// <summary>
     /// Static helpers for the fiscal integration; every method here throws on a null argument
-    /// instead of treating it as empty.
+    /// instead of treating it as empty, except IsNumeric, which gives false for null.
     /// </summary>
     internal class clsFuncoes
     {
