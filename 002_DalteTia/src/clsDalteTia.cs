@@ -181,7 +181,7 @@ namespace DalteTia
                 ArqConv = objReader.ReadToEnd();
                 objReader.Close();
 
-                strRetorno = _ixledorSAT.EnviarDadosVenda(ArqConv.ToString());
+                strRetorno = _ixledorSAT.EnviarDadosVenda(ArqConv);
                 if (strRetorno.Trim() != "")
                 {
                     string[] mtzRetorno = strRetorno.Split('|');
@@ -263,7 +263,7 @@ namespace DalteTia
         string LeRetorno(string[] mtzRetorno, int intCol)
         {
             string strRetorno = string.Empty;
-            if (mtzRetorno.Length > intCol) strRetorno = mtzRetorno[intCol].ToString();
+            if (mtzRetorno.Length > intCol) strRetorno = mtzRetorno[intCol];
             return strRetorno;
         }
 
@@ -278,7 +278,7 @@ namespace DalteTia
 
             if (File.Exists(strDirXmlLote)) File.Delete(strDirXmlLote);
 
-            emp.CNPJSoftwareHouse = clsFuncoes.LimpaNumeros(this.CNPJSoftwareHouse); ;
+            emp.CNPJSoftwareHouse = clsFuncoes.LimpaNumeros(this.CNPJSoftwareHouse);
             emp.SignACSAT = this.SignAC;
             emp.CodigoAtivacaoSAT = this.CodigoAtivacao;
             emp.NumeroCaixa = string.Format("{0:000}", this.CodigoCaixa);
@@ -322,9 +322,9 @@ namespace DalteTia
             StringBuilder stb = new StringBuilder();
             XmlDocument xd = new XmlDocument();
 
-            string cteXmlRetConsReciCTe = "";
+            string strXmlRetorno = "";
             string strEnvio = "";
-            string strChaveCTe = "";
+            string strChaveNFCe = "";
             string strAutorizador = "";
             string strTrans = "";
             string strVersao = "";
@@ -361,7 +361,7 @@ namespace DalteTia
             strVersao = "4.00";
 
             _CodigoUF = _cUF;
-            strChaveCTe = chNF;
+            strChaveNFCe = chNF;
 
             // dhEmi is parsed with the current culture; a string in another format throws
             // FormatException.
@@ -397,7 +397,7 @@ namespace DalteTia
             stb.Append(@"				</Parametro>");
             stb.Append(@"				<Parametro>");
             stb.Append(@"					<Nome>NumeroNFCe</Nome>");
-            stb.Append(@"					<Valor>" + strChaveCTe + @"</Valor>");
+            stb.Append(@"					<Valor>" + strChaveNFCe + @"</Valor>");
             stb.Append(@"				</Parametro>");
             stb.Append(@"				<Parametro>");
             stb.Append(@"					<Nome>DataHoraNFCeGerado</Nome>");
@@ -412,8 +412,7 @@ namespace DalteTia
             stb.Append(@"	</Componente>");
             stb.Append(@"</Integrador>");
 
-            XmlDocument xmlWSResult = new XmlDocument();
-            xmlWSResult = EnviaXmlIntegrador(stb.ToString(), strTrans, "canc");
+            XmlDocument xmlWSResult = EnviaXmlIntegrador(stb.ToString(), strTrans, "canc");
 
             // Takes the first Resposta element; a reply without one throws NullReferenceException
             // rather than the message below.
@@ -428,9 +427,9 @@ namespace DalteTia
                 throw new Exception("Não foi possível emitir o cancelamento da NFCe. \nRetorno do Integrador: " + LeRetorno(mtzResp, 6));
             }
 
-            cteXmlRetConsReciCTe = DalteTia.Basicos.clsFuncoes.Base64Decode(LeRetorno(mtzResp, 6));
+            strXmlRetorno = clsFuncoes.Base64Decode(LeRetorno(mtzResp, 6));
 
-            return cteXmlRetConsReciCTe;
+            return strXmlRetorno;
         }
         #endregion
         #region EnviarCFeContingencia
@@ -444,9 +443,9 @@ namespace DalteTia
 
             XmlDocument xd = new XmlDocument();
 
-            string cteXmlRetConsReciCTe = "";
+            string strXmlRetorno = "";
             string strEnvio = "";
-            string strChaveCTe = "";
+            string strChaveNFCe = "";
             string strAutorizador = "";
             string strTrans = "";
             string strVersao = "";
@@ -475,7 +474,7 @@ namespace DalteTia
             strVersao = "4.00";
 
             _CodigoUF = _cUF;
-            strChaveCTe = chNF;
+            strChaveNFCe = chNF;
 
             DateTime dtAux = Convert.ToDateTime(dhEmi);
             string strDataEmissao = string.Format("{0:yyyyMMddHHmmss}", dtAux);
@@ -505,7 +504,7 @@ namespace DalteTia
             stb.Append(@"				</Parametro>");
             stb.Append(@"				<Parametro>");
             stb.Append(@"					<Nome>NumeroNFCe</Nome>");
-            stb.Append(@"					<Valor>" + strChaveCTe + @"</Valor>");
+            stb.Append(@"					<Valor>" + strChaveNFCe + @"</Valor>");
             stb.Append(@"				</Parametro>");
             stb.Append(@"				<Parametro>");
             stb.Append(@"					<Nome>DataHoraNFCeGerado</Nome>");
@@ -524,8 +523,7 @@ namespace DalteTia
             stb.Append(@"	</Componente>");
             stb.Append(@"</Integrador>");
 
-            XmlDocument xmlWSResult = new XmlDocument();
-            xmlWSResult = EnviaXmlIntegrador(stb.ToString(), strTrans, "cfe");
+            XmlDocument xmlWSResult = EnviaXmlIntegrador(stb.ToString(), strTrans, "cfe");
 
             strRetorno = xmlWSResult.DocumentElement.GetElementsByTagName("Resposta").Item(0).InnerText;
             if (strRetorno.Trim() == "") throw new Exception("NFCe em contingência. \nNão foi retornado nenhuma resposta pelo integrador fiscal.");
@@ -536,9 +534,9 @@ namespace DalteTia
                 throw new Exception("Não foi possível emitir a NFCe. \nRetorno do Integrador: " + LeRetorno(mtzResp, 6));
             }
 
-            cteXmlRetConsReciCTe = DalteTia.Basicos.clsFuncoes.Base64Decode(LeRetorno(mtzResp, 6));
+            strXmlRetorno = clsFuncoes.Base64Decode(LeRetorno(mtzResp, 6));
 
-            return cteXmlRetConsReciCTe;
+            return strXmlRetorno;
         }
         #endregion
         #region EnviarPagamento
@@ -639,8 +637,7 @@ namespace DalteTia
             stb.Append(@"	</Componente>");
             stb.Append(@"</Integrador>");
 
-            XmlDocument xmlWSResult = new XmlDocument();
-            xmlWSResult = EnviaXmlIntegrador(stb.ToString(), _numeroSessao, "pag");
+            XmlDocument xmlWSResult = EnviaXmlIntegrador(stb.ToString(), _numeroSessao, "pag");
 
             // An Erro element anywhere in the reply takes precedence over any Resposta; its Valor
             // child must exist or SelectSingleNode returns null and this throws a
@@ -706,8 +703,7 @@ namespace DalteTia
             stb.Append(@"	</Componente>");
             stb.Append(@"</Integrador>");
 
-            XmlDocument xmlWSResult = new XmlDocument();
-            xmlWSResult = EnviaXmlIntegrador(stb.ToString(), _numeroSessao, "conspag");
+            XmlDocument xmlWSResult = EnviaXmlIntegrador(stb.ToString(), _numeroSessao, "conspag");
 
             if (xmlWSResult.DocumentElement.GetElementsByTagName("Erro").Count > 0)
             {
@@ -820,8 +816,7 @@ namespace DalteTia
             stb.Append(@"	</Componente>");
             stb.Append(@"</Integrador>");
 
-            XmlDocument xmlWSResult = new XmlDocument();
-            xmlWSResult = EnviaXmlIntegrador(stb.ToString(), _numeroSessao, "respfisc");
+            XmlDocument xmlWSResult = EnviaXmlIntegrador(stb.ToString(), _numeroSessao, "respfisc");
 
             if (xmlWSResult.DocumentElement.GetElementsByTagName("Erro").Count > 0)
             {
@@ -937,8 +932,7 @@ namespace DalteTia
             stb.Append(@"	</Componente>");
             stb.Append(@"</Integrador>");
 
-            XmlDocument xmlWSResult = new XmlDocument();
-            xmlWSResult = EnviaXmlIntegrador(stb.ToString(), _numeroSessao, "stspag");
+            XmlDocument xmlWSResult = EnviaXmlIntegrador(stb.ToString(), _numeroSessao, "stspag");
 
             if (xmlWSResult.DocumentElement.GetElementsByTagName("Erro").Count > 0)
             {

@@ -12,15 +12,13 @@ namespace DalteTia.Basicos
 {
     /// <summary>
     /// Static helpers for the fiscal integration; every method here throws on a null argument
-    /// instead of treating it as empty.
+    /// instead of treating it as empty, except IsNumeric, which gives false for null.
     /// </summary>
     internal class clsFuncoes
     {
         //Procedimento utilizado para carregar as dlls necessarias para cada integrador
         public static void LoadResource(IxledorFabricante fabricante, bool is64bits)
         {
-            string retorno = null;
-            retorno = Directory.GetCurrentDirectory();
             var assembly = Assembly.GetExecutingAssembly();
 
             // MONTA O CAMINHO DO RECURSO A SER CARREGADO
