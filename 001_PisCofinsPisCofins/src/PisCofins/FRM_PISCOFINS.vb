@@ -78,7 +78,7 @@ Public Class FRM_PISCOFINS
     ''' ORDEM_LST_FILIAL order.
     ''' </summary>
     Private Sub CarregaListaFilial(ByVal Cd_Grp_Econ As String)
-        Dim Cod_Desc_Cta_Pag As String = ""
+        Dim Aliquota As String = ""
         Dim tabela As String = "PRC_FILIAL, PRC_GRP_ECON_PRC_FILIAL"
         Criterio = "PRC_FILIAL.CD_EMP = PRC_GRP_ECON_PRC_FILIAL.CD_EMP "
         Criterio &= " And PRC_FILIAL.CD_FILIAL = PRC_GRP_ECON_PRC_FILIAL.CD_FILIAL "
@@ -94,18 +94,18 @@ Public Class FRM_PISCOFINS
         AtividadeFilial = CInt(Val(ValorcampoTabela(tabela, " ISNULL(TP_REGIME_APURAC_PIS_COFINS,0) TP_REGIME_APURAC_PIS_COFINS ", Criterio)))
         LBL_ALIQ_PIS.Text = "" : LBL_ALIQ_COFINS.Text = ""
         If AtividadeFilial = 1 Then
-            Cod_Desc_Cta_Pag = ValorcampoTabela("GLB_IMPOSTOS", " PERC_IMP ", "TIPO_IMPOSTO = 32")
+            Aliquota = ValorcampoTabela("GLB_IMPOSTOS", " PERC_IMP ", "TIPO_IMPOSTO = 32")
             ' An empty lookup becomes a rate of 0 instead of failing in CDbl.
-            AliqPis = CDbl(IIf(Cod_Desc_Cta_Pag = "", 0, Cod_Desc_Cta_Pag))
-            Cod_Desc_Cta_Pag = ValorcampoTabela("GLB_IMPOSTOS", " PERC_IMP ", "TIPO_IMPOSTO =33")
-            AliqCofins = CDbl(IIf(Cod_Desc_Cta_Pag = "", 0, Cod_Desc_Cta_Pag))
+            AliqPis = CDbl(IIf(Aliquota = "", 0, Aliquota))
+            Aliquota = ValorcampoTabela("GLB_IMPOSTOS", " PERC_IMP ", "TIPO_IMPOSTO =33")
+            AliqCofins = CDbl(IIf(Aliquota = "", 0, Aliquota))
             LBL_ALIQ_PIS.Text = "Alíquota Pis Cumulativo = " & Double.Parse(AliqPis).ToString("0.00")
             LBL_ALIQ_COFINS.Text = "Alíquota Cofins Cumulativo = " & Double.Parse(AliqCofins).ToString("0.00")
         Else
-            Cod_Desc_Cta_Pag = ValorcampoTabela("GLB_IMPOSTOS", " PERC_IMP ", "TIPO_IMPOSTO = 1")
-            AliqPis = CDbl(IIf(Cod_Desc_Cta_Pag = "", 0, Cod_Desc_Cta_Pag))
-            Cod_Desc_Cta_Pag = ValorcampoTabela("GLB_IMPOSTOS", " PERC_IMP ", "TIPO_IMPOSTO =2")
-            AliqCofins = CDbl(IIf(Cod_Desc_Cta_Pag = "", 0, Cod_Desc_Cta_Pag))
+            Aliquota = ValorcampoTabela("GLB_IMPOSTOS", " PERC_IMP ", "TIPO_IMPOSTO = 1")
+            AliqPis = CDbl(IIf(Aliquota = "", 0, Aliquota))
+            Aliquota = ValorcampoTabela("GLB_IMPOSTOS", " PERC_IMP ", "TIPO_IMPOSTO =2")
+            AliqCofins = CDbl(IIf(Aliquota = "", 0, Aliquota))
             LBL_ALIQ_PIS.Text = "Alíquota Pis Não Cumulativo = " & Double.Parse(AliqPis).ToString("0.00")
             LBL_ALIQ_COFINS.Text = "Alíquota Cofins Não Cumulativo = " & Double.Parse(AliqCofins).ToString("0.00")
         End If
