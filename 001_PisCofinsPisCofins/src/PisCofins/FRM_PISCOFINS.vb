@@ -66,8 +66,6 @@ Public Class FRM_PISCOFINS
     ''' Only groups with STS_GRP_ECON = 0 are listed.
     ''' </summary>
     Private Sub CarregaListaGrp()
-        Dim TabName As String = ""
-        Dim Cod_Desc_Cta_Pag As String = ""
         Dim tabela As String = "PRC_GRP_ECON "
         Criterio = "PRC_GRP_ECON.STS_GRP_ECON = 0"
         CarregaLista(LST_GRP_ECON, tabela, "NM_GRP_ECON", "CD_GRP_ECON", Criterio, "CD_GRP_ECON", True, False)
@@ -117,36 +115,18 @@ Public Class FRM_PISCOFINS
     ''' </summary>
     Private Sub CMD_GERAR_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CMD_GERAR.Click
         Dim IndMov As Boolean
-        Dim DadosZ As String
-        Dim DadosAno As String
-        Dim DiaIni As Date
         Dim CodFil As String = ""
-        Dim coflia As Integer
-        Dim DtInic As Date
         Dim Coob As Object
-        Dim Cotit As Object
         Dim Ds As New DataSet
-        Dim Obs As Object = Nothing
         Dim Sql_ As String
-        Dim DsUltMovF120, Ds_Pis_CofinsFil, DsCta, DTsTrib, Rs_F130, TabMovF120 As DataSet
-        Dim TtEcf As String = ""
-        Dim Numero As String = ""
-        Dim VlrCtl As String = ""
-        Dim varClausWhere As String = ""
-        Dim VarC100InineNaiF As String = ""
-        Dim ContadorReg As Integer
-        Dim ContadorNota As Integer
-        Dim DiaFim As Date
         ' The form stays disabled while generating. Every exit path must set Me.Enabled back to
         ' True.
         Me.Enabled = False
-        DtInic = Date.Now
-        DiaIni = Date.Now
         Cronometro = New System.Diagnostics.Stopwatch()
         ' The timer starts before validation, but the label only changes while Cronometro is
         ' running, which starts after validation passes.
         Timer1.Enabled = True
-        Dim Rs_Fil, Rs_C, DsAgrup, Ds_CFOP As DataSet
+        Dim Rs_Fil, Rs_C, DsAgrup As DataSet
         Dim ct As Integer
         Dim FilialAtual As String = ""
         Sped.Clear()
@@ -159,10 +139,8 @@ Public Class FRM_PISCOFINS
         ' of branch codes.
         CodFil = ItensSelecionadosLista(LST_FILIAIS)
 
-        Rs_Fil = New DataSet : Rs_C = New DataSet : DsAgrup = New DataSet : Ds_CFOP = New DataSet
-        ContadorReg = 0 : ContadorNota = 0
+        Rs_Fil = New DataSet : Rs_C = New DataSet : DsAgrup = New DataSet
         FilialAtual = ""
-        coflia = 0
         MsgDisplay2("Pesquisando Filiais com movimento no período...")
         AgrupaFiliais = 0
         ' Periods ending on or before 31/10/2017 produce no 0500 records, and CodCta is left
@@ -655,7 +633,6 @@ Public Class FRM_PISCOFINS
 
         ''/* Inicio Bloco F */
         Dim sqlF As String = ""
-        VarC100InineNaiF = ""
 
         sqlF = " SELECT DISTINCT CTB_EFD_F100.CD_FILIAL , CGC "
         sqlF &= " FROM CTB_EFD_F100 INNER JOIN PRC_FILIAL ON "
@@ -704,7 +681,6 @@ Public Class FRM_PISCOFINS
                 ' branches are grouped.
                 Coob.COD_FILIAL = Rs_Fil.Tables(0).Rows(cFL)("CD_FILIAL")
                 RegSped.F010.Add(Coob)
-                VarC100InineNaiF = RetiraCaracteresEspeciais(CStr(Rs_Fil.Tables(0).Rows(cFL)("CGC")))
 
                 Call Notas_Bloco_F_100(FilialAtual, Date.Parse(MSK_FT_INI.Text), Date.Parse(MSK_DT_FIM.Text))
                 Call Notas_Bloco_F_120(FilialAtual, Date.Parse(MSK_FT_INI.Text), Date.Parse(MSK_DT_FIM.Text))
@@ -865,7 +841,6 @@ Public Class FRM_PISCOFINS
 
         MsgDisplay2("Consulta Filiais concluída.")
         Call ValorContador(0, 0)
-        DadosZ = "" : DadosZ = MSK_DT_FIM.Text
         MsgDisplay2("Arquivo gerado com sucesso.")
         ' The path shown is rebuilt from NomeFilial and the start month and year. It is not read
         ' back from the file that was written.
