@@ -110,7 +110,7 @@ Module Conexao
             Dim DataDBase As String
 
             DataDBase = PegaStrDoIni("Banco de Dados", "Data Banco", PathNomeArquivoINI & NomeArquivoINI)
-            DataDBase = DataDBase.ToString.Replace("mm", "MM")
+            DataDBase = DataDBase.Replace("mm", "MM")
 
             Select Case UCase(TipoDB)
                 Case "DB2"
@@ -237,10 +237,10 @@ Module Conexao
             Dim DataDBase As String
 
             DataDBase = PegaStrDoIni("Banco de Dados", "Data Banco", PathNomeArquivoINI & NomeArquivoINI)
-            DataDBase = DataDBase.ToString.Replace("mm", "MM")
+            DataDBase = DataDBase.Replace("mm", "MM")
 
-            Variaveis.NomeServer = NomeServer.ToString()
-            Variaveis.Nomebanco = NomeBancoAux.ToString()
+            Variaveis.NomeServer = NomeServer
+            Variaveis.Nomebanco = NomeBancoAux
 
             Select Case UCase(TipoDB)
                 Case "DB2"
@@ -290,8 +290,8 @@ Module Conexao
                     ChrConcat = "||"
 
                 Case "POSTGRESQL"
-                    strConexao = "SERVER=" & NomeServer.ToString & ";DATABASE=" & NomeBanco.ToString & ";USER ID=" + UserName.ToString + ";PASSWORD=" + Password.ToString + ";"
-                    strConexao = "Server=" & NomeServer.ToString & ";Port=5432;User Id=" & UserName.ToString & ";Password=" & Password & ";Database=" & NomeBanco & ";Timeout = 1024; CommandTimeout = 1024; Pooling = False;SyncNotification = True; "
+                    strConexao = "SERVER=" & NomeServer & ";DATABASE=" & NomeBanco & ";USER ID=" + UserName + ";PASSWORD=" + Password + ";"
+                    strConexao = "Server=" & NomeServer & ";Port=5432;User Id=" & UserName & ";Password=" & Password & ";Database=" & NomeBanco & ";Timeout = 1024; CommandTimeout = 1024; Pooling = False;SyncNotification = True; "
 
 
                     strConexao = "Server=localhost;Port=5433;Database=sped;User Id=postgres;Password=<password>;"
@@ -370,12 +370,12 @@ RetornaRegistro:
                     ex.Data.Clear()
                     GoTo RetornaRegistro
                 Else
-                    Critica(ex.Message.ToString)
+                    Critica(ex.Message)
                     Exit Function
                 End If
             End If
 
-            Critica(ex.Message.ToString)
+            Critica(ex.Message)
 
             Exit Function
         End Try
@@ -418,12 +418,12 @@ RetornaRegistro:
                     ex.Data.Clear()
                     GoTo RetornaRegistro
                 Else
-                    Critica(ex.Message.ToString)
+                    Critica(ex.Message)
                     Exit Function
                 End If
             End If
 
-            Critica(ex.Message.ToString)
+            Critica(ex.Message)
 
             Exit Function
         End Try
@@ -484,12 +484,12 @@ RetornaRegistro:
                     ex.Data.Clear()
                     GoTo RetornaRegistro
                 Else
-                    Critica(ex.Message.ToString)
+                    Critica(ex.Message)
                     Exit Function
                 End If
             End If
 
-            Critica(ex.Message.ToString)
+            Critica(ex.Message)
 
             Exit Function
         End Try
@@ -533,12 +533,12 @@ ValorcampoTabela:
                     ex.Data.Clear()
                     GoTo ValorcampoTabela
                 Else
-                    Critica(ex.Message.ToString)
+                    Critica(ex.Message)
                     Exit Function
                 End If
             End If
 
-            Critica(ex.Message.ToString)
+            Critica(ex.Message)
             Exit Function
         End Try
 
@@ -562,7 +562,7 @@ ValorcampoTabela:
 
             Sql = "Select TO_CHAR(CURRENT_TIMESTAMP, " & ChrData & FormData & ChrData & ") AS DATA"
             If RetornaRegistro(drc, Sql) = True Then
-                Data = CStr(drc.Tables(0).Rows(0).Item(0).ToString)
+                Data = drc.Tables(0).Rows(0).Item(0).ToString
             Else
                 Data = Today
             End If
@@ -587,9 +587,9 @@ ValorcampoTabela:
             End If
         Else
             If Len(Hora) <= 8 Then
-                Retorna_Hora = ChrHora & DateTime.Parse(Today & " " & CStr(Hora)).ToString("MM/dd/yyyy HH:mm:ss") & ChrHora
+                Retorna_Hora = ChrHora & DateTime.Parse(Today & " " & Hora).ToString("MM/dd/yyyy HH:mm:ss") & ChrHora
             Else
-                Retorna_Hora = ChrHora & DateTime.Parse(CStr(Hora)).ToString("MM/dd/yyyy HH:mm:ss") & ChrHora
+                Retorna_Hora = ChrHora & DateTime.Parse(Hora).ToString("MM/dd/yyyy HH:mm:ss") & ChrHora
             End If
         End If
     End Function

@@ -97,15 +97,15 @@ Public Class FRM_PISCOFINS
             AliqPis = CDbl(IIf(Aliquota = "", 0, Aliquota))
             Aliquota = ValorcampoTabela("GLB_IMPOSTOS", " PERC_IMP ", "TIPO_IMPOSTO =33")
             AliqCofins = CDbl(IIf(Aliquota = "", 0, Aliquota))
-            LBL_ALIQ_PIS.Text = "Alíquota Pis Cumulativo = " & Double.Parse(AliqPis).ToString("0.00")
-            LBL_ALIQ_COFINS.Text = "Alíquota Cofins Cumulativo = " & Double.Parse(AliqCofins).ToString("0.00")
+            LBL_ALIQ_PIS.Text = "Alíquota Pis Cumulativo = " & AliqPis.ToString("0.00")
+            LBL_ALIQ_COFINS.Text = "Alíquota Cofins Cumulativo = " & AliqCofins.ToString("0.00")
         Else
             Aliquota = ValorcampoTabela("GLB_IMPOSTOS", " PERC_IMP ", "TIPO_IMPOSTO = 1")
             AliqPis = CDbl(IIf(Aliquota = "", 0, Aliquota))
             Aliquota = ValorcampoTabela("GLB_IMPOSTOS", " PERC_IMP ", "TIPO_IMPOSTO =2")
             AliqCofins = CDbl(IIf(Aliquota = "", 0, Aliquota))
-            LBL_ALIQ_PIS.Text = "Alíquota Pis Não Cumulativo = " & Double.Parse(AliqPis).ToString("0.00")
-            LBL_ALIQ_COFINS.Text = "Alíquota Cofins Não Cumulativo = " & Double.Parse(AliqCofins).ToString("0.00")
+            LBL_ALIQ_PIS.Text = "Alíquota Pis Não Cumulativo = " & AliqPis.ToString("0.00")
+            LBL_ALIQ_COFINS.Text = "Alíquota Cofins Não Cumulativo = " & AliqCofins.ToString("0.00")
         End If
     End Sub
 

@@ -136,7 +136,7 @@ Module Funcoes
                     If virgula = True Then
                         temp = temp + ","
                     End If
-                    temp = temp & itemLista.Item(.Item(i)).Key.ToString
+                    temp = temp & itemLista.Item(.Item(i)).Key
                     virgula = True
                 Next i
             End If

@@ -35,7 +35,7 @@ Module MdApi
     End Function
 
     Public Sub Critica(ByVal Msg As String)
-        MsgBox(Msg.ToString(), vbCritical, Sistema.ToString + " Advertencia")
+        MsgBox(Msg, vbCritical, Sistema + " Advertencia")
     End Sub
 End Module
 End Namespace
