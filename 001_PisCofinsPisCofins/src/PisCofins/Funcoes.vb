@@ -126,7 +126,7 @@ Module Funcoes
         Dim i As Integer
         Dim temp = ""
         Dim virgula As Boolean
-        Dim itemLista As List(Of KeyValuePair(Of String, String)) = New List(Of KeyValuePair(Of String, String))()
+        Dim itemLista As List(Of KeyValuePair(Of String, String))
 
         itemLista = lst.DataSource
 
