@@ -237,8 +237,8 @@ Partial Module Dados
             " (SELECT SUM(I.VLR_TOT_IT) FROM PDV_VD V INNER JOIN PDV_VD_IT I ON V.CD_EMP = I.CD_EMP AND V.CD_FILIAL = I.CD_FILIAL AND V.CD_VD = I.CD_VD AND V.DT_VD = I.DT_VD" &
             " WHERE V.CD_EMP = 1 AND V.CD_FILIAL IN ( " & CodFil & ") AND V.ST_VD = 0 AND V.DT_VD BETWEEN @DtIni AND @DtFim) PDV"
         RetornaRegistro(Ds, Sql, ParametrosBloco0(DtIni, DtFim))
-        Dim Val = Function(c As String) If(Ds.Tables.Count = 0 OrElse IsDBNull(Ds.Tables(0).Rows(0)(c)), 0D, CDec(Ds.Tables(0).Rows(0)(c)))
-        Dim RecA As Decimal = Val("A"), RecC As Decimal = Val("C") + Val("PDV")
+        Dim Receita = Function(c As String) If(Ds.Tables.Count = 0 OrElse IsDBNull(Ds.Tables(0).Rows(0)(c)), 0D, CDec(Ds.Tables(0).Rows(0)(c)))
+        Dim RecA As Decimal = Receita("A"), RecC As Decimal = Receita("C") + Receita("PDV")
         RegSped.R0900 = New Registros.Reg0900 With {.REC_TOTAL_BLOCO_A = RecA.ToString("0.00"), .REC_NRB_BLOCO_A = "0,00",
             .REC_TOTAL_BLOCO_C = RecC.ToString("0.00"), .REC_NRB_BLOCO_C = "0,00", .REC_TOTAL_BLOCO_D = "0,00", .REC_NRB_BLOCO_D = "0,00",
             .REC_TOTAL_BLOCO_F = "0,00", .REC_NRB_BLOCO_F = "0,00", .REC_TOTAL_BLOCO_I = "0,00", .REC_NRB_BLOCO_I = "0,00",
