@@ -1,7 +1,7 @@
 Imports PisCofins.PisCofins
 Namespace Global.PisCofins
 ''' <summary>
-''' Field type codes used when writing the export's fields.
+''' Types of the query parameters (Parametros) that RetornaRegistro binds.
 ''' </summary>
 Public Enum TipoCampos
     NumeroInt
