@@ -43,7 +43,7 @@ Public Class Bloco0Tests
     Private Shared Function GeraArquivo() As String()
         Dim Caminho = IO.Path.Combine("C:", "SpedPisCofins", "SpedContribuicoes_loja 41_03_2024.txt")
         UI(Sub()
-               Form.MSK_FT_INI.Text = Ini : Form.MSK_DT_FIM.Text = Fim
+               Form.MSK_DT_INI.Text = Ini : Form.MSK_DT_FIM.Text = Fim
                Dim Sped As New SpedPisCofins
                Contador0150 = 0 : Contador0200 = 0 : Contador0400 = 0 : Contador0500 = 0
                CodCta = "" : CodCtaReduzida = False
@@ -161,7 +161,7 @@ Public Class Bloco0Tests
     <Fact>
     Public Sub Registro0900_com_as_receitas_do_periodo()
         UI(Sub()
-               Form.MSK_FT_INI.Text = Ini : Form.MSK_DT_FIM.Text = Fim
+               Form.MSK_DT_INI.Text = Ini : Form.MSK_DT_FIM.Text = Fim
                RegSped = New Escrituracao_PisCofins_Digital()
                Empresa(1, CDate(Fim), "41")
                GeraRegistro0900("41", CDate(Ini), CDate(Fim))

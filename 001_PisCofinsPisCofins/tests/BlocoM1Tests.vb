@@ -188,7 +188,7 @@ Public Class BlocoM1Tests
                Form.LST_GRP_ECON.SelectedValue = "1"
                Form.CHK_GRP_ECON.Checked = False
                Form.CHK_GRP_ECON.Checked = True
-               Form.MSK_FT_INI.Text = Ini : Form.MSK_DT_FIM.Text = DtFim
+               Form.MSK_DT_INI.Text = Ini : Form.MSK_DT_FIM.Text = DtFim
                Form.CMD_GERAR.PerformClick()
                Textos = {Form.LBL_FILIAL.Text, Form.LBL_MSG.Text}
            End Sub)

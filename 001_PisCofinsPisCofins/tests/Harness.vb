@@ -86,7 +86,7 @@ Public Module Harness
     Public Function Escreve(ByVal Ini As String, ByVal DtFim As String, ByVal Gera As Action(Of SpedPisCofins)) As String()
         Dim Caminho = IO.Path.GetTempFileName()
         UI(Sub()
-               Form.MSK_FT_INI.Text = Ini : Form.MSK_DT_FIM.Text = DtFim
+               Form.MSK_DT_INI.Text = Ini : Form.MSK_DT_FIM.Text = DtFim
                Util.arquivo = New IO.StreamWriter(Caminho, False, Text.Encoding.ASCII)
                RegSped = New Escrituracao_PisCofins_Digital()
                CodCta = "" : contadorC491 = 0 : ContadorC495 = 0

@@ -22,7 +22,7 @@ Public Class StartTests
         UI(Sub()
                Novo = New FRM_PISCOFINS()
                Novo.Show()
-               Inicio = Novo.MSK_FT_INI.Text
+               Inicio = Novo.MSK_DT_INI.Text
            End Sub)
         F = Novo : DataInicialPadrao = Inicio
     End Sub
@@ -182,8 +182,8 @@ Public Class StartTests
     <Fact>
     Public Sub P4_Regras_do_formulario()
         UI(Sub()
-               F.MSK_FT_INI.Text = "10/02/2024"
-               F.MSK_FT_INI.Focus()
+               F.MSK_DT_INI.Text = "10/02/2024"
+               F.MSK_DT_INI.Focus()
                F.CMD_GERAR.Focus()
                Assert.Equal("29/02/2024", F.MSK_DT_FIM.Text)
                F.CBO_TP_ESCRT.SelectedIndex = 1

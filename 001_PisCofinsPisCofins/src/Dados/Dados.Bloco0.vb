@@ -54,7 +54,7 @@ Partial Module Dados
             RegSped.R0000 = New Registros.Reg0000 With {
                 .COD_VER = CodVersao.ToString("000"), .TIPO_ESCRIT = Frm.CBO_TP_ESCRT.SelectedIndex.ToString, .IND_SIT_ESP = "",
                 .NUM_REC_ANTERIOR = If(Frm.CBO_TP_ESCRT.SelectedIndex = 1, Frm.TXT_RECBIBO.Text, ""),
-                .DT_INI = Date.Parse(Frm.MSK_FT_INI.Text).ToString("ddMMyyyy"), .DT_FIN = DtFim.ToString("ddMMyyyy"),
+                .DT_INI = Date.Parse(Frm.MSK_DT_INI.Text).ToString("ddMMyyyy"), .DT_FIN = DtFim.ToString("ddMMyyyy"),
                 .NOME = TextoCampo(Linha("NM_EMP")), .CNPJ = Limpa_Numeros(TextoCampo(Linha("CGC"))), .UF = TextoCampo(Linha("UF")),
                 .COD_MUN = TextoCampo(Linha("CD_MUN_IBGE")), .SUFRAMA = TextoCampo(Linha("SUFRAMA")),
                 .IND_NAT_PJ = Frm.CBO_NAT_PES.SelectedIndex.ToString("00"), .IND_ATIV = Left(Frm.CBO_ATIV.Text, 1)}

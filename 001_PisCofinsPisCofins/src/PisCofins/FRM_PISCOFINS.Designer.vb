@@ -40,7 +40,7 @@ Partial Class FRM_PISCOFINS
         Me.CBO_APROP_CRED = New System.Windows.Forms.ComboBox()
         Me.Label10 = New System.Windows.Forms.Label()
         Me.CBO_TP_CONTRIB = New System.Windows.Forms.ComboBox()
-        Me.MSK_FT_INI = New System.Windows.Forms.MaskedTextBox()
+        Me.MSK_DT_INI = New System.Windows.Forms.MaskedTextBox()
         Me.MSK_DT_FIM = New System.Windows.Forms.MaskedTextBox()
         Me.Label11 = New System.Windows.Forms.Label()
         Me.Label12 = New System.Windows.Forms.Label()
@@ -199,15 +199,15 @@ Partial Class FRM_PISCOFINS
         Me.CBO_TP_CONTRIB.Size = New System.Drawing.Size(291, 21)
         Me.CBO_TP_CONTRIB.TabIndex = 8
         '
-        'MSK_FT_INI
+        'MSK_DT_INI
         '
-        Me.MSK_FT_INI.Location = New System.Drawing.Point(329, 167)
-        Me.MSK_FT_INI.Mask = "00/00/0000"
-        Me.MSK_FT_INI.Name = "MSK_FT_INI"
-        Me.MSK_FT_INI.PromptChar = Global.Microsoft.VisualBasic.ChrW(32)
-        Me.MSK_FT_INI.Size = New System.Drawing.Size(100, 20)
-        Me.MSK_FT_INI.TabIndex = 9
-        Me.MSK_FT_INI.ValidatingType = GetType(Date)
+        Me.MSK_DT_INI.Location = New System.Drawing.Point(329, 167)
+        Me.MSK_DT_INI.Mask = "00/00/0000"
+        Me.MSK_DT_INI.Name = "MSK_DT_INI"
+        Me.MSK_DT_INI.PromptChar = Global.Microsoft.VisualBasic.ChrW(32)
+        Me.MSK_DT_INI.Size = New System.Drawing.Size(100, 20)
+        Me.MSK_DT_INI.TabIndex = 9
+        Me.MSK_DT_INI.ValidatingType = GetType(Date)
         '
         'MSK_DT_FIM
         '
@@ -442,7 +442,7 @@ Partial Class FRM_PISCOFINS
         Me.Controls.Add(Me.LBL_MSG)
         Me.Controls.Add(Me.StatusStrip1)
         Me.Controls.Add(Me.MSK_DT_FIM)
-        Me.Controls.Add(Me.MSK_FT_INI)
+        Me.Controls.Add(Me.MSK_DT_INI)
         Me.Controls.Add(Me.CBO_TP_CONTRIB)
         Me.Controls.Add(Me.CBO_APROP_CRED)
         Me.Controls.Add(Me.CMD_SAIR)
@@ -485,7 +485,7 @@ Partial Class FRM_PISCOFINS
     Friend WithEvents CBO_APROP_CRED As System.Windows.Forms.ComboBox
     Friend WithEvents Label10 As System.Windows.Forms.Label
     Friend WithEvents CBO_TP_CONTRIB As System.Windows.Forms.ComboBox
-    Friend WithEvents MSK_FT_INI As System.Windows.Forms.MaskedTextBox
+    Friend WithEvents MSK_DT_INI As System.Windows.Forms.MaskedTextBox
     Friend WithEvents MSK_DT_FIM As System.Windows.Forms.MaskedTextBox
     Friend WithEvents Label11 As System.Windows.Forms.Label
     Friend WithEvents Label12 As System.Windows.Forms.Label

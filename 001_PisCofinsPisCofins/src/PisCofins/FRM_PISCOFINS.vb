@@ -21,11 +21,11 @@ Public Class FRM_PISCOFINS
             End
         End If
         Call Limpar()
-        MSK_FT_INI.ValidatingType = GetType(System.DateTime)
+        MSK_DT_INI.ValidatingType = GetType(System.DateTime)
         MSK_DT_FIM.ValidatingType = GetType(System.DateTime)
         ' The defaults cover the current month, from day 01 to DaysInMonth. A February start in a
         ' leap year gives day 29.
-        MSK_FT_INI.Text = "01/" + Date.Today.ToString("MM/yyyy")
+        MSK_DT_INI.Text = "01/" + Date.Today.ToString("MM/yyyy")
         MSK_DT_FIM.Text = (Date.DaysInMonth(Today.Year, Today.Month)).ToString("00") + "/" + Date.Today.ToString("MM/yyyy")
         CBO_TP_ESCRT.SelectedIndex = 0
         CBO_ATIV.SelectedIndex = 2
@@ -157,7 +157,7 @@ Public Class FRM_PISCOFINS
             AgrupaFiliais = CInt(DsAgrup.Tables(0).Rows(0)("valor").ToString)
         End If
 
-        PesquisaRegistros(Date.Parse(MSK_FT_INI.Text), Date.Parse(MSK_DT_FIM.Text), CodFil, 0)
+        PesquisaRegistros(Date.Parse(MSK_DT_INI.Text), Date.Parse(MSK_DT_FIM.Text), CodFil, 0)
         If RetornaRegistro(Rs_Fil, SqlFil) Then
             If Registro0500 = True Then
                 CodCta = ValorcampoTabela("GLB_MOV_OP_CNT_CTB VINC INNER JOIN GLB_MOV_OP MOV ON MOV.CD_MOV_OP = VINC.CD_MOV_OP INNER JOIN GLB_DESP_REC  ON VINC.CD_CTA_CRED = GLB_DESP_REC.CD_DESP_REC", "TOP 1 ISNULL(GLB_DESP_REC.NR_CNT,'')CD_CTA_CRED", "TP_DESP_REC = 1 " & _
@@ -199,7 +199,7 @@ Public Class FRM_PISCOFINS
                 Sql_ &= " and pdv_mapa_resumo.cd_cx = pdv_vd.cd_cx"
                 Sql_ &= " WHERE PDV_VD_IT.CD_EMP = 1 "
                 Sql_ &= " and PDV_VD_IT.cd_filial  in ( " & FilialAtual & ")"
-                Sql_ &= " and  PDV_VD_IT.DT_VD BETWEEN " & Retorna_Data(Date.Parse(MSK_FT_INI.Text), "MM/dd/yyyy") & " AND " & Retorna_Data(Date.Parse(MSK_DT_FIM.Text), "MM/dd/yyyy")
+                Sql_ &= " and  PDV_VD_IT.DT_VD BETWEEN " & Retorna_Data(Date.Parse(MSK_DT_INI.Text), "MM/dd/yyyy") & " AND " & Retorna_Data(Date.Parse(MSK_DT_FIM.Text), "MM/dd/yyyy")
                 ' The LEFT JOIN plus IS NULL keeps only the days and tills with sales but no
                 ' summary map. NFC-e tills, imported sales and import tills are excluded from the
                 ' check.
@@ -246,7 +246,7 @@ Public Class FRM_PISCOFINS
         ' since the previous call.
         RegSped = Nothing
         ' SqlFil is rebuilt in mode 1 here. The block 0, A and C loops all run on this same query.
-        PesquisaRegistros(Date.Parse(MSK_FT_INI.Text), Date.Parse(MSK_DT_FIM.Text), CodFil, 1)
+        PesquisaRegistros(Date.Parse(MSK_DT_INI.Text), Date.Parse(MSK_DT_FIM.Text), CodFil, 1)
 
         If RetornaRegistro(Rs_Fil, SqlFil, 0) Then
             For cFL = 0 To Rs_Fil.Tables(0).Rows.Count - 1
@@ -260,29 +260,29 @@ Public Class FRM_PISCOFINS
                 MsgDisplay2("Gerando cadastros... Filial " & FiliL_Rep_Agrup)
                 RegSped = New Escrituracao_PisCofins_Digital
 
-                Call Estabelecimentos(1, FiliL_Rep_Agrup, Date.Parse(MSK_FT_INI.Text), Date.Parse(MSK_DT_FIM.Text))      ' OK
+                Call Estabelecimentos(1, FiliL_Rep_Agrup, Date.Parse(MSK_DT_INI.Text), Date.Parse(MSK_DT_FIM.Text))      ' OK
 
                 '' Bloco 0 Registro 0150 (um ou mais subordinadoao registro 0100 -  do Bloco 0)
-                RsRegC = Clientes(FilialAtual, Date.Parse(MSK_FT_INI.Text), Date.Parse(MSK_DT_FIM.Text), 0, CInt(Rs_Fil.Tables(0).Rows(cFL)("REGIME_APURAC").ToString))   ' --OK  
+                RsRegC = Clientes(FilialAtual, Date.Parse(MSK_DT_INI.Text), Date.Parse(MSK_DT_FIM.Text), 0, CInt(Rs_Fil.Tables(0).Rows(cFL)("REGIME_APURAC").ToString))   ' --OK  
 
                 '' Bloco 0 Registro 0190 (um ou mais subordinado a registro 0100 -  do Bloco 0)
-                Call Natureza(FilialAtual, Date.Parse(MSK_FT_INI.Text), Date.Parse(MSK_DT_FIM.Text), CInt(Rs_Fil.Tables(0).Rows(cFL)("REGIME_APURAC").ToString))  ' --- OK
+                Call Natureza(FilialAtual, Date.Parse(MSK_DT_INI.Text), Date.Parse(MSK_DT_FIM.Text), CInt(Rs_Fil.Tables(0).Rows(cFL)("REGIME_APURAC").ToString))  ' --- OK
 
                 '' Bloco 0 Registro 0200 (um ou mais subordinado a registro 0001 -  do Bloco 0)
                 '' Bloco 0 Registro 0205 (um ou mais subordinado a registro 0200 -  do Bloco 0)
                 If CHK_SAT_RETIRA.Checked = False And CHK_SAT_INCLUI.Checked = False Then
-                    Call Produtos(FilialAtual, Date.Parse(MSK_FT_INI.Text), Date.Parse(MSK_DT_FIM.Text), 0, CInt(Rs_Fil.Tables(0).Rows(cFL)("REGIME_APURAC").ToString))
+                    Call Produtos(FilialAtual, Date.Parse(MSK_DT_INI.Text), Date.Parse(MSK_DT_FIM.Text), 0, CInt(Rs_Fil.Tables(0).Rows(cFL)("REGIME_APURAC").ToString))
                 ElseIf CHK_SAT_RETIRA.Checked = True And CHK_SAT_INCLUI.Checked = True Then
-                    Call Produtos(FilialAtual, Date.Parse(MSK_FT_INI.Text), Date.Parse(MSK_DT_FIM.Text), 0, CInt(Rs_Fil.Tables(0).Rows(cFL)("REGIME_APURAC").ToString), 1, 1)
+                    Call Produtos(FilialAtual, Date.Parse(MSK_DT_INI.Text), Date.Parse(MSK_DT_FIM.Text), 0, CInt(Rs_Fil.Tables(0).Rows(cFL)("REGIME_APURAC").ToString), 1, 1)
                 ElseIf CHK_SAT_RETIRA.Checked = True And CHK_SAT_INCLUI.Checked = False Then
-                    Call Produtos(FilialAtual, Date.Parse(MSK_FT_INI.Text), Date.Parse(MSK_DT_FIM.Text), 0, CInt(Rs_Fil.Tables(0).Rows(cFL)("REGIME_APURAC").ToString), 1, 0)
+                    Call Produtos(FilialAtual, Date.Parse(MSK_DT_INI.Text), Date.Parse(MSK_DT_FIM.Text), 0, CInt(Rs_Fil.Tables(0).Rows(cFL)("REGIME_APURAC").ToString), 1, 0)
                 Else
-                    Call Produtos(FilialAtual, Date.Parse(MSK_FT_INI.Text), Date.Parse(MSK_DT_FIM.Text), 0, CInt(Rs_Fil.Tables(0).Rows(cFL)("REGIME_APURAC").ToString), 0, 1)
+                    Call Produtos(FilialAtual, Date.Parse(MSK_DT_INI.Text), Date.Parse(MSK_DT_FIM.Text), 0, CInt(Rs_Fil.Tables(0).Rows(cFL)("REGIME_APURAC").ToString), 0, 1)
                 End If
 
                 '' Bloco 0 Registro 0220 (um ou mais subordinado a registro 0200 -  do Bloco 0)
                 '' Bloco 0 Registro 0450 (um ou mais subordinado a registro 0001 e opcional)
-                Call Informacao_Complementar_0450(FilialAtual, Date.Parse(MSK_FT_INI.Text), Date.Parse(MSK_DT_FIM.Text))    ' --OK
+                Call Informacao_Complementar_0450(FilialAtual, Date.Parse(MSK_DT_INI.Text), Date.Parse(MSK_DT_FIM.Text))    ' --OK
                 '' Bloco 0 Registro 0500 (um ou mais subordinado a registro 0001 -  do Bloco 0) ( pelo menos um)  
 
                 Coob = New Registros.Reg0190 : With Coob : .UNID = "01" : .DESCR = "UN" : End With
@@ -292,7 +292,7 @@ Public Class FRM_PISCOFINS
                 ' list. That way its records appear once after every branch's 0150/0200 records.
                 If cFL = (Rs_Fil.Tables(0).Rows.Count - 1) Then
                     If Dados.Registro0500 = True Then
-                        PlanoCntContabeis(CodFil, Date.Parse(MSK_FT_INI.Text), Date.Parse(MSK_DT_FIM.Text), CInt(Rs_Fil.Tables(0).Rows(cFL)("REGIME_APURAC").ToString))   ' --- OK
+                        PlanoCntContabeis(CodFil, Date.Parse(MSK_DT_INI.Text), Date.Parse(MSK_DT_FIM.Text), CInt(Rs_Fil.Tables(0).Rows(cFL)("REGIME_APURAC").ToString))   ' --- OK
                     End If
 
                     Call Sped.GerarArquivoTexto_Bloco_0(RegSped, "", 0, Rs_Fil.Tables(0).Rows.Count, Contador0150, Contador0200, Contador0400, Contador0500)
@@ -302,7 +302,7 @@ Public Class FRM_PISCOFINS
 
                 '0900
                 If CHK_FORA_PRAZO.Checked And cFL = (Rs_Fil.Tables(0).Rows.Count - 1) Then
-                    GeraRegistro0900(CodFil, Date.Parse(MSK_FT_INI.Text), Date.Parse(MSK_DT_FIM.Text))
+                    GeraRegistro0900(CodFil, Date.Parse(MSK_DT_INI.Text), Date.Parse(MSK_DT_FIM.Text))
                     Call Sped.GerarArquivoTexto_Bloco_0(RegSped)
                 End If
 
@@ -336,7 +336,7 @@ Public Class FRM_PISCOFINS
         Sql_ &= "             INNER JOIN GLB_NT_OP ON  EST_NF_SAI_IT.CD_NT_OP =  GLB_NT_OP.CD_NT_OP "
         Sql_ &= "       INNER JOIN GLB_MOV_OP ON  EST_NF_SAI.CD_NT_MOV =  GLB_MOV_OP.CD_MOV_OP "
         Sql_ &= " WHERE EST_NF_SAI.CD_FILIAL    in ( " & CodFil & ")"
-        Sql_ &= " and EST_NF_SAI.DT_EMI_NF BETWEEN " & Retorna_Data(Date.Parse(MSK_FT_INI.Text), "MM/dd/yyyy") & " AND " & Retorna_Data(Date.Parse(MSK_DT_FIM.Text), "MM/dd/yyyy")
+        Sql_ &= " and EST_NF_SAI.DT_EMI_NF BETWEEN " & Retorna_Data(Date.Parse(MSK_DT_INI.Text), "MM/dd/yyyy") & " AND " & Retorna_Data(Date.Parse(MSK_DT_FIM.Text), "MM/dd/yyyy")
         Sql_ &= " and GLB_MOV_OP.TP_MOV = 32   "
         Sql_ &= " and EST_NF_SAI.CD_EMP = 1 "
         Sql_ &= " AND  GLB_MOV_OP.FLAG_NAO_GERAR_ARQ_SPED = 0"
@@ -353,7 +353,7 @@ Public Class FRM_PISCOFINS
         Sql_ &= "  PRC_FILIAL.CD_EMP = EST_NF_ENT.CD_EMP  "
         Sql_ &= "  AND PRC_FILIAL.CD_FILIAL = EST_NF_ENT.CD_FILIAL   "
         Sql_ &= " WHERE EST_NF_ENT.CD_FILIAL    in ( " & CodFil & ")"
-        Sql_ &= " And EST_NF_ENT.DT_ENT BETWEEN " & Retorna_Data(Date.Parse(MSK_FT_INI.Text), "MM/dd/yyyy") & " And " & Retorna_Data(Date.Parse(MSK_DT_FIM.Text), "MM/dd/yyyy")
+        Sql_ &= " And EST_NF_ENT.DT_ENT BETWEEN " & Retorna_Data(Date.Parse(MSK_DT_INI.Text), "MM/dd/yyyy") & " And " & Retorna_Data(Date.Parse(MSK_DT_FIM.Text), "MM/dd/yyyy")
         Sql_ &= " And GLB_MOV_OP.TP_MOV = 32 "
         Sql_ &= " And EST_NF_ENT.CD_EMP = 1"
         Sql_ &= " And  GLB_MOV_OP.FLAG_NAO_GERAR_ARQ_SPED = 0"
@@ -376,7 +376,7 @@ Public Class FRM_PISCOFINS
         Sql_ &= "  AND EST_RPS.ID  =  PDV_VD_IT_EST_RPS.ID "
         Sql_ &= " WHERE PDV_VD.CD_EMP = 1 "
         Sql_ &= " And PDV_VD.CD_FILIAL IN ( " & CodFil & ")"
-        Sql_ &= " And CONVERT(DATETIME ,CONVERT( CHAR,EST_RPS.DT_COMP,101)) BETWEEN " & Retorna_Data(Date.Parse(MSK_FT_INI.Text), "MM/dd/yyyy") & " And " & Retorna_Data(Date.Parse(MSK_DT_FIM.Text), "MM/dd/yyyy")
+        Sql_ &= " And CONVERT(DATETIME ,CONVERT( CHAR,EST_RPS.DT_COMP,101)) BETWEEN " & Retorna_Data(Date.Parse(MSK_DT_INI.Text), "MM/dd/yyyy") & " And " & Retorna_Data(Date.Parse(MSK_DT_FIM.Text), "MM/dd/yyyy")
         Sql_ &= " And PDV_VD_IT.ST_IT = 1"
         Sql_ &= " And PDV_VD.ST_VD = 0 "
 
@@ -410,7 +410,7 @@ Public Class FRM_PISCOFINS
                     ' IndMov is always True at this point, because it was set just before the
                     ' loop.
                     If IndMov = True Then
-                        Call Notas_Bloco_A(FilialAtual, Date.Parse(MSK_FT_INI.Text), Date.Parse(MSK_DT_FIM.Text), Rs_Fil.Tables(0).Rows(cFL)("CGC").ToString, CInt(Rs_Fil.Tables(0).Rows(cFL)("REGIME_APURAC").ToString))
+                        Call Notas_Bloco_A(FilialAtual, Date.Parse(MSK_DT_INI.Text), Date.Parse(MSK_DT_FIM.Text), Rs_Fil.Tables(0).Rows(cFL)("CGC").ToString, CInt(Rs_Fil.Tables(0).Rows(cFL)("REGIME_APURAC").ToString))
                         Call Sped.GerarArquivoTexto_Bloco_A(RegSped)
                     End If
                     RegSped = Nothing
@@ -486,30 +486,30 @@ Public Class FRM_PISCOFINS
                 ' Regime_Apurac is 0. That is the non-1 regime, which CarregaListaFilial labels
                 ' non-cumulative.
                 If CHK_CONSOLID_ENT.Checked Then
-                    If CDbl(Rs_Fil.Tables(0).Rows(cFL)("Regime_Apurac").ToString) = 0 Then Call Notas_Bloco_C_190(FilialAtual, Date.Parse(MSK_FT_INI.Text), Date.Parse(MSK_DT_FIM.Text))
+                    If CDbl(Rs_Fil.Tables(0).Rows(cFL)("Regime_Apurac").ToString) = 0 Then Call Notas_Bloco_C_190(FilialAtual, Date.Parse(MSK_DT_INI.Text), Date.Parse(MSK_DT_FIM.Text))
 
                 Else
-                    If CDbl(Rs_Fil.Tables(0).Rows(cFL)("Regime_Apurac").ToString) = 0 Then Call Notas_Bloco_C_100(FilialAtual, Date.Parse(MSK_FT_INI.Text), Date.Parse(MSK_DT_FIM.Text), 0)
+                    If CDbl(Rs_Fil.Tables(0).Rows(cFL)("Regime_Apurac").ToString) = 0 Then Call Notas_Bloco_C_100(FilialAtual, Date.Parse(MSK_DT_INI.Text), Date.Parse(MSK_DT_FIM.Text), 0)
 
                 End If
 
                 ' Consolidated outputs write only C180. Otherwise every document-level record is
                 ' written: C100 in mode 1, NFC-e, ECF, then C500 and C860 for regime 0 branches.
                 If CHK_CONSOLID_SAI.Checked Then
-                    Call Notas_Bloco_C_180(FilialAtual, Date.Parse(MSK_FT_INI.Text), Date.Parse(MSK_DT_FIM.Text))
+                    Call Notas_Bloco_C_180(FilialAtual, Date.Parse(MSK_DT_INI.Text), Date.Parse(MSK_DT_FIM.Text))
                 Else
                     ' C100 nota fiscal consumidor 21
-                    Call Notas_Bloco_C_100(FilialAtual, Date.Parse(MSK_FT_INI.Text), Date.Parse(MSK_DT_FIM.Text), 1)
+                    Call Notas_Bloco_C_100(FilialAtual, Date.Parse(MSK_DT_INI.Text), Date.Parse(MSK_DT_FIM.Text), 1)
 
                     ' Same flag mapping as for Produtos: the RETIRA flag comes first, then INCLUI.
                     If CHK_SAT_RETIRA.Checked = False And CHK_SAT_INCLUI.Checked = False Then
-                        Call Notas_Bloco_C_100_NFC_e(FilialAtual, Date.Parse(MSK_FT_INI.Text), Date.Parse(MSK_DT_FIM.Text), 0, 0)
+                        Call Notas_Bloco_C_100_NFC_e(FilialAtual, Date.Parse(MSK_DT_INI.Text), Date.Parse(MSK_DT_FIM.Text), 0, 0)
                     ElseIf CHK_SAT_RETIRA.Checked = True And CHK_SAT_INCLUI.Checked = True Then
-                        Call Notas_Bloco_C_100_NFC_e(FilialAtual, Date.Parse(MSK_FT_INI.Text), Date.Parse(MSK_DT_FIM.Text), 1, 1)
+                        Call Notas_Bloco_C_100_NFC_e(FilialAtual, Date.Parse(MSK_DT_INI.Text), Date.Parse(MSK_DT_FIM.Text), 1, 1)
                     ElseIf CHK_SAT_RETIRA.Checked = True And CHK_SAT_INCLUI.Checked = False Then
-                        Call Notas_Bloco_C_100_NFC_e(FilialAtual, Date.Parse(MSK_FT_INI.Text), Date.Parse(MSK_DT_FIM.Text), 1, 0)
+                        Call Notas_Bloco_C_100_NFC_e(FilialAtual, Date.Parse(MSK_DT_INI.Text), Date.Parse(MSK_DT_FIM.Text), 1, 0)
                     Else
-                        Call Notas_Bloco_C_100_NFC_e(FilialAtual, Date.Parse(MSK_FT_INI.Text), Date.Parse(MSK_DT_FIM.Text), 0, 1)
+                        Call Notas_Bloco_C_100_NFC_e(FilialAtual, Date.Parse(MSK_DT_INI.Text), Date.Parse(MSK_DT_FIM.Text), 0, 1)
                     End If
 
 
@@ -517,13 +517,13 @@ Public Class FRM_PISCOFINS
                     ' is true exactly when CHK_CONSOLID_ENT is checked. In that case C490 is
                     ' written instead of C400.
                     If CHK_CONSOLID_SAI.Checked = True Or CHK_CONSOLID_ENT.Checked = True Then
-                        Call RegistrosECF_C490(FilialAtual, Date.Parse(MSK_FT_INI.Text), Date.Parse(MSK_DT_FIM.Text))
+                        Call RegistrosECF_C490(FilialAtual, Date.Parse(MSK_DT_INI.Text), Date.Parse(MSK_DT_FIM.Text))
                     Else
-                        Call RegistrosECF_C400(FilialAtual, Date.Parse(MSK_FT_INI.Text), Date.Parse(MSK_DT_FIM.Text))
+                        Call RegistrosECF_C400(FilialAtual, Date.Parse(MSK_DT_INI.Text), Date.Parse(MSK_DT_FIM.Text))
                     End If
 
-                    If CDbl(Rs_Fil.Tables(0).Rows(cFL)("Regime_Apurac").ToString) = 0 Then Call Notas_Bloco_C_500(FilialAtual, Date.Parse(MSK_FT_INI.Text), Date.Parse(MSK_DT_FIM.Text))
-                    If CDbl(Rs_Fil.Tables(0).Rows(cFL)("Regime_Apurac").ToString) = 0 Then Call Notas_Bloco_C_860(FilialAtual, Date.Parse(MSK_FT_INI.Text), Date.Parse(MSK_DT_FIM.Text))
+                    If CDbl(Rs_Fil.Tables(0).Rows(cFL)("Regime_Apurac").ToString) = 0 Then Call Notas_Bloco_C_500(FilialAtual, Date.Parse(MSK_DT_INI.Text), Date.Parse(MSK_DT_FIM.Text))
+                    If CDbl(Rs_Fil.Tables(0).Rows(cFL)("Regime_Apurac").ToString) = 0 Then Call Notas_Bloco_C_860(FilialAtual, Date.Parse(MSK_DT_INI.Text), Date.Parse(MSK_DT_FIM.Text))
                 End If
 
                 ' Only the last branch iteration passes the C491/C495 counters in the positions
@@ -560,7 +560,7 @@ Public Class FRM_PISCOFINS
         SQL_D &= "  ON   est_nf_ent.cd_emp    = prc_Filial.cd_emp"
         SQL_D &= "  And  est_nf_ent.cd_filial = prc_Filial.cd_filial"
         SQL_D &= " WHERE EST_NF_ENT.CD_FILIAL    in ( " & CodFil & ")"
-        SQL_D &= " And EST_NF_ENT.DT_ENT BETWEEN " & Retorna_Data(Date.Parse(MSK_FT_INI.Text), "MM/dd/yyyy") & " And " & Retorna_Data(Date.Parse(MSK_DT_FIM.Text), "MM/dd/yyyy")
+        SQL_D &= " And EST_NF_ENT.DT_ENT BETWEEN " & Retorna_Data(Date.Parse(MSK_DT_INI.Text), "MM/dd/yyyy") & " And " & Retorna_Data(Date.Parse(MSK_DT_FIM.Text), "MM/dd/yyyy")
         SQL_D &= " And GLB_MOV_OP.TP_MOV IN (29,47,63) "
 
         SQL_D &= " And EST_NF_ENT.CD_EMP = 1"
@@ -580,7 +580,7 @@ Public Class FRM_PISCOFINS
         SQL_D &= " ON    est_nf_sai.cd_emp    = prc_Filial.cd_emp"
         SQL_D &= " And     est_nf_sai.cd_filial = prc_Filial.cd_filial"
         SQL_D &= " WHERE EST_NF_SAI.CD_FILIAL in ( " & CodFil & ")"
-        SQL_D &= "     And EST_NF_SAI.DT_EMI_NF BETWEEN " & Retorna_Data(Date.Parse(MSK_FT_INI.Text), "MM/dd/yyyy") & " And " & Retorna_Data(Date.Parse(MSK_DT_FIM.Text), "MM/dd/yyyy")
+        SQL_D &= "     And EST_NF_SAI.DT_EMI_NF BETWEEN " & Retorna_Data(Date.Parse(MSK_DT_INI.Text), "MM/dd/yyyy") & " And " & Retorna_Data(Date.Parse(MSK_DT_FIM.Text), "MM/dd/yyyy")
         SQL_D &= "     And GLB_MOV_OP.TP_MOV IN (29,47,63)   "
         SQL_D &= "     And EST_NF_SAI.CD_EMP = 1 "
         SQL_D &= "     And  GLB_MOV_OP.FLAG_NAO_GERAR_ARQ_SPED = 0 "
@@ -612,8 +612,8 @@ Public Class FRM_PISCOFINS
                 Coob.COD_FILIAL = FiliL_Rep_Agrup
                 RegSped.D010.Add(Coob)
 
-                Call Notas_Bloco_D_100(FilialAtual, Date.Parse(MSK_FT_INI.Text), Date.Parse(MSK_DT_FIM.Text))
-                Call Notas_Bloco_D_500(FilialAtual, Date.Parse(MSK_FT_INI.Text), Date.Parse(MSK_DT_FIM.Text))
+                Call Notas_Bloco_D_100(FilialAtual, Date.Parse(MSK_DT_INI.Text), Date.Parse(MSK_DT_FIM.Text))
+                Call Notas_Bloco_D_500(FilialAtual, Date.Parse(MSK_DT_INI.Text), Date.Parse(MSK_DT_FIM.Text))
 
                 Call Sped.GerarArquivoTexto_Bloco_D(RegSped, "", 0, ContadorRegistroD010)
             Next
@@ -640,7 +640,7 @@ Public Class FRM_PISCOFINS
         sqlF &= " And CTB_EFD_F100.CD_FILIAL = PRC_FILIAL.CD_FILIAL "
         sqlF &= " WHERE  CTB_EFD_F100.CD_EMP = 1 "
         sqlF &= "     And CTB_EFD_F100.CD_FILIAL in ( " & CodFil & ")"
-        sqlF &= "     And CTB_EFD_F100.DT_OPER BETWEEN " & Retorna_Data(Date.Parse(MSK_FT_INI.Text), "MM/dd/yyyy") & " And " & Retorna_Data(Date.Parse(MSK_DT_FIM.Text), "MM/dd/yyyy")
+        sqlF &= "     And CTB_EFD_F100.DT_OPER BETWEEN " & Retorna_Data(Date.Parse(MSK_DT_INI.Text), "MM/dd/yyyy") & " And " & Retorna_Data(Date.Parse(MSK_DT_FIM.Text), "MM/dd/yyyy")
         sqlF &= " UNION "
         sqlF &= " SELECT DISTINCT CTB_EFD_F120.CD_FILIAL , CGC "
         sqlF &= " FROM CTB_EFD_F120 INNER JOIN PRC_FILIAL ON "
@@ -648,7 +648,7 @@ Public Class FRM_PISCOFINS
         sqlF &= " And CTB_EFD_F120.CD_FILIAL = PRC_FILIAL.CD_FILIAL "
         sqlF &= " WHERE  CTB_EFD_F120.CD_EMP = 1 "
         sqlF &= "     And CTB_EFD_F120.CD_FILIAL IN ( " & CodFil & ")"
-        sqlF &= "     And CTB_EFD_F120.DT_OPER BETWEEN " & Retorna_Data(Date.Parse(MSK_FT_INI.Text), "MM/dd/yyyy") & " And " & Retorna_Data(Date.Parse(MSK_DT_FIM.Text), "MM/dd/yyyy")
+        sqlF &= "     And CTB_EFD_F120.DT_OPER BETWEEN " & Retorna_Data(Date.Parse(MSK_DT_INI.Text), "MM/dd/yyyy") & " And " & Retorna_Data(Date.Parse(MSK_DT_FIM.Text), "MM/dd/yyyy")
 
         ' Block F has movement only if a branch has F100 or F120 rows dated within the period.
         If RetornaRegistro(Rs_Fil, sqlF, 0) Then '__________________________________________________F100 OK
@@ -682,8 +682,8 @@ Public Class FRM_PISCOFINS
                 Coob.COD_FILIAL = Rs_Fil.Tables(0).Rows(cFL)("CD_FILIAL")
                 RegSped.F010.Add(Coob)
 
-                Call Notas_Bloco_F_100(FilialAtual, Date.Parse(MSK_FT_INI.Text), Date.Parse(MSK_DT_FIM.Text))
-                Call Notas_Bloco_F_120(FilialAtual, Date.Parse(MSK_FT_INI.Text), Date.Parse(MSK_DT_FIM.Text))
+                Call Notas_Bloco_F_100(FilialAtual, Date.Parse(MSK_DT_INI.Text), Date.Parse(MSK_DT_FIM.Text))
+                Call Notas_Bloco_F_120(FilialAtual, Date.Parse(MSK_DT_INI.Text), Date.Parse(MSK_DT_FIM.Text))
 
             Next
             Coob = New Registros.RegF990
@@ -714,7 +714,7 @@ Public Class FRM_PISCOFINS
         Sql &= " On    EST_NF_ENT_IT.CD_EMP    = EST_NF_ENT.CD_EMP"
         Sql &= " And   EST_NF_ENT_IT.CD_FILIAL = EST_NF_ENT.CD_FILIAL"
         Sql &= " And   EST_NF_ENT_IT.CD_NF     = EST_NF_ENT.CD_NF"
-        Sql &= " WHERE est_nf_ent.DT_ENT  BETWEEN " & Retorna_Data(MSK_FT_INI.Text, "MM/dd/yyyy") & " And " & Retorna_Data(MSK_DT_FIM.Text, "MM/dd/yyyy")
+        Sql &= " WHERE est_nf_ent.DT_ENT  BETWEEN " & Retorna_Data(MSK_DT_INI.Text, "MM/dd/yyyy") & " And " & Retorna_Data(MSK_DT_FIM.Text, "MM/dd/yyyy")
         Sql &= " And est_nf_ent.CD_FILIAL IN ( " & CodFil & ")"
         Sql &= " And est_nf_ent.CD_EMP = 1 "
         Sql &= " And ISNULL(PRC_FILIAL.TP_REGIME_APURAC_PIS_COFINS,0) = 0"
@@ -725,8 +725,8 @@ Public Class FRM_PISCOFINS
         Sql &= "  WHERE CD_EMP = 1 "
         Sql &= "  And CD_FILIAL  IN ( " & CodFil & ")"
         ' The year and the month both come from the start date, as in block 1.
-        Sql &= "  And ANO_APURAC = YEAR( " & Retorna_Data(MSK_FT_INI.Text, "MM/dd/yyyy") & ")"
-        Sql &= "  And MES_APURAC = Month (" & Retorna_Data(MSK_FT_INI.Text, "MM/dd/yyyy") & ")"
+        Sql &= "  And ANO_APURAC = YEAR( " & Retorna_Data(MSK_DT_INI.Text, "MM/dd/yyyy") & ")"
+        Sql &= "  And MES_APURAC = Month (" & Retorna_Data(MSK_DT_INI.Text, "MM/dd/yyyy") & ")"
         Sql &= " UNION "
         Sql &= "  SELECT DISTINCT  EST_NF_SAI.CD_EMP"
         Sql &= "  FROM    EST_NF_SAI"
@@ -738,7 +738,7 @@ Public Class FRM_PISCOFINS
         Sql &= "          ON      GLB_MOV_OP.CD_MOV_OP = EST_NF_SAI.CD_NT_MOV"
         Sql &= "  WHERE   EST_NF_SAI.CD_EMP            = 1"
         Sql &= "  AND     EST_NF_SAI.CD_FILIAL IN ( " & CodFil & ")"
-        Sql &= "  AND     EST_NF_SAI.DT_EMI_NF BETWEEN " & Retorna_Data(MSK_FT_INI.Text, "MM/dd/yyyy") & " And " & Retorna_Data(MSK_DT_FIM.Text, "MM/dd/yyyy")
+        Sql &= "  AND     EST_NF_SAI.DT_EMI_NF BETWEEN " & Retorna_Data(MSK_DT_INI.Text, "MM/dd/yyyy") & " And " & Retorna_Data(MSK_DT_FIM.Text, "MM/dd/yyyy")
         Sql &= "  AND     EST_NF_SAI.STS_NF                  = 0"
         Sql &= "  AND     GLB_MOV_OP.FLAG_NAO_GERAR_ARQ_SPED = 0"
         Sql &= "  AND     ( EST_NF_SAI_IT.VLR_PIS + EST_NF_SAI_IT.VLR_COFINS) > 0 "
@@ -747,7 +747,7 @@ Public Class FRM_PISCOFINS
         Sql &= "  FROM   V_PDV_VD_IT"
         Sql &= "  WHERE  V_PDV_VD_IT.CD_EMP = 1"
         Sql &= "  AND    V_PDV_VD_IT.CD_FILIAL IN ( " & CodFil & ")"
-        Sql &= "  AND    V_PDV_VD_IT.DT_VD BETWEEN " & Retorna_Data(MSK_FT_INI.Text, "MM/dd/yyyy") & " And " & Retorna_Data(MSK_DT_FIM.Text, "MM/dd/yyyy")
+        Sql &= "  AND    V_PDV_VD_IT.DT_VD BETWEEN " & Retorna_Data(MSK_DT_INI.Text, "MM/dd/yyyy") & " And " & Retorna_Data(MSK_DT_FIM.Text, "MM/dd/yyyy")
         Sql &= "  AND    (V_PDV_VD_IT.VLR_PIS + V_PDV_VD_IT.VLR_COFINS ) > 0 "
         Sql &= " UNION "
         Sql &= "  SELECT DISTINCT  N.CD_EMP"
@@ -765,7 +765,7 @@ Public Class FRM_PISCOFINS
         Sql &= "   AND N.CD_NF = PDV_VD_EST_NF_SAI.CD_NF "
         Sql &= "   LEFT JOIN CST_PIS_COFINS ON  I.CST_PIS = CST_PIS_COFINS.CD_CST  "
         Sql &= "  WHERE   N.CD_EMP = 1 AND  N.CD_FILIAL    IN ( " & CodFil & ")"
-        Sql &= "   AND N.DT_EMI_NF BETWEEN " & Retorna_Data(MSK_FT_INI.Text, "MM/dd/yyyy") & " And " & Retorna_Data(MSK_DT_FIM.Text, "MM/dd/yyyy")
+        Sql &= "   AND N.DT_EMI_NF BETWEEN " & Retorna_Data(MSK_DT_INI.Text, "MM/dd/yyyy") & " And " & Retorna_Data(MSK_DT_FIM.Text, "MM/dd/yyyy")
         Sql &= "   AND FLAG_LC_224_2025 =  1 " ''''--LEI COMPLEMENTAR 224 DE 2025
         ' Invoices that match, by company, branch, number and series, a row joined from
         ' EST_NF_NFE_INU_VALIDADA and EST_NF_NFE_INU do not count as movement.
@@ -780,11 +780,11 @@ Public Class FRM_PISCOFINS
         ' a company code, but the values are never read.
         If RetornaRegistro(Rs, Sql, 0) Then
             Coob.IND_MOV = 0
-            Call RegistrosM100_M500(CodFil, Date.Parse(MSK_FT_INI.Text), Date.Parse(MSK_DT_FIM.Text)) '---AQUI OK
-            Call RegistroM200(CodFil, Date.Parse(MSK_FT_INI.Text), Date.Parse(MSK_DT_FIM.Text))
-            Call RegistroM400(CodFil, Date.Parse(MSK_FT_INI.Text), Date.Parse(MSK_DT_FIM.Text))
-            Call RegistroM600(CodFil, Date.Parse(MSK_FT_INI.Text), Date.Parse(MSK_DT_FIM.Text))
-            Call RegistroM800(CodFil, Date.Parse(MSK_FT_INI.Text), Date.Parse(MSK_DT_FIM.Text))
+            Call RegistrosM100_M500(CodFil, Date.Parse(MSK_DT_INI.Text), Date.Parse(MSK_DT_FIM.Text)) '---AQUI OK
+            Call RegistroM200(CodFil, Date.Parse(MSK_DT_INI.Text), Date.Parse(MSK_DT_FIM.Text))
+            Call RegistroM400(CodFil, Date.Parse(MSK_DT_INI.Text), Date.Parse(MSK_DT_FIM.Text))
+            Call RegistroM600(CodFil, Date.Parse(MSK_DT_INI.Text), Date.Parse(MSK_DT_FIM.Text))
+            Call RegistroM800(CodFil, Date.Parse(MSK_DT_INI.Text), Date.Parse(MSK_DT_FIM.Text))
         Else
             Coob.IND_MOV = 1
         End If
@@ -808,8 +808,8 @@ Public Class FRM_PISCOFINS
         Sql = " SELECT CD_EMP "
         Sql &= "    FROM  CTB_APURA_PIS_COFINS_SALDO_CRED "
         Sql &= "   WHERE   CD_EMP = 1 "
-        Sql &= "   AND MES_APURAC = " & Mid(Retorna_Data(MSK_FT_INI.Text, "MM/dd/yyyy"), 2, 2)
-        Sql &= "   AND ANO_APURAC = " & Mid(Retorna_Data(MSK_FT_INI.Text, "MM/dd/yyyy"), 8, 4)
+        Sql &= "   AND MES_APURAC = " & Mid(Retorna_Data(MSK_DT_INI.Text, "MM/dd/yyyy"), 2, 2)
+        Sql &= "   AND ANO_APURAC = " & Mid(Retorna_Data(MSK_DT_INI.Text, "MM/dd/yyyy"), 8, 4)
         Sql &= "   AND (SALDO_CREDITO_PIS > 0  OR SALDO_CREDITO_COFINS  > 0) "
         If RetornaRegistro(Rs, Sql, 0) Then
             Coob.IND_MOV = 0
@@ -824,8 +824,8 @@ Public Class FRM_PISCOFINS
         RegSped.R1990 = Coob
 
         ' Blocks 1100 and 1500 use the single selected economic group, not the CodFil branch list.
-        Call Registro1100(CInt(LST_GRP_ECON.SelectedValue), Date.Parse(MSK_FT_INI.Text), Date.Parse(MSK_DT_FIM.Text))
-        Call Registro1500(CInt(LST_GRP_ECON.SelectedValue), Date.Parse(MSK_FT_INI.Text), Date.Parse(MSK_DT_FIM.Text))
+        Call Registro1100(CInt(LST_GRP_ECON.SelectedValue), Date.Parse(MSK_DT_INI.Text), Date.Parse(MSK_DT_FIM.Text))
+        Call Registro1500(CInt(LST_GRP_ECON.SelectedValue), Date.Parse(MSK_DT_INI.Text), Date.Parse(MSK_DT_FIM.Text))
 
         Call Sped.GerarArquivoTexto_Bloco_1(RegSped, Contador1100, Contador1500)
 
@@ -844,7 +844,7 @@ Public Class FRM_PISCOFINS
         MsgDisplay2("Arquivo gerado com sucesso.")
         ' The path shown is rebuilt from NomeFilial and the start month and year. It is not read
         ' back from the file that was written.
-        MsgDisplay("Local do arquivo: C:\SpedPisCofins\SpedContribuicoes_" + LCase(NomeFilial) & "_" & Date.Parse(MSK_FT_INI.Text).Month.ToString("00") & "_" & Date.Parse(MSK_FT_INI.Text).Year.ToString("0000") & ".txt")
+        MsgDisplay("Local do arquivo: C:\SpedPisCofins\SpedContribuicoes_" + LCase(NomeFilial) & "_" & Date.Parse(MSK_DT_INI.Text).Month.ToString("00") & "_" & Date.Parse(MSK_DT_INI.Text).Year.ToString("0000") & ".txt")
 
         Cronometro.Stop()
         Me.Enabled = True
@@ -877,23 +877,23 @@ Public Class FRM_PISCOFINS
         End If
     End Sub
 
-    Private Sub MSK_FT_INI_Enter(ByVal sender As Object, ByVal e As System.EventArgs) Handles MSK_FT_INI.Enter
-        MSK_FT_INI.SelectAll()
+    Private Sub MSK_DT_INI_Enter(ByVal sender As Object, ByVal e As System.EventArgs) Handles MSK_DT_INI.Enter
+        MSK_DT_INI.SelectAll()
     End Sub
 
-    Private Sub MSK_FT_INI_GotFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles MSK_FT_INI.GotFocus
-        MSK_FT_INI.SelectAll()
+    Private Sub MSK_DT_INI_GotFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles MSK_DT_INI.GotFocus
+        MSK_DT_INI.SelectAll()
     End Sub
 
     ''' <summary>
     ''' Leaving the start date moves the end date to the last day of the same month, which keeps the
     ''' period within one month.
     ''' </summary>
-    Private Sub MSK_FT_INI_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles MSK_FT_INI.LostFocus
-        If IsDate(MSK_FT_INI.Text) Then
-            MSK_DT_FIM.Text = (Date.DaysInMonth(Year(MSK_FT_INI.Text), Month(MSK_FT_INI.Text))).ToString("00") + "/" + Date.Parse(MSK_FT_INI.Text).ToString("MM/yyyy")
+    Private Sub MSK_DT_INI_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles MSK_DT_INI.LostFocus
+        If IsDate(MSK_DT_INI.Text) Then
+            MSK_DT_FIM.Text = (Date.DaysInMonth(Year(MSK_DT_INI.Text), Month(MSK_DT_INI.Text))).ToString("00") + "/" + Date.Parse(MSK_DT_INI.Text).ToString("MM/yyyy")
             ' Reformats as dd/MM/yyyy, the format the masks and later Date.Parse calls rely on.
-            MSK_FT_INI.Text = Date.Parse(MSK_FT_INI.Text).ToString("dd/MM/yyyy")
+            MSK_DT_INI.Text = Date.Parse(MSK_DT_INI.Text).ToString("dd/MM/yyyy")
         End If
     End Sub
 
@@ -926,7 +926,7 @@ Public Class FRM_PISCOFINS
                 Call Critica("Dados do Recibo anterior devem ser de 41 caracteres") : GoTo Saida
             End If
         End If
-        If (Not IsDate(MSK_FT_INI.Text)) Then
+        If (Not IsDate(MSK_DT_INI.Text)) Then
             Call Critica("Data Inicial não é uma data válida") : GoTo Saida
         End If
         If (Not IsDate(MSK_DT_FIM.Text)) Then
