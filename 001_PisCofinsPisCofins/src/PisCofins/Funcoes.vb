@@ -126,7 +126,7 @@ Module Funcoes
         Dim i As Integer
         Dim temp = ""
         Dim virgula As Boolean
-        Dim itemLista As List(Of KeyValuePair(Of String, String)) = New List(Of KeyValuePair(Of String, String))()
+        Dim itemLista As List(Of KeyValuePair(Of String, String))
 
         itemLista = lst.DataSource
 
@@ -136,7 +136,7 @@ Module Funcoes
                     If virgula = True Then
                         temp = temp + ","
                     End If
-                    temp = temp & itemLista.Item(.Item(i)).Key.ToString
+                    temp = temp & itemLista.Item(.Item(i)).Key
                     virgula = True
                 Next i
             End If
