@@ -27,7 +27,7 @@ Partial Public Class SpedPisCofins
                 ' Each line opens with "|" and every field, the last included, is followed by "|".
                 ' With REG C001 and IND_MOV "0" the line is |C001|0| plus a newline.
                 StrLine.Append("|" & .C001.REG.Trim & "|")
-                StrLine.Append(.C001.IND_MOV & "|" & System.Environment.NewLine.ToString)
+                StrLine.Append(.C001.IND_MOV & "|" & System.Environment.NewLine)
                 arquivo.Flush()
                 arquivo.Write(StrLine)
                 ' StrLine is reused for every line. Without this Remove, the next Write would send
@@ -61,7 +61,7 @@ Partial Public Class SpedPisCofins
                 FilterC.IDFILIAL = RegC010.COD_FILIAL
                 StrLine.Append("|" & RegC010.REG.Trim & "|")
                 StrLine.Append(RegC010.CNPJ.Trim & "|")
-                StrLine.Append(RegC010.IND_ESCRI & "|" & System.Environment.NewLine.ToString)
+                StrLine.Append(RegC010.IND_ESCRI & "|" & System.Environment.NewLine)
                 arquivo.Flush()
                 arquivo.Write(StrLine)
                 StrLine.Remove(0, StrLine.Length)
@@ -110,7 +110,7 @@ Partial Public Class SpedPisCofins
                     StrLine.Append(RegC100.VL_PIS.Trim & "|")
                     StrLine.Append(RegC100.VL_COFINS.Trim & "|")
                     StrLine.Append(RegC100.VL_PIS_ST.Trim & "|")
-                    StrLine.Append(RegC100.VL_COFINS_ST & "|" & System.Environment.NewLine.ToString)
+                    StrLine.Append(RegC100.VL_COFINS_ST & "|" & System.Environment.NewLine)
                     arquivo.Flush()
                     arquivo.Write(StrLine)
                     StrLine.Remove(0, StrLine.Length)
@@ -136,7 +136,7 @@ Partial Public Class SpedPisCofins
                     For Each Reg110 In RegC100.C110.Where(AddressOf FilterC.VerificaNota)
                         StrLine.Append("|" & Reg110.REG.Trim & "|")
                         StrLine.Append(Reg110.COD_INF.Trim & "|")
-                        StrLine.Append(Reg110.TXT_COMPL & "|" & System.Environment.NewLine.ToString)
+                        StrLine.Append(Reg110.TXT_COMPL & "|" & System.Environment.NewLine)
                         arquivo.Flush()
                         arquivo.Write(StrLine)
                         StrLine.Remove(0, StrLine.Length)
@@ -182,7 +182,7 @@ Partial Public Class SpedPisCofins
                             StrLine.Append(Reg175.VL_COFINS.Trim & "|")
 
                             StrLine.Append(Reg175.COD_CTA.Trim & "|")
-                            StrLine.Append(Reg175.INFO_COMPL.Trim & "|" & System.Environment.NewLine.ToString)
+                            StrLine.Append(Reg175.INFO_COMPL.Trim & "|" & System.Environment.NewLine)
                             arquivo.Flush()
                             arquivo.Write(StrLine)
                             StrLine.Remove(0, StrLine.Length)
@@ -241,7 +241,7 @@ Partial Public Class SpedPisCofins
                         StrLine.Append(Reg170.ALIQ_COFINS_QUANT.Trim & "|")
                         StrLine.Append(Reg170.VL_COFINS.Trim & "|")
 
-                        StrLine.Append(Reg170.COD_CTA & "|" & System.Environment.NewLine.ToString)
+                        StrLine.Append(Reg170.COD_CTA & "|" & System.Environment.NewLine)
                         arquivo.Flush()
                         arquivo.Write(StrLine)
                         StrLine.Remove(0, StrLine.Length)
@@ -275,7 +275,7 @@ Partial Public Class SpedPisCofins
                         StrLine.Append(Reg180.COD_ITEM.Trim & "|")
                         StrLine.Append(Reg180.COD_NCM.Trim & "|")
                         StrLine.Append(Reg180.EX_IPI.Trim & "|")
-                        StrLine.Append(Reg180.TotItem & "|" & System.Environment.NewLine.ToString)
+                        StrLine.Append(Reg180.TotItem & "|" & System.Environment.NewLine)
                         arquivo.Flush()
                         arquivo.Write(StrLine)
                         StrLine.Remove(0, StrLine.Length)
@@ -303,7 +303,7 @@ Partial Public Class SpedPisCofins
                             StrLine.Append(Reg181.QUANT_BC_PIS.Trim & "|")
                             StrLine.Append(Reg181.ALIQ_PIS_QUANT.Trim & "|")
                             StrLine.Append(Reg181.VL_PIS.Trim & "|")
-                            StrLine.Append(Reg181.COD_CTA.Trim & "|" & System.Environment.NewLine.ToString)
+                            StrLine.Append(Reg181.COD_CTA.Trim & "|" & System.Environment.NewLine)
                             arquivo.Flush()
                             arquivo.Write(StrLine)
                             StrLine.Remove(0, StrLine.Length)
@@ -330,7 +330,7 @@ Partial Public Class SpedPisCofins
                             StrLine.Append(Reg185.QUANT_BC_COFINS.Trim & "|")
                             StrLine.Append(Reg185.ALIQ_COFINS_QUANT.Trim & "|")
                             StrLine.Append(Reg185.VL_COFINS.Trim & "|")
-                            StrLine.Append(Reg185.COD_CTA.Trim & "|" & System.Environment.NewLine.ToString)
+                            StrLine.Append(Reg185.COD_CTA.Trim & "|" & System.Environment.NewLine)
                             arquivo.Flush()
                             arquivo.Write(StrLine)
                             StrLine.Remove(0, StrLine.Length)
@@ -357,7 +357,7 @@ Partial Public Class SpedPisCofins
                         StrLine.Append(Reg190.COD_ITEM.Trim & "|")
                         StrLine.Append(Reg190.COD_NCM.Trim & "|")
                         StrLine.Append(Reg190.EX_IPI.Trim & "|")
-                        StrLine.Append(Reg190.TotItem & "|" & System.Environment.NewLine.ToString)
+                        StrLine.Append(Reg190.TotItem & "|" & System.Environment.NewLine)
                         arquivo.Flush()
                         arquivo.Write(StrLine)
                         StrLine.Remove(0, StrLine.Length)
@@ -386,7 +386,7 @@ Partial Public Class SpedPisCofins
                             StrLine.Append(Reg191.QUANT_BC_PIS.Trim & "|")
                             StrLine.Append(Reg191.ALIQ_PIS_QUANT.Trim & "|")
                             StrLine.Append(Reg191.VL_PIS.Trim & "|")
-                            StrLine.Append(Reg191.COD_CTA.Trim & "|" & System.Environment.NewLine.ToString)
+                            StrLine.Append(Reg191.COD_CTA.Trim & "|" & System.Environment.NewLine)
                             arquivo.Flush()
                             arquivo.Write(StrLine)
                             StrLine.Remove(0, StrLine.Length)
@@ -414,7 +414,7 @@ Partial Public Class SpedPisCofins
                             StrLine.Append(Reg195.QUANT_BC_COFINS.Trim & "|")
                             StrLine.Append(Reg195.ALIQ_COFINS_QUANT.Trim & "|")
                             StrLine.Append(Reg195.VL_COFINS.Trim & "|")
-                            StrLine.Append(Reg195.COD_CTA.Trim & "|" & System.Environment.NewLine.ToString)
+                            StrLine.Append(Reg195.COD_CTA.Trim & "|" & System.Environment.NewLine)
                             arquivo.Flush()
                             arquivo.Write(StrLine)
                             StrLine.Remove(0, StrLine.Length)
@@ -443,7 +443,7 @@ Partial Public Class SpedPisCofins
                     StrLine.Append(_moEPCD.C380.NUM_DOC_INI.Trim & "|")
                     StrLine.Append(_moEPCD.C380.NUM_DOC_FIN.Trim & "|")
                     StrLine.Append(_moEPCD.C380.VL_DOC.Trim & "|")
-                    StrLine.Append(_moEPCD.C380.VL_DOC_CANC & "|" & System.Environment.NewLine.ToString)
+                    StrLine.Append(_moEPCD.C380.VL_DOC_CANC & "|" & System.Environment.NewLine)
                     arquivo.Flush()              'manter aqui pois sao arquivos grandes, e dessa forma resolve o problema de estouro de memoria
                     arquivo.Write(StrLine)
                     StrLine.Remove(0, StrLine.Length)
@@ -463,7 +463,7 @@ Partial Public Class SpedPisCofins
                     StrLine.Append(_moEPCD.C381.QUANT_BC_PIS.Trim & "|")
                     StrLine.Append(_moEPCD.C381.ALIQ_PIS_QUANT.Trim & "|")
                     StrLine.Append(_moEPCD.C381.VL_PIS.Trim & "|")
-                    StrLine.Append(_moEPCD.C381.COD_CTA & "|" & System.Environment.NewLine.ToString)
+                    StrLine.Append(_moEPCD.C381.COD_CTA & "|" & System.Environment.NewLine)
                     arquivo.Flush()              'manter aqui pois sao arquivos grandes, e dessa forma resolve o problema de estouro de memoria
                     arquivo.Write(StrLine)
                     StrLine.Remove(0, StrLine.Length)
@@ -481,7 +481,7 @@ Partial Public Class SpedPisCofins
                     StrLine.Append(_moEPCD.C385.QUANT_BC_COFINS.Trim & "|")
                     StrLine.Append(_moEPCD.C385.ALIQ_COFINS_QUANT.Trim & "|")
                     StrLine.Append(_moEPCD.C385.VL_COFINS.Trim & "|")
-                    StrLine.Append(_moEPCD.C385.COD_CTA & "|" & System.Environment.NewLine.ToString)
+                    StrLine.Append(_moEPCD.C385.COD_CTA & "|" & System.Environment.NewLine)
                     arquivo.Flush()              'manter aqui pois sao arquivos grandes, e dessa forma resolve o problema de estouro de memoria
                     arquivo.Write(StrLine)
                     StrLine.Remove(0, StrLine.Length)
@@ -497,7 +497,7 @@ Partial Public Class SpedPisCofins
                     StrLine.Append(_moEPCD.C395.SUB_SER.Trim & "|")
                     StrLine.Append(_moEPCD.C395.NUM_DOC.Trim & "|")
                     StrLine.Append(_moEPCD.C395.DT_DOC.Trim & "|")
-                    StrLine.Append(_moEPCD.C395.VL_DOC & "|" & System.Environment.NewLine.ToString)
+                    StrLine.Append(_moEPCD.C395.VL_DOC & "|" & System.Environment.NewLine)
                     arquivo.Flush()              'manter aqui pois sao arquivos grandes, e dessa forma resolve o problema de estouro de memoria
                     arquivo.Write(StrLine)
                     StrLine.Remove(0, StrLine.Length)
@@ -520,7 +520,7 @@ Partial Public Class SpedPisCofins
                     StrLine.Append(_moEPCD.C396.VL_BC_COFINS.Trim & "|")
                     StrLine.Append(_moEPCD.C396.ALIQ_COFINS.Trim & "|")
                     StrLine.Append(_moEPCD.C396.VL_COFINS.Trim & "|")
-                    StrLine.Append(_moEPCD.C396.COD_CTA & "|" & System.Environment.NewLine.ToString)
+                    StrLine.Append(_moEPCD.C396.COD_CTA & "|" & System.Environment.NewLine)
                     arquivo.Flush()              'manter aqui pois sao arquivos grandes, e dessa forma resolve o problema de estouro de memoria
                     arquivo.Write(StrLine)
                     StrLine.Remove(0, StrLine.Length)
@@ -537,7 +537,7 @@ Partial Public Class SpedPisCofins
                         StrLine.Append(RegC400.COD_MOD.Trim & "|")
                         StrLine.Append(RegC400.ECF_MOD.Trim & "|")
                         StrLine.Append(RegC400.ECF_FAB.Trim & "|")
-                        StrLine.Append(RegC400.ECF_CX & "|" & System.Environment.NewLine.ToString)
+                        StrLine.Append(RegC400.ECF_CX & "|" & System.Environment.NewLine)
                         arquivo.Flush()
                         arquivo.Write(StrLine)
                         StrLine.Remove(0, StrLine.Length)
@@ -564,7 +564,7 @@ Partial Public Class SpedPisCofins
                             StrLine.Append(RegC405.CRZ.Trim & "|")
                             StrLine.Append(RegC405.NUM_COO_FIN.Trim & "|")
                             StrLine.Append(RegC405.GT_FIN.Trim & "|")
-                            StrLine.Append(RegC405.VL_BRT & "|" & System.Environment.NewLine.ToString)
+                            StrLine.Append(RegC405.VL_BRT & "|" & System.Environment.NewLine)
                             arquivo.Flush()
                             arquivo.Write(StrLine)
                             StrLine.Remove(0, StrLine.Length)
@@ -591,7 +591,7 @@ Partial Public Class SpedPisCofins
                                 StrLine.Append(RegC481.ALIQ_PIS_QUANT.Trim & "|")
                                 StrLine.Append(RegC481.VL_PIS.Trim & "|")
                                 StrLine.Append(RegC481.COD_ITEM.Trim & "|")
-                                StrLine.Append(RegC481.COD_CTA & "|" & System.Environment.NewLine.ToString)
+                                StrLine.Append(RegC481.COD_CTA & "|" & System.Environment.NewLine)
                                 arquivo.Flush()              'manter aqui pois sao arquivos grandes, e dessa forma resolve o problema de estouro de memoria
                                 arquivo.Write(StrLine)
                                 StrLine.Remove(0, StrLine.Length)
@@ -618,7 +618,7 @@ Partial Public Class SpedPisCofins
                                 StrLine.Append(RegC485.ALIQ_COFINS_QUANT.Trim & "|")
                                 StrLine.Append(RegC485.VL_COFINS.Trim & "|")
                                 StrLine.Append(RegC485.COD_ITEM.Trim & "|")
-                                StrLine.Append(RegC485.COD_CTA & "|" & System.Environment.NewLine.ToString)
+                                StrLine.Append(RegC485.COD_CTA & "|" & System.Environment.NewLine)
                                 arquivo.Flush()              'manter aqui pois sao arquivos grandes, e dessa forma resolve o problema de estouro de memoria
                                 arquivo.Write(StrLine)
                                 StrLine.Remove(0, StrLine.Length)
@@ -642,7 +642,7 @@ Partial Public Class SpedPisCofins
                     StrLine.Append("|" & _moEPCD.C490.REG.Trim & "|")
                     StrLine.Append(_moEPCD.C490.DT_DOC_INI.Trim & "|")
                     StrLine.Append(_moEPCD.C490.DT_DOC_FIN.Trim & "|")
-                    StrLine.Append(_moEPCD.C490.COD_MOD & "|" & System.Environment.NewLine.ToString)
+                    StrLine.Append(_moEPCD.C490.COD_MOD & "|" & System.Environment.NewLine)
                     arquivo.Flush()              'manter aqui pois sao arquivos grandes, e dessa forma resolve o problema de estouro de memoria
                     arquivo.Write(StrLine)
                     StrLine.Remove(0, StrLine.Length)
@@ -669,7 +669,7 @@ Partial Public Class SpedPisCofins
                         StrLine.Append(RegC491.QUANT_BC_PIS.Trim & "|")
                         StrLine.Append(RegC491.ALIQ_PIS_QUANT.Trim & "|")
                         StrLine.Append(RegC491.VL_PIS.Trim & "|")
-                        StrLine.Append(RegC491.COD_CTA & "|" & System.Environment.NewLine.ToString)
+                        StrLine.Append(RegC491.COD_CTA & "|" & System.Environment.NewLine)
                         arquivo.Flush()              'manter aqui pois sao arquivos grandes, e dessa forma resolve o problema de estouro de memoria
                         arquivo.Write(StrLine)
                         StrLine.Remove(0, StrLine.Length)
@@ -702,7 +702,7 @@ Partial Public Class SpedPisCofins
                         StrLine.Append(RegC495.QUANT_BC_COFINS.Trim & "|")
                         StrLine.Append(RegC495.ALIQ_COFINS_QUANT.Trim & "|")
                         StrLine.Append(RegC495.VL_COFINS.Trim & "|")
-                        StrLine.Append(RegC495.COD_CTA & "|" & System.Environment.NewLine.ToString)
+                        StrLine.Append(RegC495.COD_CTA & "|" & System.Environment.NewLine)
                         arquivo.Flush()              'manter aqui pois sao arquivos grandes, e dessa forma resolve o problema de estouro de memoria
                         arquivo.Write(StrLine)
                         StrLine.Remove(0, StrLine.Length)
@@ -743,7 +743,7 @@ Partial Public Class SpedPisCofins
                         StrLine.Append(ItemRegistroC500.COD_INF.Trim & "|")
                         StrLine.Append(ItemRegistroC500.VL_PIS.Trim & "|")
                         StrLine.Append(ItemRegistroC500.VL_COFINS.Trim & "|")
-                        StrLine.Append(ItemRegistroC500.CHV_DOCe & "|" & System.Environment.NewLine.ToString)
+                        StrLine.Append(ItemRegistroC500.CHV_DOCe & "|" & System.Environment.NewLine)
 
                         arquivo.Flush()              'manter aqui pois sao arquivos grandes, e dessa forma resolve o problema de estouro de memoria
                         arquivo.Write(StrLine)
@@ -770,7 +770,7 @@ Partial Public Class SpedPisCofins
                             StrLine.Append(ItemRegistroC501.VL_BC_PIS.Trim & "|")
                             StrLine.Append(ItemRegistroC501.ALIQ_PIS.Trim & "|")
                             StrLine.Append(ItemRegistroC501.VL_PIS.Trim & "|")
-                            StrLine.Append(ItemRegistroC501.COD_CTA & "|" & System.Environment.NewLine.ToString)
+                            StrLine.Append(ItemRegistroC501.COD_CTA & "|" & System.Environment.NewLine)
 
                             arquivo.Flush()              'manter aqui pois sao arquivos grandes, e dessa forma resolve o problema de estouro de memoria
                             arquivo.Write(StrLine)
@@ -798,7 +798,7 @@ Partial Public Class SpedPisCofins
                             StrLine.Append(ItemRegistroC505.VL_BC_COFINS.Trim & "|")
                             StrLine.Append(ItemRegistroC505.ALIQ_COFINS.Trim & "|")
                             StrLine.Append(ItemRegistroC505.VL_COFINS.Trim & "|")
-                            StrLine.Append(ItemRegistroC505.COD_CTA & "|" & System.Environment.NewLine.ToString)
+                            StrLine.Append(ItemRegistroC505.COD_CTA & "|" & System.Environment.NewLine)
 
                             arquivo.Flush()              'manter aqui pois sao arquivos grandes, e dessa forma resolve o problema de estouro de memoria
                             arquivo.Write(StrLine)
@@ -835,7 +835,7 @@ Partial Public Class SpedPisCofins
                         StrLine.Append(ItemRegistroC500.VL_ICMS.Trim & "|")
                         StrLine.Append(ItemRegistroC500.COD_INF.Trim & "|")
                         StrLine.Append(ItemRegistroC500.VL_PIS.Trim & "|")
-                        StrLine.Append(ItemRegistroC500.VL_COFINS & "|" & System.Environment.NewLine.ToString)
+                        StrLine.Append(ItemRegistroC500.VL_COFINS & "|" & System.Environment.NewLine)
                         arquivo.Flush()              'manter aqui pois sao arquivos grandes, e dessa forma resolve o problema de estouro de memoria
                         arquivo.Write(StrLine)
                         StrLine.Remove(0, StrLine.Length)
@@ -861,7 +861,7 @@ Partial Public Class SpedPisCofins
                             StrLine.Append(ItemRegistroC501.VL_BC_PIS.Trim & "|")
                             StrLine.Append(ItemRegistroC501.ALIQ_PIS.Trim & "|")
                             StrLine.Append(ItemRegistroC501.VL_PIS.Trim & "|")
-                            StrLine.Append(ItemRegistroC501.COD_CTA & "|" & System.Environment.NewLine.ToString)
+                            StrLine.Append(ItemRegistroC501.COD_CTA & "|" & System.Environment.NewLine)
 
                             arquivo.Flush()              'manter aqui pois sao arquivos grandes, e dessa forma resolve o problema de estouro de memoria
                             arquivo.Write(StrLine)
@@ -889,7 +889,7 @@ Partial Public Class SpedPisCofins
                             StrLine.Append(ItemRegistroC505.VL_BC_COFINS.Trim & "|")
                             StrLine.Append(ItemRegistroC505.ALIQ_COFINS.Trim & "|")
                             StrLine.Append(ItemRegistroC505.VL_COFINS.Trim & "|")
-                            StrLine.Append(ItemRegistroC505.COD_CTA & "|" & System.Environment.NewLine.ToString)
+                            StrLine.Append(ItemRegistroC505.COD_CTA & "|" & System.Environment.NewLine)
 
                             arquivo.Flush()              'manter aqui pois sao arquivos grandes, e dessa forma resolve o problema de estouro de memoria
                             arquivo.Write(StrLine)
@@ -932,7 +932,7 @@ Partial Public Class SpedPisCofins
                     StrLine.Append(_moEPCD.C600.VL_BC_ICMS_ST.Trim & "|")
                     StrLine.Append(_moEPCD.C600.VL_ICMS_ST.Trim & "|")
                     StrLine.Append(_moEPCD.C600.VL_PIS.Trim & "|")
-                    StrLine.Append(_moEPCD.C600.VL_COFINS & "|" & System.Environment.NewLine.ToString)
+                    StrLine.Append(_moEPCD.C600.VL_COFINS & "|" & System.Environment.NewLine)
                     arquivo.Flush()              'manter aqui pois sao arquivos grandes, e dessa forma resolve o problema de estouro de memoria
                     arquivo.Write(StrLine)
                     StrLine.Remove(0, StrLine.Length)
@@ -947,7 +947,7 @@ Partial Public Class SpedPisCofins
                     StrLine.Append(_moEPCD.C601.VL_BC_PIS.Trim & "|")
                     StrLine.Append(_moEPCD.C601.ALIQ_PIS.Trim & "|")
                     StrLine.Append(_moEPCD.C601.VL_PIS.Trim & "|")
-                    StrLine.Append(_moEPCD.C601.COD_CTA & "|" & System.Environment.NewLine.ToString)
+                    StrLine.Append(_moEPCD.C601.COD_CTA & "|" & System.Environment.NewLine)
                     arquivo.Flush()              'manter aqui pois sao arquivos grandes, e dessa forma resolve o problema de estouro de memoria
                     arquivo.Write(StrLine)
                     StrLine.Remove(0, StrLine.Length)
@@ -962,7 +962,7 @@ Partial Public Class SpedPisCofins
                     StrLine.Append(_moEPCD.C605.VL_BC_COFINS.Trim & "|")
                     StrLine.Append(_moEPCD.C605.ALIQ_COFINS.Trim & "|")
                     StrLine.Append(_moEPCD.C605.VL_COFINS.Trim & "|")
-                    StrLine.Append(_moEPCD.C605.COD_CTA & "|" & System.Environment.NewLine.ToString)
+                    StrLine.Append(_moEPCD.C605.COD_CTA & "|" & System.Environment.NewLine)
                     arquivo.Flush()
                     arquivo.Write(StrLine)
                     StrLine.Remove(0, StrLine.Length)
@@ -973,7 +973,7 @@ Partial Public Class SpedPisCofins
                 If Not (_moEPCD.C609 Is Nothing) Then
                     StrLine.Append("|" & _moEPCD.C609.REG.Trim & "|")
                     StrLine.Append(_moEPCD.C609.NUM_PROC.Trim & "|")
-                    StrLine.Append(_moEPCD.C609.IND_PROC & "|" & System.Environment.NewLine.ToString)
+                    StrLine.Append(_moEPCD.C609.IND_PROC & "|" & System.Environment.NewLine)
                     arquivo.Flush()
                     arquivo.Write(StrLine)
                     StrLine.Remove(0, StrLine.Length)
@@ -996,7 +996,7 @@ Partial Public Class SpedPisCofins
                 StrLine.Append(RegC860.NR_SAT.Trim & "|")
                 StrLine.Append(RegC860.DT_DOC.Trim & "|")
                 StrLine.Append(RegC860.DOC_INI.Trim & "|")
-                StrLine.Append(RegC860.DOC_FIM & "|" & System.Environment.NewLine.ToString)
+                StrLine.Append(RegC860.DOC_FIM & "|" & System.Environment.NewLine)
                 arquivo.Flush()              'manter aqui pois sao arquivos grandes, e dessa forma resolve o problema de estouro de memoria
                 arquivo.Write(StrLine)
                 StrLine.Remove(0, StrLine.Length)
@@ -1027,7 +1027,7 @@ Partial Public Class SpedPisCofins
                     StrLine.Append(RegC870.VL_BC_COFINS.Trim & "|")
                     StrLine.Append(RegC870.ALIQ_COFINS.Trim & "|")
                     StrLine.Append(RegC870.VL_COFINS.Trim & "|")
-                    StrLine.Append(RegC870.COD_CTA & "|" & System.Environment.NewLine.ToString)
+                    StrLine.Append(RegC870.COD_CTA & "|" & System.Environment.NewLine)
                     arquivo.Flush()              'manter aqui pois sao arquivos grandes, e dessa forma resolve o problema de estouro de memoria
                     arquivo.Write(StrLine)
                     StrLine.Remove(0, StrLine.Length)
@@ -1056,7 +1056,7 @@ Partial Public Class SpedPisCofins
                 ' ContadorRegistroC is not declared in this method, and this method only adds to
                 ' it. The value written here is whatever it held on entry plus every line counted
                 ' above.
-                StrLine.Append(ContadorRegistroC.ToString & "|" & System.Environment.NewLine.ToString)
+                StrLine.Append(ContadorRegistroC.ToString & "|" & System.Environment.NewLine)
                 arquivo.Flush() 'manter aqui pois sao arquivos grandes, e dessa forma resolve o problema de estouro de memoria
                 arquivo.Write(StrLine)
                 StrLine.Remove(0, StrLine.Length)

@@ -26,7 +26,7 @@ Partial Public Class SpedPisCofins
             ' Every line has the form "|REG|field|...|" followed by a newline. A Nothing field
             ' makes Trim throw, while an empty string gives an empty field ("||").
             VarLinha.Append("|" & _moEPCD.D001.REG.Trim & "|")
-            VarLinha.Append(_moEPCD.D001.IND_MOV.Trim & "|" & Environment.NewLine.ToString)
+            VarLinha.Append(_moEPCD.D001.IND_MOV.Trim & "|" & Environment.NewLine)
             arquivo.Flush()
             arquivo.Write(VarLinha)
             ' Clears the buffer so the next record starts empty. Without this, each write would
@@ -55,7 +55,7 @@ Partial Public Class SpedPisCofins
 
             varcodfil = reg_D010.COD_FILIAL
             VarLinha.Append("|" & reg_D010.REG.Trim & "|")
-            VarLinha.Append(reg_D010.CNPJ.Trim & "|" & Environment.NewLine.ToString)
+            VarLinha.Append(reg_D010.CNPJ.Trim & "|" & Environment.NewLine)
 
             ContadorRegistroD += 1
 
@@ -99,7 +99,7 @@ Partial Public Class SpedPisCofins
                 VarLinha.Append(reg_D100.VL_ICMS.Trim & "|")
                 VarLinha.Append(reg_D100.VL_NT.Trim & "|")
                 VarLinha.Append(reg_D100.COD_INF.Trim & "|")
-                VarLinha.Append(reg_D100.COD_CTA.Trim & "|" & Environment.NewLine.ToString)
+                VarLinha.Append(reg_D100.COD_CTA.Trim & "|" & Environment.NewLine)
                 arquivo.Flush()
                 arquivo.Write(VarLinha)
                 VarLinha.Remove(0, VarLinha.Length)
@@ -127,7 +127,7 @@ Partial Public Class SpedPisCofins
                     VarLinha.Append(reg_D101.VL_BC_PIS.Trim & "|")
                     VarLinha.Append(reg_D101.ALIQ_PIS.Trim & "|")
                     VarLinha.Append(reg_D101.VL_PIS.Trim & "|")
-                    VarLinha.Append(reg_D101.COD_CTA.Trim & "|" & Environment.NewLine.ToString)
+                    VarLinha.Append(reg_D101.COD_CTA.Trim & "|" & Environment.NewLine)
                     arquivo.Flush()
                     arquivo.Write(VarLinha)
                     VarLinha.Remove(0, VarLinha.Length)
@@ -159,7 +159,7 @@ Partial Public Class SpedPisCofins
                     VarLinha.Append(reg_D105.VL_BC_COFINS.Trim & "|")
                     VarLinha.Append(reg_D105.ALIQ_COFINS.Trim & "|")
                     VarLinha.Append(reg_D105.VL_COFINS.Trim & "|")
-                    VarLinha.Append(reg_D105.COD_CTA.Trim & "|" & Environment.NewLine.ToString)
+                    VarLinha.Append(reg_D105.COD_CTA.Trim & "|" & Environment.NewLine)
                     arquivo.Flush()
                     arquivo.Write(VarLinha)
                     VarLinha.Remove(0, VarLinha.Length)
@@ -204,7 +204,7 @@ Partial Public Class SpedPisCofins
                 VarLinha.Append(reg_D500.COD_INF.Trim & "|")
                 VarLinha.Append(reg_D500.VL_PIS.Trim & "|")
                 VarLinha.Append(reg_D500.VL_COFINS.Trim & "|")
-                VarLinha.Append(reg_D500.CHV_NFE.Trim & "|" & Environment.NewLine.ToString)
+                VarLinha.Append(reg_D500.CHV_NFE.Trim & "|" & Environment.NewLine)
                 arquivo.Flush()
                 arquivo.Write(VarLinha)
                 VarLinha.Remove(0, VarLinha.Length)
@@ -233,7 +233,7 @@ Partial Public Class SpedPisCofins
                     VarLinha.Append(Reg_D501.VL_BC_PIS.Trim & "|")
                     VarLinha.Append(Reg_D501.ALIQ_PIS.Trim & "|")
                     VarLinha.Append(Reg_D501.VL_PIS.Trim & "|")
-                    VarLinha.Append(Reg_D501.COD_CTA.Trim & "|" & Environment.NewLine.ToString)
+                    VarLinha.Append(Reg_D501.COD_CTA.Trim & "|" & Environment.NewLine)
                     arquivo.Flush()
                     arquivo.Write(VarLinha)
                     VarLinha.Remove(0, VarLinha.Length)
@@ -261,7 +261,7 @@ Partial Public Class SpedPisCofins
                     VarLinha.Append(Reg_D505.VL_BC_COFINS.Trim & "|")
                     VarLinha.Append(Reg_D505.ALIQ_COFINS.Trim & "|")
                     VarLinha.Append(Reg_D505.VL_COFINS.Trim & "|")
-                    VarLinha.Append(Reg_D505.COD_CTA.Trim & "|" & Environment.NewLine.ToString)
+                    VarLinha.Append(Reg_D505.COD_CTA.Trim & "|" & Environment.NewLine)
                     arquivo.Flush()
                     arquivo.Write(VarLinha)
                     VarLinha.Remove(0, VarLinha.Length)
@@ -293,7 +293,7 @@ Partial Public Class SpedPisCofins
             ' example, D001, one D010, one D100 with one D101 and one D105, plus D990, gives 6.
             ContadorRegistroD += 1
             VarLinha.Append("|" & _moEPCD.D990.REG.Trim & "|")
-            VarLinha.Append(ContadorRegistroD.ToString & "|" & Environment.NewLine.ToString)
+            VarLinha.Append(ContadorRegistroD.ToString & "|" & Environment.NewLine)
             arquivo.Flush()
             arquivo.Write(VarLinha)
             VarLinha.Remove(0, VarLinha.Length)

@@ -35,7 +35,7 @@ Partial Public Class SpedPisCofins
             'BLOCO F - ABERTURA DO BLOCO F
             Texto.Append("" & "|" & _moEPCD.F001.REG.Trim & "|")
 
-            Texto.Append(_moEPCD.F001.IND_MOV.Trim & "|" & System.Environment.NewLine.ToString())
+            Texto.Append(_moEPCD.F001.IND_MOV.Trim & "|" & System.Environment.NewLine)
 
             arquivo.Flush()
             arquivo.Write(Texto)
@@ -72,7 +72,7 @@ Partial Public Class SpedPisCofins
 
             ' Each record starts with a pipe and ends with a pipe and a line break, so the fields
             ' sit between delimiters, as in |F010|cnpj|.
-            Texto.Append(_rF010.CNPJ.Trim & "|" & System.Environment.NewLine.ToString())
+            Texto.Append(_rF010.CNPJ.Trim & "|" & System.Environment.NewLine)
 
             arquivo.Flush()
             arquivo.Write(Texto)
@@ -119,7 +119,7 @@ Partial Public Class SpedPisCofins
                 Texto.Append(_rF100.IND_ORIG_CRED.Trim & "|")
                 Texto.Append(_rF100.COD_CTA.Trim & "|")
                 Texto.Append(_rF100.COD_CCUS.Trim & "|")
-                Texto.Append(_rF100.DESC_DOC_OPER.Trim & "|" & System.Environment.NewLine.ToString())
+                Texto.Append(_rF100.DESC_DOC_OPER.Trim & "|" & System.Environment.NewLine)
 
                 arquivo.Flush()
                 arquivo.Write(Texto)
@@ -150,7 +150,7 @@ Partial Public Class SpedPisCofins
                 ' Reg F100 Complemento 15/01/2025
                 Texto.Append("" & "|" & _moEPCD.F111.REG.Trim & "|")
                 Texto.Append(_moEPCD.F111.NUM_PROC.Trim & "|")
-                Texto.Append(_moEPCD.F111.IND_PROC.Trim & "|" & System.Environment.NewLine.ToString())
+                Texto.Append(_moEPCD.F111.IND_PROC.Trim & "|" & System.Environment.NewLine)
                 arquivo.Flush()
                 arquivo.Write(Texto)
                 Texto.Remove(0, Texto.Length)
@@ -178,7 +178,7 @@ Partial Public Class SpedPisCofins
                 Texto.Append(_rF120.VL_COFINS.Trim & "|")
                 Texto.Append(_rF120.COD_CTA.Trim & "|")
                 Texto.Append(_rF120.COD_CCUS.Trim & "|")
-                Texto.Append(_rF120.DESC_BEM_IMOB.Trim & "|" & System.Environment.NewLine.ToString())
+                Texto.Append(_rF120.DESC_BEM_IMOB.Trim & "|" & System.Environment.NewLine)
 
                 arquivo.Flush()
                 arquivo.Write(Texto)
@@ -204,7 +204,7 @@ Partial Public Class SpedPisCofins
                 ' Reg F120 Complemento 15/01/2025 
                 Texto.Append("" & "|" & _moEPCD.F129.REG.Trim & "|")
                 Texto.Append(_moEPCD.F129.NUM_PROC.Trim & "|")
-                Texto.Append(_moEPCD.F129.IND_PROC.Trim & "|" & System.Environment.NewLine.ToString())
+                Texto.Append(_moEPCD.F129.IND_PROC.Trim & "|" & System.Environment.NewLine)
                 arquivo.Flush()
                 arquivo.Write(Texto)
                 Texto.Remove(0, Texto.Length)
@@ -235,7 +235,7 @@ Partial Public Class SpedPisCofins
                 Texto.Append(_moEPCD.F130.VL_COFINS.Trim & "|")
                 Texto.Append(_moEPCD.F130.COD_CTA.Trim & "|")
                 Texto.Append(_moEPCD.F130.COD_CCUS.Trim & "|")
-                Texto.Append(_moEPCD.F130.DESC_BEM_IMOB.Trim & "|" & System.Environment.NewLine.ToString())
+                Texto.Append(_moEPCD.F130.DESC_BEM_IMOB.Trim & "|" & System.Environment.NewLine)
 
                 arquivo.Flush()
                 arquivo.Write(Texto)
@@ -248,7 +248,7 @@ Partial Public Class SpedPisCofins
                 ' Reg F130 Complemento 15/01/2025 
                 Texto.Append("" & "|" & _moEPCD.F139.REG.Trim & "|")
                 Texto.Append(_moEPCD.F139.NUM_PROC.Trim & "|")
-                Texto.Append(_moEPCD.F139.IND_PROC.Trim & "|" & System.Environment.NewLine.ToString())
+                Texto.Append(_moEPCD.F139.IND_PROC.Trim & "|" & System.Environment.NewLine)
 
                 arquivo.Flush()
                 arquivo.Write(Texto)
@@ -272,7 +272,7 @@ Partial Public Class SpedPisCofins
                 Texto.Append(_moEPCD.F150.ALIQ_COFINS.Trim & "|")
                 Texto.Append(_moEPCD.F150.VL_CRED_COFINS.Trim & "|")
                 Texto.Append(_moEPCD.F150.DESC_EST.Trim & "|")
-                Texto.Append(_moEPCD.F150.COD_CTA.Trim & "|" & System.Environment.NewLine.ToString())
+                Texto.Append(_moEPCD.F150.COD_CTA.Trim & "|" & System.Environment.NewLine)
 
                 arquivo.Flush()
                 arquivo.Write(Texto)
@@ -305,7 +305,7 @@ Partial Public Class SpedPisCofins
                 Texto.Append(_moEPCD.F200.VL_COFINS.Trim & "|")
                 Texto.Append(_moEPCD.F200.PERC_REC_RECEB.Trim & "|")
                 Texto.Append(_moEPCD.F200.IND_NAT_EMP.Trim & "|")
-                Texto.Append(_moEPCD.F200.INF_COMP.Trim & "|" & System.Environment.NewLine.ToString())
+                Texto.Append(_moEPCD.F200.INF_COMP.Trim & "|" & System.Environment.NewLine)
 
                 arquivo.Flush()
                 arquivo.Write(Texto)
@@ -334,7 +334,7 @@ Partial Public Class SpedPisCofins
                 Texto.Append(_moEPCD.F205.VL_CRED_COFINS_ACUM.Trim & "|")
                 Texto.Append(_moEPCD.F205.VL_CRED_COFINS_DESC_ANT.Trim & "|")
                 Texto.Append(_moEPCD.F205.VL_CRED_COFINS_DESC.Trim & "|")
-                Texto.Append(_moEPCD.F205.VL_CRED_COFINS_DESC_FUT.Trim & "|" & System.Environment.NewLine.ToString())
+                Texto.Append(_moEPCD.F205.VL_CRED_COFINS_DESC_FUT.Trim & "|" & System.Environment.NewLine)
 
                 arquivo.Flush()
                 arquivo.Write(Texto)
@@ -356,7 +356,7 @@ Partial Public Class SpedPisCofins
                 Texto.Append(_moEPCD.F210.VL_CRED_PIS_UTIL.Trim & "|")
                 Texto.Append(_moEPCD.F210.CST_COFINS.Trim & "|")
                 Texto.Append(_moEPCD.F210.ALIQ_COFINS.Trim & "|")
-                Texto.Append(_moEPCD.F210.VL_CRED_COFINS_UTIL.Trim & "|" & System.Environment.NewLine.ToString())
+                Texto.Append(_moEPCD.F210.VL_CRED_COFINS_UTIL.Trim & "|" & System.Environment.NewLine)
 
                 arquivo.Flush()
                 arquivo.Write(Texto)
@@ -370,7 +370,7 @@ Partial Public Class SpedPisCofins
                 ' 211
                 Texto.Append("" & "|" & _moEPCD.F211.REG.Trim & "|")
                 Texto.Append(_moEPCD.F211.NUM_PROC.Trim & "|")
-                Texto.Append(_moEPCD.F211.IND_PROC.Trim & "|" & System.Environment.NewLine.ToString())
+                Texto.Append(_moEPCD.F211.IND_PROC.Trim & "|" & System.Environment.NewLine)
 
                 arquivo.Flush()
                 arquivo.Write(Texto)
@@ -392,7 +392,7 @@ Partial Public Class SpedPisCofins
                 Texto.Append(_moEPCD.F600.CNPJ.Trim & "|")
                 Texto.Append(_moEPCD.F600.VL_RET_PIS.Trim & "|")
                 Texto.Append(_moEPCD.F600.VL_RET_COFINS.Trim & "|")
-                Texto.Append(_moEPCD.F600.IND_DEC.Trim & "|" & System.Environment.NewLine.ToString())
+                Texto.Append(_moEPCD.F600.IND_DEC.Trim & "|" & System.Environment.NewLine)
                 arquivo.Flush()
                 arquivo.Write(Texto)
                 Texto.Remove(0, Texto.Length)
@@ -410,7 +410,7 @@ Partial Public Class SpedPisCofins
                 Texto.Append(_moEPCD.F700.VL_DED_COFINS.Trim & "|")
                 Texto.Append(_moEPCD.F700.VL_BC_OPER.Trim & "|")
                 Texto.Append(_moEPCD.F700.CNPJ.Trim & "|")
-                Texto.Append(_moEPCD.F700.INF_COMP.Trim & "|" & System.Environment.NewLine.ToString())
+                Texto.Append(_moEPCD.F700.INF_COMP.Trim & "|" & System.Environment.NewLine)
 
                 arquivo.Flush()
                 arquivo.Write(Texto)
@@ -429,7 +429,7 @@ Partial Public Class SpedPisCofins
                 Texto.Append(_moEPCD.F800.COD_CRED.Trim & "|")
                 Texto.Append(_moEPCD.F800.VL_CRED_PIS.Trim & "|")
                 Texto.Append(_moEPCD.F800.VL_CRED_COFINS.Trim & "|")
-                Texto.Append(_moEPCD.F800.PER_CRED_CIS.Trim & "|" & System.Environment.NewLine.ToString())
+                Texto.Append(_moEPCD.F800.PER_CRED_CIS.Trim & "|" & System.Environment.NewLine)
 
                 arquivo.Flush()
                 arquivo.Write(Texto)
@@ -450,7 +450,7 @@ Partial Public Class SpedPisCofins
             Texto.Append("" & "|" & _moEPCD.F990.REG.Trim & "|")
 
             ' The count goes out as a plain integer, with no padding.
-            Texto.Append(ContadorRegistroF.ToString & "|" & System.Environment.NewLine.ToString())
+            Texto.Append(ContadorRegistroF.ToString & "|" & System.Environment.NewLine)
 
             arquivo.Flush()
             arquivo.Write(Texto)

@@ -37,7 +37,7 @@ Partial Public Class SpedPisCofins
         If Not _moEPCD.M001 Is Nothing Then
             ''''''''''''''''''''''''''''''''''REGISTRO ""M001" ABERTURA DO BLOCO""""""""""''''''''''''''''''''
             txt.Append("|" & _moEPCD.M001.REG.Trim & "|")
-            txt.Append(_moEPCD.M001.IND_MOV.Trim & "|" & Environment.NewLine.ToString)
+            txt.Append(_moEPCD.M001.IND_MOV.Trim & "|" & Environment.NewLine)
 
             ' Flush runs before Write, so each line is only pushed out by the next record's flush.
             ' arquivo is never closed here, so flushing or closing after the last line is left to
@@ -84,7 +84,7 @@ Partial Public Class SpedPisCofins
             txt.Append(IM100.VL_CRED_DISP.Trim & "|")
             txt.Append(IM100.IND_DESC_CRED.Trim & "|")
             txt.Append(IM100.VL_CRED_DESC.Trim & "|")
-            txt.Append(IM100.SLD_CRED.Trim & "|" & Environment.NewLine.ToString)
+            txt.Append(IM100.SLD_CRED.Trim & "|" & Environment.NewLine)
 
             arquivo.Flush()
             arquivo.Write(txt)
@@ -123,7 +123,7 @@ Partial Public Class SpedPisCofins
                 txt.Append(IM105.VL_BC_PIS.Trim & "|")
                 txt.Append(IM105.QUANT_BC_PIS_TOT.Trim & "|")
                 txt.Append(IM105.QUANT_BC_PIS.Trim & "|")
-                txt.Append(IM105.DESC_CRED.Trim & "|" & Environment.NewLine.ToString)
+                txt.Append(IM105.DESC_CRED.Trim & "|" & Environment.NewLine)
 
                 arquivo.Flush()
                 arquivo.Write(txt)
@@ -158,7 +158,7 @@ Partial Public Class SpedPisCofins
                     txt.Append(IM110.COD_AJ.Trim & "|")
                     txt.Append(IM110.NUM_DOC.Trim & "|")
                     txt.Append(IM110.DESCR_AJ.Trim & "|")
-                    txt.Append(IM110.DT_REF.Trim & "|" & Environment.NewLine.ToString)
+                    txt.Append(IM110.DT_REF.Trim & "|" & Environment.NewLine)
 
                     arquivo.Flush()
                     arquivo.Write(txt)
@@ -200,7 +200,7 @@ Partial Public Class SpedPisCofins
             txt.Append(IM200.VL_RET_CUM.Trim & "|")
             txt.Append(IM200.VL_OUT_DED_CUM.Trim & "|")
             txt.Append(IM200.VL_CONT_CUM_REC.Trim & "|")
-            txt.Append(IM200.VL_TOT_CONT_REC.Trim & "|" & Environment.NewLine.ToString)
+            txt.Append(IM200.VL_TOT_CONT_REC.Trim & "|" & Environment.NewLine)
 
             arquivo.Flush()
             arquivo.Write(txt)
@@ -230,7 +230,7 @@ Partial Public Class SpedPisCofins
                     txt.Append("|" & IM205.REG.Trim & "|")
                     txt.Append(IM205.NUM_CAMPO.Trim & "|")
                     txt.Append(IM205.COD_REC.Trim & "|")
-                    txt.Append(IM205.VL_DEBITO.Trim & "|" & Environment.NewLine.ToString)
+                    txt.Append(IM205.VL_DEBITO.Trim & "|" & Environment.NewLine)
 
                     arquivo.Flush()
                     arquivo.Write(txt)
@@ -271,7 +271,7 @@ Partial Public Class SpedPisCofins
                     txt.Append(IM210.VL_AJUS_REDUC.Trim & "|")
                     txt.Append(IM210.VL_CONT_DIFER.Trim & "|")
                     txt.Append(IM210.VL_CONT_DIFER_ANT.Trim & "|")
-                    txt.Append(IM210.VL_CONT_PER.Trim & "|" & Environment.NewLine.ToString)
+                    txt.Append(IM210.VL_CONT_PER.Trim & "|" & Environment.NewLine)
 
                     arquivo.Flush()
                     arquivo.Write(txt)
@@ -302,7 +302,7 @@ Partial Public Class SpedPisCofins
                     txt.Append(IM220.COD_AJ.Trim & "|")
                     txt.Append(IM220.NUM_DOC.Trim & "|")
                     txt.Append(IM220.DESCR_AJ.Trim & "|")
-                    txt.Append(IM220.DT_REF.Trim & "|" & Environment.NewLine.ToString)
+                    txt.Append(IM220.DT_REF.Trim & "|" & Environment.NewLine)
 
                     arquivo.Flush()
                     arquivo.Write(txt)
@@ -337,7 +337,7 @@ Partial Public Class SpedPisCofins
             txt.Append(_moEPCD.M211.VL_BC_CONT_ANT_EXC_COOP.Trim & "|")
             txt.Append(_moEPCD.M211.VL_EXC_COOP_GER.Trim & "|")
             txt.Append(_moEPCD.M211.VL_EXC_ESP_COOP.Trim & "|")
-            txt.Append(_moEPCD.M211.VL_BC_CONT.Trim & "|" & Environment.NewLine.ToString)
+            txt.Append(_moEPCD.M211.VL_BC_CONT.Trim & "|" & Environment.NewLine)
 
             arquivo.Flush()
             arquivo.Write(txt)
@@ -356,7 +356,7 @@ Partial Public Class SpedPisCofins
             txt.Append(_moEPCD.M230.VL_NAO_RECEB.Trim & "|")
             txt.Append(_moEPCD.M230.VL_CONT_DIF.Trim & "|")
             txt.Append(_moEPCD.M230.VL_CRED_DIF.Trim & "|")
-            txt.Append(_moEPCD.M230.COD_CRED.Trim & "|" & Environment.NewLine.ToString)
+            txt.Append(_moEPCD.M230.COD_CRED.Trim & "|" & Environment.NewLine)
 
             arquivo.Flush()
             arquivo.Write(txt)
@@ -375,7 +375,7 @@ Partial Public Class SpedPisCofins
             txt.Append(_moEPCD.M300.VL_CRED_DESC_DIFER.Trim & "|")
             txt.Append(_moEPCD.M300.VL_CONT_DIFER_ANT.Trim & "|")
             txt.Append(_moEPCD.M300.PER_APUR.Trim & "|")
-            txt.Append(_moEPCD.M300.DT_RECEB.Trim & "|" & Environment.NewLine.ToString)
+            txt.Append(_moEPCD.M300.DT_RECEB.Trim & "|" & Environment.NewLine)
 
             arquivo.Flush()
             arquivo.Write(txt)
@@ -390,7 +390,7 @@ Partial Public Class SpedPisCofins
             txt.Append(_moEPCD.M350.VL_EXC_BC.Trim & "|")
             txt.Append(_moEPCD.M350.VL_TOT_BC.Trim & "|")
             txt.Append(_moEPCD.M350.ALIQ_PIS_FOL.Trim & "|")
-            txt.Append(_moEPCD.M350.VL_TOT_CONT_FOL.Trim & "|" & Environment.NewLine.ToString)
+            txt.Append(_moEPCD.M350.VL_TOT_CONT_FOL.Trim & "|" & Environment.NewLine)
 
             arquivo.Flush()
             arquivo.Write(txt)
@@ -407,7 +407,7 @@ Partial Public Class SpedPisCofins
             txt.Append(IM400.CST_PIS.Trim & "|")
             txt.Append(IM400.VL_TOT_REC.Trim & "|")
             txt.Append(IM400.COD_CTA.Trim & "|")
-            txt.Append(IM400.DESC_COMPL.Trim & "|" & Environment.NewLine.ToString)
+            txt.Append(IM400.DESC_COMPL.Trim & "|" & Environment.NewLine)
 
             arquivo.Flush()
             arquivo.Write(txt)
@@ -432,7 +432,7 @@ Partial Public Class SpedPisCofins
                 txt.Append(IM410.NAT_REC.Trim & "|")
                 txt.Append(IM410.VL_REC.Trim & "|")
                 txt.Append(IM410.COD_CTA.Trim & "|")
-                txt.Append(IM410.DESC_COMPL.Trim & "|" & Environment.NewLine.ToString)
+                txt.Append(IM410.DESC_COMPL.Trim & "|" & Environment.NewLine)
 
                 arquivo.Flush()
                 arquivo.Write(txt)
@@ -478,7 +478,7 @@ Partial Public Class SpedPisCofins
             txt.Append(IM500.IND_DESC_CRED.Trim & "|")
 
             txt.Append(IM500.VL_CRED_DESC.Trim & "|")
-            txt.Append(IM500.SLD_CRED.Trim & "|" & Environment.NewLine.ToString)
+            txt.Append(IM500.SLD_CRED.Trim & "|" & Environment.NewLine)
 
             arquivo.Flush()
             arquivo.Write(txt)
@@ -511,7 +511,7 @@ Partial Public Class SpedPisCofins
                 txt.Append(IM505.VL_BC_COFINS.Trim & "|")
                 txt.Append(IM505.QUANT_BC_COFINS_TOT.Trim & "|")
                 txt.Append(IM505.QUANT_BC_COFINS.Trim & "|")
-                txt.Append(IM505.DESC_CRED.Trim & "|" & Environment.NewLine.ToString)
+                txt.Append(IM505.DESC_CRED.Trim & "|" & Environment.NewLine)
 
                 arquivo.Flush()
                 arquivo.Write(txt)
@@ -545,7 +545,7 @@ Partial Public Class SpedPisCofins
                     txt.Append(IM510.COD_AJ.Trim & "|")
                     txt.Append(IM510.NUM_DOC.Trim & "|")
                     txt.Append(IM510.DESCR_AJ.Trim & "|")
-                    txt.Append(IM510.DT_REF.Trim & "|" & Environment.NewLine.ToString)
+                    txt.Append(IM510.DT_REF.Trim & "|" & Environment.NewLine)
 
                     arquivo.Flush()
                     arquivo.Write(txt)
@@ -587,7 +587,7 @@ Partial Public Class SpedPisCofins
             txt.Append(IM600.VL_RET_CUM.Trim & "|")
             txt.Append(IM600.VL_OUT_DED_CUM.Trim & "|")
             txt.Append(IM600.VL_CONT_CUM_REC.Trim & "|")
-            txt.Append(IM600.VL_TOT_CONT_REC.Trim & "|" & Environment.NewLine.ToString)
+            txt.Append(IM600.VL_TOT_CONT_REC.Trim & "|" & Environment.NewLine)
 
             arquivo.Flush()
             arquivo.Write(txt)
@@ -614,7 +614,7 @@ Partial Public Class SpedPisCofins
                     txt.Append("|" & IM605.REG.Trim & "|")
                     txt.Append(IM605.NUM_CAMPO.Trim & "|")
                     txt.Append(IM605.COD_REC.Trim & "|")
-                    txt.Append(IM605.VL_DEBITO.Trim & "|" & Environment.NewLine.ToString)
+                    txt.Append(IM605.VL_DEBITO.Trim & "|" & Environment.NewLine)
 
                     arquivo.Flush()
                     arquivo.Write(txt)
@@ -656,7 +656,7 @@ Partial Public Class SpedPisCofins
                     txt.Append(IM610.VL_AJUS_REDUC.Trim & "|")
                     txt.Append(IM610.VL_CONT_DIFER.Trim & "|")
                     txt.Append(IM610.VL_CONT_DIFER_ANT.Trim & "|")
-                    txt.Append(IM610.VL_CONT_PER.Trim & "|" & Environment.NewLine.ToString)
+                    txt.Append(IM610.VL_CONT_PER.Trim & "|" & Environment.NewLine)
 
                     arquivo.Flush()
                     arquivo.Write(txt)
@@ -687,7 +687,7 @@ Partial Public Class SpedPisCofins
                     txt.Append(IM620.COD_AJ.Trim & "|")
                     txt.Append(IM620.NUM_DOC.Trim & "|")
                     txt.Append(IM620.DESCR_AJ.Trim & "|")
-                    txt.Append(IM620.DT_REF.Trim & "|" & Environment.NewLine.ToString)
+                    txt.Append(IM620.DT_REF.Trim & "|" & Environment.NewLine)
 
                     arquivo.Flush()
                     arquivo.Write(txt)
@@ -722,7 +722,7 @@ Partial Public Class SpedPisCofins
             txt.Append(_moEPCD.M611.VL_BC_CONT_ANT_EXC_COOP.Trim & "|")
             txt.Append(_moEPCD.M611.VL_EXC_COOP_GER.Trim & "|")
             txt.Append(_moEPCD.M611.VL_EXC_ESP_COOP.Trim & "|")
-            txt.Append(_moEPCD.M611.VL_BC_CONT.Trim & "|" & Environment.NewLine.ToString)
+            txt.Append(_moEPCD.M611.VL_BC_CONT.Trim & "|" & Environment.NewLine)
 
             arquivo.Flush()
             arquivo.Write(txt)
@@ -742,7 +742,7 @@ Partial Public Class SpedPisCofins
             txt.Append(_moEPCD.M620.COD_AJ.Trim & "|")
             txt.Append(_moEPCD.M620.NUM_DOC.Trim & "|")
             txt.Append(_moEPCD.M620.DESCR_AJ.Trim & "|")
-            txt.Append(_moEPCD.M620.DT_REF.Trim & "|" & Environment.NewLine.ToString)
+            txt.Append(_moEPCD.M620.DT_REF.Trim & "|" & Environment.NewLine)
 
             arquivo.Flush()
             arquivo.Write(txt)
@@ -760,7 +760,7 @@ Partial Public Class SpedPisCofins
             txt.Append(_moEPCD.M630.VL_NAO_RECEB.Trim & "|")
             txt.Append(_moEPCD.M630.VL_CONT_DIF.Trim & "|")
             txt.Append(_moEPCD.M630.VL_CRED_DIF.Trim & "|")
-            txt.Append(_moEPCD.M630.COD_CRED.Trim & "|" & Environment.NewLine.ToString)
+            txt.Append(_moEPCD.M630.COD_CRED.Trim & "|" & Environment.NewLine)
 
             arquivo.Flush()
             arquivo.Write(txt)
@@ -778,7 +778,7 @@ Partial Public Class SpedPisCofins
             txt.Append(_moEPCD.M700.VL_CRED_DESC_DIFER.Trim & "|")
             txt.Append(_moEPCD.M700.VL_CONT_DIFER_ANT.Trim & "|")
             txt.Append(_moEPCD.M700.PER_APUR.Trim & "|")
-            txt.Append(_moEPCD.M700.DT_RECEB.Trim & "|" & Environment.NewLine.ToString)
+            txt.Append(_moEPCD.M700.DT_RECEB.Trim & "|" & Environment.NewLine)
 
             arquivo.Flush()
             arquivo.Write(txt)
@@ -797,7 +797,7 @@ Partial Public Class SpedPisCofins
             txt.Append(IM800.CST_COFINS.Trim & "|")
             txt.Append(IM800.VL_TOT_REC.Trim & "|")
             txt.Append(IM800.COD_CTA.Trim & "|")
-            txt.Append(IM800.DESC_COMPL.Trim & "|" & Environment.NewLine.ToString)
+            txt.Append(IM800.DESC_COMPL.Trim & "|" & Environment.NewLine)
 
             arquivo.Flush()
             arquivo.Write(txt)
@@ -821,7 +821,7 @@ Partial Public Class SpedPisCofins
                 txt.Append(IM810.NAT_REC.Trim & "|")
                 txt.Append(IM810.VL_REC.Trim & "|")
                 txt.Append(IM810.COD_CTA.Trim & "|")
-                txt.Append(IM810.DESC_COMPL.Trim & "|" & Environment.NewLine.ToString)
+                txt.Append(IM810.DESC_COMPL.Trim & "|" & Environment.NewLine)
 
                 arquivo.Flush()
                 arquivo.Write(txt)
@@ -854,7 +854,7 @@ Partial Public Class SpedPisCofins
             txt.Append("|" & _moEPCD.M990.REG.Trim & "|")
             ' Integer.ToString gives plain digits with no group separators, so the count fits the
             ' pipe layout unchanged.
-            txt.Append(ContadorRegistroM.ToString & "|" & Environment.NewLine.ToString)
+            txt.Append(ContadorRegistroM.ToString & "|" & Environment.NewLine)
 
             arquivo.Flush()
             arquivo.Write(txt)

@@ -29,7 +29,7 @@ Partial Public Class SpedPisCofins
         If _moEPCD.R1001 IsNot Nothing Then
 
             linha.Append("|" + _moEPCD.R1001.REG.Trim + "|")
-            linha.Append(_moEPCD.R1001.IND_MOV.Trim() + "|" + Environment.NewLine.ToString)
+            linha.Append(_moEPCD.R1001.IND_MOV.Trim() + "|" + Environment.NewLine)
 
             'gravação do registro
             Util.arquivo.Flush()
@@ -75,7 +75,7 @@ Partial Public Class SpedPisCofins
                 linha.Append(c1100.VL_CRED_DCOMP_EFD.Trim() + "|")
                 linha.Append(c1100.VL_CRED_TRANS.Trim() + "|")
                 linha.Append(c1100.VL_CRED_OUT.Trim() + "|")
-                linha.Append(c1100.SLD_CRED_FIM.Trim + "|" + Environment.NewLine.ToString)
+                linha.Append(c1100.SLD_CRED_FIM.Trim + "|" + Environment.NewLine)
 
 
 
@@ -143,7 +143,7 @@ Partial Public Class SpedPisCofins
                 linha.Append(c1500.VL_CRED_DCOMP_EFD.Trim() + "|")
                 linha.Append(c1500.VL_CRED_TRANS.Trim() + "|")
                 linha.Append(c1500.VL_CRED_OUT.Trim() + "|")
-                linha.Append(c1500.SLD_CRED_FIM.Trim + "|" + Environment.NewLine.ToString)
+                linha.Append(c1500.SLD_CRED_FIM.Trim + "|" + Environment.NewLine)
 
                 'gravação do registro
                 Util.arquivo.Flush()
@@ -189,7 +189,7 @@ Partial Public Class SpedPisCofins
             ContadorRegistro1 = ContadorRegistro1 + 1
 
             linha.Append("|" + _moEPCD.R1990.REG.Trim + "|")
-            linha.Append(ContadorRegistro1.ToString() + "|" + Environment.NewLine.ToString)
+            linha.Append(ContadorRegistro1.ToString() + "|" + Environment.NewLine)
 
             'gravação do registro
             Util.arquivo.Flush()
@@ -231,7 +231,7 @@ Partial Public Class SpedPisCofins
 
         If _moEPCD.R9001 IsNot Nothing Then
             linha.Append("|" + _moEPCD.R9001.REG.Trim + "|")
-            linha.Append(_moEPCD.R9001.IND_MOV.Trim() + "|" + Environment.NewLine.ToString)
+            linha.Append(_moEPCD.R9001.IND_MOV.Trim() + "|" + Environment.NewLine)
 
             'gravação do registro
             Util.arquivo.Flush()
@@ -289,7 +289,7 @@ Partial Public Class SpedPisCofins
             For K = 0 To RsTemp.Rows.Count - 1
                 linha.Append("|" & RsTemp.Rows(K)("REG").Trim & "|")
                 linha.Append(RsTemp.Rows(K)("REG_BLC").Trim & "|")
-                linha.Append(RsTemp.Rows(K)("QTD_REG_BLC") & "|" & Environment.NewLine.ToString)
+                linha.Append(RsTemp.Rows(K)("QTD_REG_BLC") & "|" & Environment.NewLine)
 
                 'gravação do registro
                 Util.arquivo.Flush()
@@ -307,7 +307,7 @@ Partial Public Class SpedPisCofins
                 ' ContadorRegistro9 already counts 9001, every 9900 line and this 9990 line.
                 ' The extra 1 counts the 9999 line written next: 1 + 23 + 1 = 25, so 26 is
                 ' written.
-                linha.Append((ContadorRegistro9 + 1).ToString + "|" + Environment.NewLine.ToString)
+                linha.Append((ContadorRegistro9 + 1).ToString + "|" + Environment.NewLine)
 
 
                 'gravação do registro
@@ -322,7 +322,7 @@ Partial Public Class SpedPisCofins
                 linha.Append("|" + _moEPCD.R9999.REG.Trim + "|")
                 ' The file total is the sum of all block counters. ContadorRegistro9 was
                 ' raised just above, so the 9999 line counts itself.
-                linha.Append((ContadorRegistro0 + ContadorRegistroA + ContadorRegistroC + ContadorRegistroD + ContadorRegistroF + ContadorRegistroM + ContadorRegistro1 + ContadorRegistro9).ToString + "|" + Environment.NewLine.ToString)
+                linha.Append((ContadorRegistro0 + ContadorRegistroA + ContadorRegistroC + ContadorRegistroD + ContadorRegistroF + ContadorRegistroM + ContadorRegistro1 + ContadorRegistro9).ToString + "|" + Environment.NewLine)
                 linha.Replace("##", (ContadorRegistro0 + ContadorRegistroA + ContadorRegistroC + ContadorRegistroD + ContadorRegistroF + ContadorRegistroM + ContadorRegistro1 + ContadorRegistro9).ToString)
 
                 'gravação do registro

@@ -45,7 +45,7 @@ Partial Public Class SpedPisCofins
             linha.Append(_moEPCD.R0000.COD_MUN.Trim & "|")
             linha.Append(_moEPCD.R0000.SUFRAMA.Trim & "|")
             linha.Append(_moEPCD.R0000.IND_NAT_PJ.Trim & "|")
-            linha.Append(_moEPCD.R0000.IND_ATIV.Trim & "|" & Environment.NewLine.ToString)
+            linha.Append(_moEPCD.R0000.IND_ATIV.Trim & "|" & Environment.NewLine)
 
             ' Every record follows the same order: Flush, Write, then Remove. Remove empties
             ' linha so the next record does not carry this one's text. No Flush follows the
@@ -68,7 +68,7 @@ Partial Public Class SpedPisCofins
         If _moEPCD.R0001 IsNot Nothing Then
             ' For REG "0001" and IND_MOV "0", this writes |0001|0| followed by a line break.
             linha.Append("|" & _moEPCD.R0001.REG.Trim & "|")
-            linha.Append(_moEPCD.R0001.IND_MOV.Trim & "|" & Environment.NewLine.ToString)
+            linha.Append(_moEPCD.R0001.IND_MOV.Trim & "|" & Environment.NewLine)
 
             arquivo.Flush()
             arquivo.Write(linha)
@@ -96,7 +96,7 @@ Partial Public Class SpedPisCofins
             linha.Append(_moEPCD.R0100.FONE.Trim & "|")
             linha.Append(_moEPCD.R0100.FAX.Trim & "|")
             linha.Append(_moEPCD.R0100.EMAIL.Trim & "|")
-            linha.Append(_moEPCD.R0100.COD_MUN.Trim & "|" & Environment.NewLine.ToString)
+            linha.Append(_moEPCD.R0100.COD_MUN.Trim & "|" & Environment.NewLine)
 
             arquivo.Flush()
             arquivo.Write(linha)
@@ -119,7 +119,7 @@ Partial Public Class SpedPisCofins
                 linha.Append(_moEPCD.R0110.COD_INC_TRIB.Trim & "|")
                 linha.Append(_moEPCD.R0110.IND_APRO_CRED.Trim & "|")
                 linha.Append(_moEPCD.R0110.COD_TIPO_CONT.Trim & "|")
-                linha.Append(_moEPCD.R0110.IND_REG_CUM.Trim & "|" & Environment.NewLine.ToString)
+                linha.Append(_moEPCD.R0110.IND_REG_CUM.Trim & "|" & Environment.NewLine)
 
                 arquivo.Flush()
                 arquivo.Write(linha)
@@ -128,7 +128,7 @@ Partial Public Class SpedPisCofins
                 linha.Append("|" & _moEPCD.R0110.REG.Trim & "|")
                 linha.Append(_moEPCD.R0110.COD_INC_TRIB.Trim & "|")
                 linha.Append(_moEPCD.R0110.IND_APRO_CRED.Trim & "|")
-                linha.Append(_moEPCD.R0110.COD_TIPO_CONT.Trim & "|" & Environment.NewLine.ToString)
+                linha.Append(_moEPCD.R0110.COD_TIPO_CONT.Trim & "|" & Environment.NewLine)
 
                 arquivo.Flush()
                 arquivo.Write(linha)
@@ -149,7 +149,7 @@ Partial Public Class SpedPisCofins
             linha.Append(_moEPCD.R0111.REC_BRU_NCUM_NT_MI.Trim & "|")
             linha.Append(_moEPCD.R0111.REC_BRU_NCUM_EXP.Trim & "|")
             linha.Append(_moEPCD.R0111.REC_BRU_CUM.Trim & "|")
-            linha.Append(_moEPCD.R0111.REC_BRU_TOTAL.Trim & "|" & Environment.NewLine.ToString)
+            linha.Append(_moEPCD.R0111.REC_BRU_TOTAL.Trim & "|" & Environment.NewLine)
 
             arquivo.Flush()
             arquivo.Write(linha)
@@ -172,7 +172,7 @@ Partial Public Class SpedPisCofins
             linha.Append(Reg0140.IE.Trim & "|")
             linha.Append(Reg0140.COD_MUN.Trim & "|")
             linha.Append(Reg0140.IM.Trim & "|")
-            linha.Append(Reg0140.SUFRAMA.Trim & "|" & Environment.NewLine.ToString)
+            linha.Append(Reg0140.SUFRAMA.Trim & "|" & Environment.NewLine)
 
             arquivo.Flush()
             arquivo.Write(linha)
@@ -209,7 +209,7 @@ Partial Public Class SpedPisCofins
             linha.Append(Reg0150.ENDERECO.Trim & "|")
             linha.Append(Reg0150.NUM.Trim & "|")
             linha.Append(Reg0150.COMPL.Trim & "|")
-            linha.Append(Reg0150.BAIRRO.Trim & "|" & Environment.NewLine.ToString)
+            linha.Append(Reg0150.BAIRRO.Trim & "|" & Environment.NewLine)
 
             arquivo.Flush()
             arquivo.Write(linha)
@@ -234,7 +234,7 @@ Partial Public Class SpedPisCofins
         If _moEPCD.R0190 IsNot Nothing Then
             linha.Append("|" & _moEPCD.R0190.REG.Trim & "|")
             linha.Append(_moEPCD.R0190.UNID.Trim & "|")
-            linha.Append(_moEPCD.R0190.DESCR.Trim & "|" & Environment.NewLine.ToString)
+            linha.Append(_moEPCD.R0190.DESCR.Trim & "|" & Environment.NewLine)
 
             arquivo.Flush()
             arquivo.Write(linha)
@@ -267,7 +267,7 @@ Partial Public Class SpedPisCofins
             linha.Append(Reg0200.EX_IPI.Trim & "|")
             linha.Append(Reg0200.COD_GEN.Trim & "|")
             linha.Append(Reg0200.COD_LST.Trim & "|")
-            linha.Append(Reg0200.ALIQ_ICMS.Trim & "|" & Environment.NewLine.ToString)
+            linha.Append(Reg0200.ALIQ_ICMS.Trim & "|" & Environment.NewLine)
 
             arquivo.Flush()
             arquivo.Write(linha)
@@ -293,7 +293,7 @@ Partial Public Class SpedPisCofins
             linha.Append(_moEPCD.R0205.DESCR_ANT_ITEM.Trim & "|")
             linha.Append(_moEPCD.R0205.DT_INI.Trim & "|")
             linha.Append(_moEPCD.R0205.DT_FIM.Trim & "|")
-            linha.Append(_moEPCD.R0205.COD_ANT_ITEM.Trim & "|" & Environment.NewLine.ToString)
+            linha.Append(_moEPCD.R0205.COD_ANT_ITEM.Trim & "|" & Environment.NewLine)
 
             arquivo.Flush()
             arquivo.Write(linha)
@@ -303,7 +303,7 @@ Partial Public Class SpedPisCofins
         End If
         If _moEPCD.R0206 IsNot Nothing Then
             linha.Append("|" & _moEPCD.R0206.REG.Trim & "|")
-            linha.Append(_moEPCD.R0206.COD_COMB.Trim & "|" & Environment.NewLine.ToString)
+            linha.Append(_moEPCD.R0206.COD_COMB.Trim & "|" & Environment.NewLine)
 
             arquivo.Flush()
             arquivo.Write(linha)
@@ -316,7 +316,7 @@ Partial Public Class SpedPisCofins
             linha.Append("|" & _moEPCD.R0208.REG.Trim & "|")
             linha.Append(_moEPCD.R0208.COD_TAB.Trim & "|")
             linha.Append(_moEPCD.R0208.COD_GRU.Trim & "|")
-            linha.Append(_moEPCD.R0208.MARCA_COM.Trim & "|" & Environment.NewLine.ToString)
+            linha.Append(_moEPCD.R0208.MARCA_COM.Trim & "|" & Environment.NewLine)
 
             arquivo.Flush()
             arquivo.Write(linha)
@@ -328,7 +328,7 @@ Partial Public Class SpedPisCofins
         For Each Reg0400 As Reg0400 In _moEPCD.R0400
             linha.Append("|" & Reg0400.REG.Trim & "|")
             linha.Append(Reg0400.COD_NAT.Trim & "|")
-            linha.Append(Reg0400.DESCR_NAT.Trim & "|" & Environment.NewLine.ToString)
+            linha.Append(Reg0400.DESCR_NAT.Trim & "|" & Environment.NewLine)
 
             arquivo.Flush()
             arquivo.Write(linha)
@@ -350,7 +350,7 @@ Partial Public Class SpedPisCofins
         If _moEPCD.R0450 IsNot Nothing Then
             linha.Append("|" & _moEPCD.R0450.REG.Trim & "|")
             linha.Append(_moEPCD.R0450.COD_INF.Trim & "|")
-            linha.Append(_moEPCD.R0450.TXT.Trim & "|" & Environment.NewLine.ToString)
+            linha.Append(_moEPCD.R0450.TXT.Trim & "|" & Environment.NewLine)
 
             arquivo.Flush()
             arquivo.Write(linha)
@@ -367,7 +367,7 @@ Partial Public Class SpedPisCofins
             linha.Append(Reg0500.COD_CTA.Trim & "|")
             linha.Append(Reg0500.NOME_CTA.Trim & "|")
             linha.Append(Reg0500.COD_CTA_REF.Trim & "|")
-            linha.Append(Reg0500.CNPJ_EST.Trim & "|" & Environment.NewLine.ToString)
+            linha.Append(Reg0500.CNPJ_EST.Trim & "|" & Environment.NewLine)
 
             arquivo.Flush()
             arquivo.Write(linha)
@@ -379,7 +379,7 @@ Partial Public Class SpedPisCofins
             linha.Append("|" & _moEPCD.R0600.REG.Trim & "|")
             linha.Append(_moEPCD.R0600.DT_ALT.Trim & "|")
             linha.Append(_moEPCD.R0600.COD_CCUS.Trim & "|")
-            linha.Append(_moEPCD.R0600.CCUS.Trim & "|" & Environment.NewLine.ToString)
+            linha.Append(_moEPCD.R0600.CCUS.Trim & "|" & Environment.NewLine)
 
             arquivo.Flush()
             arquivo.Write(linha)
@@ -391,7 +391,7 @@ Partial Public Class SpedPisCofins
             ' The counter is incremented before it is written so the 0990 record counts itself.
             ContadorRegistro0 += 1
             linha.Append("|" & _moEPCD.R0990.REG.Trim & "|")
-            linha.Append(ContadorRegistro0.ToString & "|" & Environment.NewLine.ToString)
+            linha.Append(ContadorRegistro0.ToString & "|" & Environment.NewLine)
 
             arquivo.Flush()
             arquivo.Write(linha)
@@ -411,7 +411,7 @@ Partial Public Class SpedPisCofins
         If _moEPCD.A001 IsNot Nothing Then
 
             linha.Append("|" & _moEPCD.A001.REG.Trim & "|")
-            linha.Append(_moEPCD.A001.IND_MOV.Trim & "|" & Environment.NewLine.ToString)
+            linha.Append(_moEPCD.A001.IND_MOV.Trim & "|" & Environment.NewLine)
 
             arquivo.Flush()
             arquivo.Write(linha)
@@ -431,7 +431,7 @@ Partial Public Class SpedPisCofins
         End If
         If _moEPCD.A010 IsNot Nothing Then
             linha.Append("|" & _moEPCD.A010.REG.Trim & "|")
-            linha.Append(_moEPCD.A010.CNPJ.Trim & "|" & Environment.NewLine.ToString)
+            linha.Append(_moEPCD.A010.CNPJ.Trim & "|" & Environment.NewLine)
 
             arquivo.Flush()
             arquivo.Write(linha)
@@ -481,7 +481,7 @@ Partial Public Class SpedPisCofins
             linha.Append(RegA100.VL_COFINS.Trim & "|")
             linha.Append(RegA100.VL_PIS_RET.Trim & "|")
             linha.Append(RegA100.VL_COFINS_RET.Trim & "|")
-            linha.Append(RegA100.VL_ISS.Trim & "|" & Environment.NewLine.ToString)
+            linha.Append(RegA100.VL_ISS.Trim & "|" & Environment.NewLine)
 
             arquivo.Flush()
             arquivo.Write(linha)
@@ -507,7 +507,7 @@ Partial Public Class SpedPisCofins
 
                 linha.Append("|" & _moEPCD.A110.REG.Trim & "|")
                 linha.Append(_moEPCD.A110.COD_INF.Trim & "|")
-                linha.Append(_moEPCD.A110.TXT_COMPL.Trim & "|" & Environment.NewLine.ToString)
+                linha.Append(_moEPCD.A110.TXT_COMPL.Trim & "|" & Environment.NewLine)
 
                 arquivo.Flush()
                 arquivo.Write(linha)
@@ -519,7 +519,7 @@ Partial Public Class SpedPisCofins
             If _moEPCD.A111 IsNot Nothing Then
                 linha.Append("|" & _moEPCD.A111.REG.Trim & "|")
                 linha.Append(_moEPCD.A111.NUM_PROC.Trim & "|")
-                linha.Append(_moEPCD.A111.IND_PROC.Trim & "|" & Environment.NewLine.ToString)
+                linha.Append(_moEPCD.A111.IND_PROC.Trim & "|" & Environment.NewLine)
 
                 arquivo.Flush()
                 arquivo.Write(linha)
@@ -537,7 +537,7 @@ Partial Public Class SpedPisCofins
                 linha.Append(_moEPCD.A120.VL_BC_COFINS.Trim & "|")
                 linha.Append(_moEPCD.A120.VL_COFINS_IMP.Trim & "|")
                 linha.Append(_moEPCD.A120.DT_PAG_COFINS.Trim & "|")
-                linha.Append(_moEPCD.A120.LOC_EXE_SERV.Trim & "|" & Environment.NewLine.ToString)
+                linha.Append(_moEPCD.A120.LOC_EXE_SERV.Trim & "|" & Environment.NewLine)
 
                 arquivo.Flush()
                 arquivo.Write(linha)
@@ -565,7 +565,7 @@ Partial Public Class SpedPisCofins
                 linha.Append(RegA170.ALIQ_COFINS.Trim & "|")
                 linha.Append(RegA170.VL_COFINS.Trim & "|")
                 linha.Append(RegA170.COD_CTA.Trim & "|")
-                linha.Append(RegA170.COD_CCUS.Trim & "|" & Environment.NewLine.ToString)
+                linha.Append(RegA170.COD_CCUS.Trim & "|" & Environment.NewLine)
 
                 arquivo.Flush()
                 arquivo.Write(linha)
@@ -591,7 +591,7 @@ Partial Public Class SpedPisCofins
             ' A100 and two A170 make 5 lines, so the output is |A990|6|.
             ContadorRegistroA += 1
             linha.Append("|" & _moEPCD.A990.REG.Trim & "|")
-            linha.Append(ContadorRegistroA.ToString & "|" & Environment.NewLine.ToString)
+            linha.Append(ContadorRegistroA.ToString & "|" & Environment.NewLine)
 
             arquivo.Flush()
             arquivo.Write(linha)
@@ -617,7 +617,7 @@ Partial Public Class SpedPisCofins
             linha.Append("|" & _moEPCD.C001.REG.Trim & "|")
             ' IND_MOV is not trimmed. The & operator turns Nothing into an empty field instead
             ' of throwing, but any surrounding spaces are kept.
-            linha.Append(_moEPCD.C001.IND_MOV & "|" & Environment.NewLine.ToString)
+            linha.Append(_moEPCD.C001.IND_MOV & "|" & Environment.NewLine)
 
             arquivo.Flush()
             arquivo.Write(linha)
@@ -643,7 +643,7 @@ Partial Public Class SpedPisCofins
 
             linha.Append("|" & Reg010.REG.Trim & "|")
             linha.Append(Reg010.CNPJ.Trim & "|")
-            linha.Append(Reg010.IND_ESCRI & "|" & Environment.NewLine.ToString)
+            linha.Append(Reg010.IND_ESCRI & "|" & Environment.NewLine)
 
             arquivo.Flush()
             arquivo.Write(linha)
@@ -697,7 +697,7 @@ Partial Public Class SpedPisCofins
                 linha.Append(RegC100.VL_PIS_ST.Trim & "|")
                 ' The last field is not trimmed, so a Nothing value becomes an empty field
                 ' instead of throwing.
-                linha.Append(RegC100.VL_COFINS_ST & "|" & Environment.NewLine.ToString)
+                linha.Append(RegC100.VL_COFINS_ST & "|" & Environment.NewLine)
 
                 arquivo.Flush()
                 arquivo.Write(linha)
@@ -729,7 +729,7 @@ Partial Public Class SpedPisCofins
                 If _moEPCD.C110 IsNot Nothing Then
                     linha.Append("|" & _moEPCD.C110.REG.Trim & "|")
                     linha.Append(_moEPCD.C110.COD_INF.Trim & "|")
-                    linha.Append(_moEPCD.C110.TXT_COMPL & "|" & Environment.NewLine.ToString)
+                    linha.Append(_moEPCD.C110.TXT_COMPL & "|" & Environment.NewLine)
 
                     arquivo.Flush()
                     arquivo.Write(linha)
@@ -751,7 +751,7 @@ Partial Public Class SpedPisCofins
                 If _moEPCD.C111 IsNot Nothing Then
                     linha.Append("|" & _moEPCD.C111.REG.Trim & "|")
                     linha.Append(_moEPCD.C111.NUM_PROC.Trim & "|")
-                    linha.Append(_moEPCD.C111.IND_PROC & "|" & Environment.NewLine.ToString)
+                    linha.Append(_moEPCD.C111.IND_PROC & "|" & Environment.NewLine)
 
                     arquivo.Flush()
                     arquivo.Write(linha)
@@ -775,7 +775,7 @@ Partial Public Class SpedPisCofins
                     linha.Append(_moEPCD.C120.COD_DOC_IMP.Trim & "|")
                     linha.Append(_moEPCD.C120.NUM_DOC_IMP.Trim & "|")
                     linha.Append(_moEPCD.C120.VL_PIS_IMP.Trim & "|")
-                    linha.Append(_moEPCD.C120.VL_COFINS_IMP & "|" & Environment.NewLine.ToString)
+                    linha.Append(_moEPCD.C120.VL_COFINS_IMP & "|" & Environment.NewLine)
 
                     arquivo.Flush()
                     arquivo.Write(linha)
@@ -833,7 +833,7 @@ Partial Public Class SpedPisCofins
                     linha.Append(RegC170.QUANT_BC_COFINS.Trim & "|")
                     linha.Append(RegC170.ALIQ_COFINS_QUANT.Trim & "|")
                     linha.Append(RegC170.VL_COFINS.Trim & "|")
-                    linha.Append(RegC170.COD_CTA & "|" & Environment.NewLine.ToString)
+                    linha.Append(RegC170.COD_CTA & "|" & Environment.NewLine)
 
                     arquivo.Flush()
                     arquivo.Write(linha)
@@ -861,7 +861,7 @@ Partial Public Class SpedPisCofins
             If _moEPCD.C198 IsNot Nothing Then
                 linha.Append("|" & _moEPCD.C198.REG.Trim & "|")
                 linha.Append(_moEPCD.C198.NUM_PROC.Trim & "|")
-                linha.Append(_moEPCD.C198.IND_PROC & "|" & Environment.NewLine.ToString)
+                linha.Append(_moEPCD.C198.IND_PROC & "|" & Environment.NewLine)
 
                 arquivo.Flush()
                 arquivo.Write(linha)
@@ -876,7 +876,7 @@ Partial Public Class SpedPisCofins
                 linha.Append(_moEPCD.C199.NUM_DOC_IMP.Trim & "|")
                 linha.Append(_moEPCD.C199.VL_PIS_IMP.Trim & "|")
                 linha.Append(_moEPCD.C199.VL_COFINS_IMP.Trim & "|")
-                linha.Append(_moEPCD.C199.NUM_ACDRAW & "|" & Environment.NewLine.ToString)
+                linha.Append(_moEPCD.C199.NUM_ACDRAW & "|" & Environment.NewLine)
 
                 arquivo.Flush()
                 arquivo.Write(linha)
@@ -888,7 +888,7 @@ Partial Public Class SpedPisCofins
             If _moEPCD.C188 IsNot Nothing Then
                 linha.Append("|" & _moEPCD.C188.REG.Trim & "|")
                 linha.Append(_moEPCD.C188.NUM_PROC.Trim & "|")
-                linha.Append(_moEPCD.C188.IND_PROC & "|" & Environment.NewLine.ToString)
+                linha.Append(_moEPCD.C188.IND_PROC & "|" & Environment.NewLine)
 
                 arquivo.Flush()
                 arquivo.Write(linha)
@@ -905,7 +905,7 @@ Partial Public Class SpedPisCofins
                 linha.Append(_moEPCD.C380.NUM_DOC_INI.Trim & "|")
                 linha.Append(_moEPCD.C380.NUM_DOC_FIN.Trim & "|")
                 linha.Append(_moEPCD.C380.VL_DOC.Trim & "|")
-                linha.Append(_moEPCD.C380.VL_DOC_CANC & "|" & Environment.NewLine.ToString)
+                linha.Append(_moEPCD.C380.VL_DOC_CANC & "|" & Environment.NewLine)
 
                 arquivo.Flush()
                 arquivo.Write(linha)
@@ -924,7 +924,7 @@ Partial Public Class SpedPisCofins
                 linha.Append(_moEPCD.C381.QUANT_BC_PIS.Trim & "|")
                 linha.Append(_moEPCD.C381.ALIQ_PIS_QUANT.Trim & "|")
                 linha.Append(_moEPCD.C381.VL_PIS.Trim & "|")
-                linha.Append(_moEPCD.C381.COD_CTA & "|" & Environment.NewLine.ToString)
+                linha.Append(_moEPCD.C381.COD_CTA & "|" & Environment.NewLine)
 
                 arquivo.Flush()
                 arquivo.Write(linha)
@@ -944,7 +944,7 @@ Partial Public Class SpedPisCofins
                 linha.Append(_moEPCD.C385.QUANT_BC_COFINS.Trim & "|")
                 linha.Append(_moEPCD.C385.ALIQ_COFINS_QUANT.Trim & "|")
                 linha.Append(_moEPCD.C385.VL_COFINS.Trim & "|")
-                linha.Append(_moEPCD.C385.COD_CTA & "|" & Environment.NewLine.ToString)
+                linha.Append(_moEPCD.C385.COD_CTA & "|" & Environment.NewLine)
 
                 arquivo.Flush()
                 arquivo.Write(linha)
@@ -961,7 +961,7 @@ Partial Public Class SpedPisCofins
                 linha.Append(_moEPCD.C395.SUB_SER.Trim & "|")
                 linha.Append(_moEPCD.C395.NUM_DOC.Trim & "|")
                 linha.Append(_moEPCD.C395.DT_DOC.Trim & "|")
-                linha.Append(_moEPCD.C395.VL_DOC & "|" & Environment.NewLine.ToString)
+                linha.Append(_moEPCD.C395.VL_DOC & "|" & Environment.NewLine)
 
                 arquivo.Flush()
                 arquivo.Write(linha)
@@ -984,7 +984,7 @@ Partial Public Class SpedPisCofins
                 linha.Append(_moEPCD.C396.VL_BC_COFINS.Trim & "|")
                 linha.Append(_moEPCD.C396.ALIQ_COFINS.Trim & "|")
                 linha.Append(_moEPCD.C396.VL_COFINS.Trim & "|")
-                linha.Append(_moEPCD.C396.COD_CTA & "|" & Environment.NewLine.ToString)
+                linha.Append(_moEPCD.C396.COD_CTA & "|" & Environment.NewLine)
 
                 arquivo.Flush()
                 arquivo.Write(linha)
@@ -1004,7 +1004,7 @@ Partial Public Class SpedPisCofins
                     linha.Append(RegC400.COD_MOD.Trim & "|")
                     linha.Append(RegC400.ECF_MOD.Trim & "|")
                     linha.Append(RegC400.ECF_FAB.Trim & "|")
-                    linha.Append(RegC400.ECF_CX & "|" & Environment.NewLine.ToString)
+                    linha.Append(RegC400.ECF_CX & "|" & Environment.NewLine)
 
                     arquivo.Flush()
                     arquivo.Write(linha)
@@ -1033,7 +1033,7 @@ Partial Public Class SpedPisCofins
                         linha.Append(RegC405.CRZ.Trim & "|")
                         linha.Append(RegC405.NUM_COO_FIN.Trim & "|")
                         linha.Append(RegC405.GT_FIN.Trim & "|")
-                        linha.Append(RegC405.VL_BRT & "|" & Environment.NewLine.ToString)
+                        linha.Append(RegC405.VL_BRT & "|" & Environment.NewLine)
 
                         arquivo.Flush()
                         arquivo.Write(linha)
@@ -1065,7 +1065,7 @@ Partial Public Class SpedPisCofins
                             linha.Append(RegC481.ALIQ_PIS_QUANT.Trim & "|")
                             linha.Append(RegC481.VL_PIS.Trim & "|")
                             linha.Append(RegC481.COD_ITEM.Trim & "|")
-                            linha.Append(RegC481.COD_CTA & "|" & Environment.NewLine.ToString)
+                            linha.Append(RegC481.COD_CTA & "|" & Environment.NewLine)
 
                             arquivo.Flush()
                             arquivo.Write(linha)
@@ -1096,7 +1096,7 @@ Partial Public Class SpedPisCofins
                             linha.Append(RegC485.ALIQ_COFINS_QUANT.Trim & "|")
                             linha.Append(RegC485.VL_COFINS.Trim & "|")
                             linha.Append(RegC485.COD_ITEM.Trim & "|")
-                            linha.Append(RegC485.COD_CTA & "|" & Environment.NewLine.ToString)
+                            linha.Append(RegC485.COD_CTA & "|" & Environment.NewLine)
 
                             arquivo.Flush()
                             arquivo.Write(linha)
@@ -1126,7 +1126,7 @@ Partial Public Class SpedPisCofins
             If _moEPCD.C489 IsNot Nothing Then
                 linha.Append("|" & _moEPCD.C489.REG.Trim & "|")
                 linha.Append(_moEPCD.C489.NUM_PROC.Trim & "|")
-                linha.Append(_moEPCD.C489.IND_PROC & "|" & Environment.NewLine.ToString)
+                linha.Append(_moEPCD.C489.IND_PROC & "|" & Environment.NewLine)
 
                 arquivo.Flush()
                 arquivo.Write(linha)
@@ -1139,7 +1139,7 @@ Partial Public Class SpedPisCofins
                 linha.Append("|" & _moEPCD.C490.REG.Trim & "|")
                 linha.Append(_moEPCD.C490.DT_DOC_INI.Trim & "|")
                 linha.Append(_moEPCD.C490.DT_DOC_FIN.Trim & "|")
-                linha.Append(_moEPCD.C490.COD_MOD & "|" & Environment.NewLine.ToString)
+                linha.Append(_moEPCD.C490.COD_MOD & "|" & Environment.NewLine)
 
                 arquivo.Flush()
                 arquivo.Write(linha)
@@ -1154,7 +1154,7 @@ Partial Public Class SpedPisCofins
             If _moEPCD.C499 IsNot Nothing Then
                 linha.Append("|" & _moEPCD.C499.REG.Trim & "|")
                 linha.Append(_moEPCD.C499.NUM_PROC.Trim & "|")
-                linha.Append(_moEPCD.C499.IND_PROC & "|" & Environment.NewLine.ToString)
+                linha.Append(_moEPCD.C499.IND_PROC & "|" & Environment.NewLine)
 
                 arquivo.Flush()
                 arquivo.Write(linha)
@@ -1179,7 +1179,7 @@ Partial Public Class SpedPisCofins
                 linha.Append(RegC500.COD_INF.Trim & "|")
                 linha.Append(RegC500.VL_PIS.Trim & "|")
                 linha.Append(RegC500.VL_COFINS.Trim & "|")
-                linha.Append(RegC500.CHV_DOCe & "|" & Environment.NewLine.ToString)
+                linha.Append(RegC500.CHV_DOCe & "|" & Environment.NewLine)
 
                 arquivo.Flush()
                 arquivo.Write(linha)
@@ -1207,7 +1207,7 @@ Partial Public Class SpedPisCofins
                     linha.Append(RegC501.VL_BC_PIS.Trim & "|")
                     linha.Append(RegC501.ALIQ_PIS.Trim & "|")
                     linha.Append(RegC501.VL_PIS.Trim & "|")
-                    linha.Append(RegC501.COD_CTA & "|" & Environment.NewLine.ToString)
+                    linha.Append(RegC501.COD_CTA & "|" & Environment.NewLine)
 
                     arquivo.Flush()
                     arquivo.Write(linha)
@@ -1236,7 +1236,7 @@ Partial Public Class SpedPisCofins
                     linha.Append(RegC505.VL_BC_COFINS.Trim & "|")
                     linha.Append(RegC505.ALIQ_COFINS.Trim & "|")
                     linha.Append(RegC505.VL_COFINS.Trim & "|")
-                    linha.Append(RegC505.COD_CTA & "|" & Environment.NewLine.ToString)
+                    linha.Append(RegC505.COD_CTA & "|" & Environment.NewLine)
 
                     arquivo.Flush()
                     arquivo.Write(linha)
@@ -1262,7 +1262,7 @@ Partial Public Class SpedPisCofins
             If _moEPCD.C509 IsNot Nothing Then
                 linha.Append("|" & _moEPCD.C509.REG.Trim & "|")
                 linha.Append(_moEPCD.C509.NUM_PROC.Trim & "|")
-                linha.Append(_moEPCD.C509.IND_PROC & "|" & Environment.NewLine.ToString)
+                linha.Append(_moEPCD.C509.IND_PROC & "|" & Environment.NewLine)
 
                 arquivo.Flush()
                 arquivo.Write(linha)
@@ -1294,7 +1294,7 @@ Partial Public Class SpedPisCofins
                 linha.Append(_moEPCD.C600.VL_BC_ICMS_ST.Trim & "|")
                 linha.Append(_moEPCD.C600.VL_ICMS_ST.Trim & "|")
                 linha.Append(_moEPCD.C600.VL_PIS.Trim & "|")
-                linha.Append(_moEPCD.C600.VL_COFINS & "|" & Environment.NewLine.ToString)
+                linha.Append(_moEPCD.C600.VL_COFINS & "|" & Environment.NewLine)
 
                 arquivo.Flush()
                 arquivo.Write(linha)
@@ -1310,7 +1310,7 @@ Partial Public Class SpedPisCofins
                 linha.Append(_moEPCD.C601.VL_BC_PIS.Trim & "|")
                 linha.Append(_moEPCD.C601.ALIQ_PIS.Trim & "|")
                 linha.Append(_moEPCD.C601.VL_PIS.Trim & "|")
-                linha.Append(_moEPCD.C601.COD_CTA & "|" & Environment.NewLine.ToString)
+                linha.Append(_moEPCD.C601.COD_CTA & "|" & Environment.NewLine)
 
                 arquivo.Flush()
                 arquivo.Write(linha)
@@ -1326,7 +1326,7 @@ Partial Public Class SpedPisCofins
                 linha.Append(_moEPCD.C605.VL_BC_COFINS.Trim & "|")
                 linha.Append(_moEPCD.C605.ALIQ_COFINS.Trim & "|")
                 linha.Append(_moEPCD.C605.VL_COFINS.Trim & "|")
-                linha.Append(_moEPCD.C605.COD_CTA & "|" & Environment.NewLine.ToString)
+                linha.Append(_moEPCD.C605.COD_CTA & "|" & Environment.NewLine)
 
                 arquivo.Flush()
                 arquivo.Write(linha)
@@ -1339,7 +1339,7 @@ Partial Public Class SpedPisCofins
             If _moEPCD.C609 IsNot Nothing Then
                 linha.Append("|" & _moEPCD.C609.REG.Trim & "|")
                 linha.Append(_moEPCD.C609.NUM_PROC.Trim & "|")
-                linha.Append(_moEPCD.C609.IND_PROC & "|" & Environment.NewLine.ToString)
+                linha.Append(_moEPCD.C609.IND_PROC & "|" & Environment.NewLine)
 
                 arquivo.Flush()
                 arquivo.Write(linha)
@@ -1356,7 +1356,7 @@ Partial Public Class SpedPisCofins
             ' Adds one for the C990 line itself before the total is printed.
             ContadorRegistroC += 1
             linha.Append("|" & _moEPCD.C990.REG.Trim & "|")
-            linha.Append(ContadorRegistroC.ToString & "|" & Environment.NewLine.ToString)
+            linha.Append(ContadorRegistroC.ToString & "|" & Environment.NewLine)
 
             arquivo.Flush()
             arquivo.Write(linha)
@@ -1379,7 +1379,7 @@ Partial Public Class SpedPisCofins
 
         If _moEPCD.D001 IsNot Nothing Then
             linha.Append("|" & _moEPCD.D001.REG.Trim & "|")
-            linha.Append(_moEPCD.D001.IND_MOV.Trim & "|" & Environment.NewLine.ToString)
+            linha.Append(_moEPCD.D001.IND_MOV.Trim & "|" & Environment.NewLine)
 
             arquivo.Flush()
             arquivo.Write(linha)
@@ -1404,7 +1404,7 @@ Partial Public Class SpedPisCofins
         If IsNothing(_moEPCD.D010) = False Then
             For Each RegD010 As RegD010 In _moEPCD.D010
                 linha.Append("|" & RegD010.REG.Trim & "|")
-                linha.Append(RegD010.CNPJ.Trim & "|" & Environment.NewLine.ToString)
+                linha.Append(RegD010.CNPJ.Trim & "|" & Environment.NewLine)
 
                 arquivo.Flush()
                 arquivo.Write(linha)
@@ -1451,7 +1451,7 @@ Partial Public Class SpedPisCofins
                     linha.Append(RegD100.VL_ICMS.Trim & "|")
                     linha.Append(RegD100.VL_NT.Trim & "|")
                     linha.Append(RegD100.COD_INF.Trim & "|")
-                    linha.Append(RegD100.COD_CTA.Trim & "|" & Environment.NewLine.ToString)
+                    linha.Append(RegD100.COD_CTA.Trim & "|" & Environment.NewLine)
 
                     arquivo.Flush()
                     arquivo.Write(linha)
@@ -1480,7 +1480,7 @@ Partial Public Class SpedPisCofins
                         linha.Append(RegD101.VL_BC_PIS.Trim & "|")
                         linha.Append(RegD101.ALIQ_PIS.Trim & "|")
                         linha.Append(RegD101.VL_PIS.Trim & "|")
-                        linha.Append(RegD101.COD_CTA.Trim & "|" & Environment.NewLine.ToString)
+                        linha.Append(RegD101.COD_CTA.Trim & "|" & Environment.NewLine)
 
                         arquivo.Flush()
                         arquivo.Write(linha)
@@ -1511,7 +1511,7 @@ Partial Public Class SpedPisCofins
                         linha.Append(RegD105.VL_BC_COFINS.Trim & "|")
                         linha.Append(RegD105.ALIQ_COFINS.Trim & "|")
                         linha.Append(RegD105.VL_COFINS.Trim & "|")
-                        linha.Append(RegD105.COD_CTA.Trim & "|" & Environment.NewLine.ToString)
+                        linha.Append(RegD105.COD_CTA.Trim & "|" & Environment.NewLine)
 
                         arquivo.Flush()
                         arquivo.Write(linha)
@@ -1538,7 +1538,7 @@ Partial Public Class SpedPisCofins
                 If _moEPCD.D111 IsNot Nothing Then
                     linha.Append("|" & _moEPCD.D111.REG.Trim & "|")
                     linha.Append(_moEPCD.D111.NUM_PROC.Trim & "|")
-                    linha.Append(_moEPCD.D111.IND_PROC.Trim & "|" & Environment.NewLine.ToString)
+                    linha.Append(_moEPCD.D111.IND_PROC.Trim & "|" & Environment.NewLine)
 
                     arquivo.Flush()
                     arquivo.Write(linha)
@@ -1558,7 +1558,7 @@ Partial Public Class SpedPisCofins
                     linha.Append(_moEPCD.D200.CFOP.Trim & "|")
                     linha.Append(_moEPCD.D200.DT_REF.Trim & "|")
                     linha.Append(_moEPCD.D200.VL_DOC.Trim & "|")
-                    linha.Append(_moEPCD.D200.VL_DESC.Trim & "|" & Environment.NewLine.ToString)
+                    linha.Append(_moEPCD.D200.VL_DESC.Trim & "|" & Environment.NewLine)
 
 
                     arquivo.Flush()
@@ -1587,7 +1587,7 @@ Partial Public Class SpedPisCofins
                     linha.Append(_moEPCD.D201.VL_BC_PIS.Trim & "|")
                     linha.Append(_moEPCD.D201.ALIQ_PIS.Trim & "|")
                     linha.Append(_moEPCD.D201.VL_PIS.Trim & "|")
-                    linha.Append(_moEPCD.D201.COD_CTA.Trim & "|" & Environment.NewLine.ToString)
+                    linha.Append(_moEPCD.D201.COD_CTA.Trim & "|" & Environment.NewLine)
 
                     arquivo.Flush()
                     arquivo.Write(linha)
@@ -1603,7 +1603,7 @@ Partial Public Class SpedPisCofins
                     linha.Append(_moEPCD.D205.VL_BC_COFINS.Trim & "|")
                     linha.Append(_moEPCD.D205.ALIQ_COFINS.Trim & "|")
                     linha.Append(_moEPCD.D205.VL_COFINS.Trim & "|")
-                    linha.Append(_moEPCD.D205.COD_CTA.Trim & "|" & Environment.NewLine.ToString)
+                    linha.Append(_moEPCD.D205.COD_CTA.Trim & "|" & Environment.NewLine)
 
                     arquivo.Flush()
                     arquivo.Write(linha)
@@ -1615,7 +1615,7 @@ Partial Public Class SpedPisCofins
                 If _moEPCD.D209 IsNot Nothing Then
                     linha.Append("|" & _moEPCD.D209.REG.Trim & "|")
                     linha.Append(_moEPCD.D209.NUM_PROC.Trim & "|")
-                    linha.Append(_moEPCD.D209.IND_PROC.Trim & "|" & Environment.NewLine.ToString)
+                    linha.Append(_moEPCD.D209.IND_PROC.Trim & "|" & Environment.NewLine)
 
                     arquivo.Flush()
                     arquivo.Write(linha)
@@ -1644,7 +1644,7 @@ Partial Public Class SpedPisCofins
                     linha.Append(_moEPCD.D300.CST_COFINS.Trim & "|")
                     linha.Append(_moEPCD.D300.VL_BC_COFINS.Trim & "|")
                     linha.Append(_moEPCD.D300.ALIQ_COFINS.Trim & "|")
-                    linha.Append(_moEPCD.D300.COD_CTA.Trim & "|" & Environment.NewLine.ToString)
+                    linha.Append(_moEPCD.D300.COD_CTA.Trim & "|" & Environment.NewLine)
 
                     arquivo.Flush()
                     arquivo.Write(linha)
@@ -1658,7 +1658,7 @@ Partial Public Class SpedPisCofins
 
                     linha.Append("|" & _moEPCD.D309.REG.Trim & "|")
                     linha.Append(_moEPCD.D309.NUM_PROC.Trim & "|")
-                    linha.Append(_moEPCD.D309.IND_PROC.Trim & "|" & Environment.NewLine.ToString)
+                    linha.Append(_moEPCD.D309.IND_PROC.Trim & "|" & Environment.NewLine)
 
                     arquivo.Flush()
                     arquivo.Write(linha)
@@ -1692,7 +1692,7 @@ Partial Public Class SpedPisCofins
                     linha.Append(_moEPCD.D350.QUANT_BC_COFINS.Trim & "|")
                     linha.Append(_moEPCD.D350.ALIQ_COFINS_QUANT.Trim & "|")
                     linha.Append(_moEPCD.D350.VL_COFINS.Trim & "|")
-                    linha.Append(_moEPCD.D350.COD_CTA.Trim & "|" & Environment.NewLine.ToString)
+                    linha.Append(_moEPCD.D350.COD_CTA.Trim & "|" & Environment.NewLine)
 
                     arquivo.Flush()
                     arquivo.Write(linha)
@@ -1707,7 +1707,7 @@ Partial Public Class SpedPisCofins
 
                     linha.Append("|" & _moEPCD.D359.REG.Trim & "|")
                     linha.Append(_moEPCD.D359.NUM_PROC.Trim & "|")
-                    linha.Append(_moEPCD.D359.IND_PROC.Trim & "|" & Environment.NewLine.ToString)
+                    linha.Append(_moEPCD.D359.IND_PROC.Trim & "|" & Environment.NewLine)
 
                     arquivo.Flush()
                     arquivo.Write(linha)
@@ -1739,7 +1739,7 @@ Partial Public Class SpedPisCofins
                     linha.Append(RegD500.VL_ICMS.Trim & "|")
                     linha.Append(RegD500.COD_INF.Trim & "|")
                     linha.Append(RegD500.VL_PIS.Trim & "|")
-                    linha.Append(RegD500.VL_COFINS.Trim & "|" & Environment.NewLine.ToString)
+                    linha.Append(RegD500.VL_COFINS.Trim & "|" & Environment.NewLine)
 
                     arquivo.Flush()
                     arquivo.Write(linha)
@@ -1769,7 +1769,7 @@ Partial Public Class SpedPisCofins
                         linha.Append(RegD501.VL_BC_PIS.Trim & "|")
                         linha.Append(RegD501.ALIQ_PIS.Trim & "|")
                         linha.Append(RegD501.VL_PIS.Trim & "|")
-                        linha.Append(RegD501.COD_CTA.Trim & "|" & Environment.NewLine.ToString)
+                        linha.Append(RegD501.COD_CTA.Trim & "|" & Environment.NewLine)
 
                         arquivo.Flush()
                         arquivo.Write(linha)
@@ -1800,7 +1800,7 @@ Partial Public Class SpedPisCofins
                         linha.Append(RegD505.VL_BC_COFINS.Trim & "|")
                         linha.Append(RegD505.ALIQ_COFINS.Trim & "|")
                         linha.Append(RegD505.VL_COFINS.Trim & "|")
-                        linha.Append(RegD505.COD_CTA.Trim & "|" & Environment.NewLine.ToString)
+                        linha.Append(RegD505.COD_CTA.Trim & "|" & Environment.NewLine)
 
                         arquivo.Flush()
                         arquivo.Write(linha)
@@ -1827,7 +1827,7 @@ Partial Public Class SpedPisCofins
 
                     linha.Append("|" & _moEPCD.D509.REG.Trim & "|")
                     linha.Append(_moEPCD.D509.NUM_PROC.Trim & "|")
-                    linha.Append(_moEPCD.D509.IND_PROC.Trim & "|" & Environment.NewLine.ToString)
+                    linha.Append(_moEPCD.D509.IND_PROC.Trim & "|" & Environment.NewLine)
 
                     arquivo.Flush()
                     arquivo.Write(linha)
@@ -1857,7 +1857,7 @@ Partial Public Class SpedPisCofins
                     linha.Append(_moEPCD.D600.VL_BC_ICMS.Trim & "|")
                     linha.Append(_moEPCD.D600.VL_ICMS.Trim & "|")
                     linha.Append(_moEPCD.D600.VL_PIS.Trim & "|")
-                    linha.Append(_moEPCD.D600.VL_COFINS.Trim & "|" & Environment.NewLine.ToString)
+                    linha.Append(_moEPCD.D600.VL_COFINS.Trim & "|" & Environment.NewLine)
 
                     arquivo.Flush()
                     arquivo.Write(linha)
@@ -1876,7 +1876,7 @@ Partial Public Class SpedPisCofins
                     linha.Append(_moEPCD.D601.VL_BC_PIS.Trim & "|")
                     linha.Append(_moEPCD.D601.ALIQ_PIS.Trim & "|")
                     linha.Append(_moEPCD.D601.VL_PIS.Trim & "|")
-                    linha.Append(_moEPCD.D601.COD_CTA.Trim & "|" & Environment.NewLine.ToString)
+                    linha.Append(_moEPCD.D601.COD_CTA.Trim & "|" & Environment.NewLine)
 
                     arquivo.Flush()
                     arquivo.Write(linha)
@@ -1896,7 +1896,7 @@ Partial Public Class SpedPisCofins
                     linha.Append(_moEPCD.D605.VL_BC_COFINS.Trim & "|")
                     linha.Append(_moEPCD.D605.ALIQ_COFINS.Trim & "|")
                     linha.Append(_moEPCD.D605.VL_COFINS.Trim & "|")
-                    linha.Append(_moEPCD.D605.COD_CTA.Trim & "|" & Environment.NewLine.ToString)
+                    linha.Append(_moEPCD.D605.COD_CTA.Trim & "|" & Environment.NewLine)
 
                     arquivo.Flush()
                     arquivo.Write(linha)
@@ -1909,7 +1909,7 @@ Partial Public Class SpedPisCofins
                 If _moEPCD.D609 IsNot Nothing Then
                     linha.Append("|" & _moEPCD.D609.REG.Trim & "|")
                     linha.Append(_moEPCD.D609.NUM_PROC.Trim & "|")
-                    linha.Append(_moEPCD.D609.IND_PROC.Trim & "|" & Environment.NewLine.ToString)
+                    linha.Append(_moEPCD.D609.IND_PROC.Trim & "|" & Environment.NewLine)
 
                     arquivo.Flush()
                     arquivo.Write(linha)
@@ -1925,7 +1925,7 @@ Partial Public Class SpedPisCofins
             ' Adds one for the D990 line itself.
             ContadorRegistroD += 1
             linha.Append("|" & _moEPCD.D990.REG.Trim & "|")
-            linha.Append(ContadorRegistroD.ToString & "|" & Environment.NewLine.ToString)
+            linha.Append(ContadorRegistroD.ToString & "|" & Environment.NewLine)
 
             arquivo.Flush()
             arquivo.Write(linha)
@@ -1947,7 +1947,7 @@ Partial Public Class SpedPisCofins
         'Bloco F
         If _moEPCD.F001 IsNot Nothing Then
             linha.Append("|" & _moEPCD.F001.REG.Trim & "|")
-            linha.Append(_moEPCD.F001.IND_MOV.Trim & "|" & Environment.NewLine.ToString)
+            linha.Append(_moEPCD.F001.IND_MOV.Trim & "|" & Environment.NewLine)
 
             arquivo.Flush()
             arquivo.Write(linha)
@@ -1969,7 +1969,7 @@ Partial Public Class SpedPisCofins
         If IsNothing(_moEPCD.F010) = False Then
             For Each RegF010 As RegF010 In _moEPCD.F010
                 linha.Append("|" & RegF010.REG.Trim & "|")
-                linha.Append(RegF010.CNPJ.Trim & "|" & Environment.NewLine.ToString)
+                linha.Append(RegF010.CNPJ.Trim & "|" & Environment.NewLine)
 
                 arquivo.Flush()
                 arquivo.Write(linha)
@@ -1997,7 +1997,7 @@ Partial Public Class SpedPisCofins
                     linha.Append(RegF100.IND_ORIG_CRED.Trim & "|")
                     linha.Append(RegF100.COD_CTA.Trim & "|")
                     linha.Append(RegF100.COD_CCUS.Trim & "|")
-                    linha.Append(RegF100.DESC_DOC_OPER.Trim & "|" & Environment.NewLine.ToString)
+                    linha.Append(RegF100.DESC_DOC_OPER.Trim & "|" & Environment.NewLine)
 
                     arquivo.Flush()
                     arquivo.Write(linha)
@@ -2008,7 +2008,7 @@ Partial Public Class SpedPisCofins
                 If _moEPCD.F111 IsNot Nothing Then
                     linha.Append("|" & _moEPCD.F111.REG.Trim & "|")
                     linha.Append(_moEPCD.F111.NUM_PROC.Trim & "|")
-                    linha.Append(_moEPCD.F111.IND_PROC.Trim & "|" & Environment.NewLine.ToString)
+                    linha.Append(_moEPCD.F111.IND_PROC.Trim & "|" & Environment.NewLine)
 
                     arquivo.Flush()
                     arquivo.Write(linha)
@@ -2020,7 +2020,7 @@ Partial Public Class SpedPisCofins
                 If _moEPCD.F129 IsNot Nothing Then
                     linha.Append("|" & _moEPCD.F129.REG.Trim & "|")
                     linha.Append(_moEPCD.F129.NUM_PROC.Trim & "|")
-                    linha.Append(_moEPCD.F129.IND_PROC.Trim & "|" & Environment.NewLine.ToString)
+                    linha.Append(_moEPCD.F129.IND_PROC.Trim & "|" & Environment.NewLine)
 
                     arquivo.Flush()
                     arquivo.Write(linha)
@@ -2050,7 +2050,7 @@ Partial Public Class SpedPisCofins
                     linha.Append(_moEPCD.F130.VL_COFINS.Trim & "|")
                     linha.Append(_moEPCD.F130.COD_CTA.Trim & "|")
                     linha.Append(_moEPCD.F130.COD_CCUS.Trim & "|")
-                    linha.Append(_moEPCD.F130.DESC_BEM_IMOB.Trim & "|" & Environment.NewLine.ToString)
+                    linha.Append(_moEPCD.F130.DESC_BEM_IMOB.Trim & "|" & Environment.NewLine)
 
                     arquivo.Flush()
                     arquivo.Write(linha)
@@ -2061,7 +2061,7 @@ Partial Public Class SpedPisCofins
                 If _moEPCD.F139 IsNot Nothing Then
                     linha.Append("|" & _moEPCD.F139.REG.Trim & "|")
                     linha.Append(_moEPCD.F139.NUM_PROC.Trim & "|")
-                    linha.Append(_moEPCD.F139.IND_PROC.Trim & "|" & Environment.NewLine.ToString)
+                    linha.Append(_moEPCD.F139.IND_PROC.Trim & "|" & Environment.NewLine)
 
                     arquivo.Flush()
                     arquivo.Write(linha)
@@ -2084,7 +2084,7 @@ Partial Public Class SpedPisCofins
                     linha.Append(_moEPCD.F150.ALIQ_COFINS.Trim & "|")
                     linha.Append(_moEPCD.F150.VL_CRED_COFINS.Trim & "|")
                     linha.Append(_moEPCD.F150.DESC_EST.Trim & "|")
-                    linha.Append(_moEPCD.F150.COD_CTA.Trim & "|" & Environment.NewLine.ToString)
+                    linha.Append(_moEPCD.F150.COD_CTA.Trim & "|" & Environment.NewLine)
 
                     arquivo.Flush()
                     arquivo.Write(linha)
@@ -2115,7 +2115,7 @@ Partial Public Class SpedPisCofins
                     linha.Append(_moEPCD.F200.VL_COFINS.Trim & "|")
                     linha.Append(_moEPCD.F200.PERC_REC_RECEB.Trim & "|")
                     linha.Append(_moEPCD.F200.IND_NAT_EMP.Trim & "|")
-                    linha.Append(_moEPCD.F200.INF_COMP.Trim & "|" & Environment.NewLine.ToString)
+                    linha.Append(_moEPCD.F200.INF_COMP.Trim & "|" & Environment.NewLine)
 
                     arquivo.Flush()
                     arquivo.Write(linha)
@@ -2141,7 +2141,7 @@ Partial Public Class SpedPisCofins
                     linha.Append(_moEPCD.F205.VL_CRED_COFINS_ACUM.Trim & "|")
                     linha.Append(_moEPCD.F205.VL_CRED_COFINS_DESC_ANT.Trim & "|")
                     linha.Append(_moEPCD.F205.VL_CRED_COFINS_DESC.Trim & "|")
-                    linha.Append(_moEPCD.F205.VL_CRED_COFINS_DESC_FUT.Trim & "|" & Environment.NewLine.ToString)
+                    linha.Append(_moEPCD.F205.VL_CRED_COFINS_DESC_FUT.Trim & "|" & Environment.NewLine)
 
                     arquivo.Flush()
                     arquivo.Write(linha)
@@ -2160,7 +2160,7 @@ Partial Public Class SpedPisCofins
                     linha.Append(_moEPCD.F210.VL_CRED_PIS_UTIL.Trim & "|")
                     linha.Append(_moEPCD.F210.CST_COFINS.Trim & "|")
                     linha.Append(_moEPCD.F210.ALIQ_COFINS.Trim & "|")
-                    linha.Append(_moEPCD.F210.VL_CRED_COFINS_UTIL.Trim & "|" & Environment.NewLine.ToString)
+                    linha.Append(_moEPCD.F210.VL_CRED_COFINS_UTIL.Trim & "|" & Environment.NewLine)
 
                     arquivo.Flush()
                     arquivo.Write(linha)
@@ -2171,7 +2171,7 @@ Partial Public Class SpedPisCofins
                 If _moEPCD.F211 IsNot Nothing Then
                     linha.Append("|" & _moEPCD.F211.REG.Trim & "|")
                     linha.Append(_moEPCD.F211.NUM_PROC.Trim & "|")
-                    linha.Append(_moEPCD.F211.IND_PROC.Trim & "|" & Environment.NewLine.ToString)
+                    linha.Append(_moEPCD.F211.IND_PROC.Trim & "|" & Environment.NewLine)
 
                     arquivo.Flush()
                     arquivo.Write(linha)
@@ -2190,7 +2190,7 @@ Partial Public Class SpedPisCofins
                     linha.Append(_moEPCD.F600.CNPJ.Trim & "|")
                     linha.Append(_moEPCD.F600.VL_RET_PIS.Trim & "|")
                     linha.Append(_moEPCD.F600.VL_RET_COFINS.Trim & "|")
-                    linha.Append(_moEPCD.F600.IND_DEC.Trim & "|" & Environment.NewLine.ToString)
+                    linha.Append(_moEPCD.F600.IND_DEC.Trim & "|" & Environment.NewLine)
 
                     arquivo.Flush()
                     arquivo.Write(linha)
@@ -2207,7 +2207,7 @@ Partial Public Class SpedPisCofins
                     linha.Append(_moEPCD.F700.VL_DED_COFINS.Trim & "|")
                     linha.Append(_moEPCD.F700.VL_BC_OPER.Trim & "|")
                     linha.Append(_moEPCD.F700.CNPJ.Trim & "|")
-                    linha.Append(_moEPCD.F700.INF_COMP.Trim & "|" & Environment.NewLine.ToString)
+                    linha.Append(_moEPCD.F700.INF_COMP.Trim & "|" & Environment.NewLine)
 
                     arquivo.Flush()
                     arquivo.Write(linha)
@@ -2226,7 +2226,7 @@ Partial Public Class SpedPisCofins
                     linha.Append(_moEPCD.F800.COD_CRED.Trim & "|")
                     linha.Append(_moEPCD.F800.VL_CRED_PIS.Trim & "|")
                     linha.Append(_moEPCD.F800.VL_CRED_COFINS.Trim & "|")
-                    linha.Append(_moEPCD.F800.PER_CRED_CIS.Trim & "|" & Environment.NewLine.ToString)
+                    linha.Append(_moEPCD.F800.PER_CRED_CIS.Trim & "|" & Environment.NewLine)
 
                     arquivo.Flush()
                     arquivo.Write(linha)
@@ -2240,7 +2240,7 @@ Partial Public Class SpedPisCofins
             ' Adds one for the F990 line itself before the total is printed.
             ContadorRegistroF += 1
             linha.Append("|" & _moEPCD.F990.REG.Trim & "|")
-            linha.Append(ContadorRegistroF.ToString & "|" & Environment.NewLine.ToString)
+            linha.Append(ContadorRegistroF.ToString & "|" & Environment.NewLine)
 
             arquivo.Flush()
             arquivo.Write(linha)
@@ -2261,7 +2261,7 @@ Partial Public Class SpedPisCofins
 
         If _moEPCD.M001 IsNot Nothing Then
             linha.Append("|" & _moEPCD.M001.REG.Trim & "|")
-            linha.Append(_moEPCD.M001.IND_MOV.Trim & "|" & Environment.NewLine.ToString)
+            linha.Append(_moEPCD.M001.IND_MOV.Trim & "|" & Environment.NewLine)
 
             arquivo.Flush()
             arquivo.Write(linha)
@@ -2294,7 +2294,7 @@ Partial Public Class SpedPisCofins
             linha.Append(RegM100.VL_CRED_DISP.Trim & "|")
             linha.Append(RegM100.IND_DESC_CRED.Trim & "|")
             linha.Append(RegM100.VL_CRED_DESC.Trim & "|")
-            linha.Append(RegM100.SLD_CRED.Trim & "|" & Environment.NewLine.ToString)
+            linha.Append(RegM100.SLD_CRED.Trim & "|" & Environment.NewLine)
 
             arquivo.Flush()
             arquivo.Write(linha)
@@ -2324,7 +2324,7 @@ Partial Public Class SpedPisCofins
                 linha.Append(RegM105.VL_BC_PIS.Trim & "|")
                 linha.Append(RegM105.QUANT_BC_PIS_TOT.Trim & "|")
                 linha.Append(RegM105.QUANT_BC_PIS.Trim & "|")
-                linha.Append(RegM105.DESC_CRED.Trim & "|" & Environment.NewLine.ToString)
+                linha.Append(RegM105.DESC_CRED.Trim & "|" & Environment.NewLine)
 
                 arquivo.Flush()
                 arquivo.Write(linha)
@@ -2355,7 +2355,7 @@ Partial Public Class SpedPisCofins
                 linha.Append(RegM110.COD_AJ.Trim & "|")
                 linha.Append(RegM110.NUM_DOC.Trim & "|")
                 linha.Append(RegM110.DESCR_AJ.Trim & "|")
-                linha.Append(RegM110.DT_REF.Trim & "|" & Environment.NewLine.ToString)
+                linha.Append(RegM110.DT_REF.Trim & "|" & Environment.NewLine)
 
                 arquivo.Flush()
                 arquivo.Write(linha)
@@ -2389,7 +2389,7 @@ Partial Public Class SpedPisCofins
             linha.Append(RegM200.VL_RET_CUM.Trim & "|")
             linha.Append(RegM200.VL_OUT_DED_CUM.Trim & "|")
             linha.Append(RegM200.VL_CONT_CUM_REC.Trim & "|")
-            linha.Append(RegM200.VL_TOT_CONT_REC.Trim & "|" & Environment.NewLine.ToString)
+            linha.Append(RegM200.VL_TOT_CONT_REC.Trim & "|" & Environment.NewLine)
 
             arquivo.Flush()
             arquivo.Write(linha)
@@ -2410,7 +2410,7 @@ Partial Public Class SpedPisCofins
                 linha.Append(RegM210.VL_AJUS_ACRES.Trim & "|")
                 linha.Append(RegM210.VL_CONT_DIFER.Trim & "|")
                 linha.Append(RegM210.VL_CONT_DIFER_ANT.Trim & "|")
-                linha.Append(RegM210.VL_CONT_PER.Trim & "|" & Environment.NewLine.ToString)
+                linha.Append(RegM210.VL_CONT_PER.Trim & "|" & Environment.NewLine)
 
                 arquivo.Flush()
                 arquivo.Write(linha)
@@ -2439,7 +2439,7 @@ Partial Public Class SpedPisCofins
             linha.Append(_moEPCD.M211.VL_BC_CONT_ANT_EXC_COOP.Trim & "|")
             linha.Append(_moEPCD.M211.VL_EXC_COOP_GER.Trim & "|")
             linha.Append(_moEPCD.M211.VL_EXC_ESP_COOP.Trim & "|")
-            linha.Append(_moEPCD.M211.VL_BC_CONT.Trim & "|" & Environment.NewLine.ToString)
+            linha.Append(_moEPCD.M211.VL_BC_CONT.Trim & "|" & Environment.NewLine)
 
             arquivo.Flush()
             arquivo.Write(linha)
@@ -2456,7 +2456,7 @@ Partial Public Class SpedPisCofins
             linha.Append(_moEPCD.M220.COD_AJ.Trim & "|")
             linha.Append(_moEPCD.M220.NUM_DOC.Trim & "|")
             linha.Append(_moEPCD.M220.DESCR_AJ.Trim & "|")
-            linha.Append(_moEPCD.M220.DT_REF.Trim & "|" & Environment.NewLine.ToString)
+            linha.Append(_moEPCD.M220.DT_REF.Trim & "|" & Environment.NewLine)
 
             arquivo.Flush()
             arquivo.Write(linha)
@@ -2472,7 +2472,7 @@ Partial Public Class SpedPisCofins
             linha.Append(_moEPCD.M230.VL_NAO_RECEB.Trim & "|")
             linha.Append(_moEPCD.M230.VL_CONT_DIF.Trim & "|")
             linha.Append(_moEPCD.M230.VL_CRED_DIF.Trim & "|")
-            linha.Append(_moEPCD.M230.COD_CRED.Trim & "|" & Environment.NewLine.ToString)
+            linha.Append(_moEPCD.M230.COD_CRED.Trim & "|" & Environment.NewLine)
 
             arquivo.Flush()
             arquivo.Write(linha)
@@ -2489,7 +2489,7 @@ Partial Public Class SpedPisCofins
             linha.Append(_moEPCD.M300.VL_CRED_DESC_DIFER.Trim & "|")
             linha.Append(_moEPCD.M300.VL_CONT_DIFER_ANT.Trim & "|")
             linha.Append(_moEPCD.M300.PER_APUR.Trim & "|")
-            linha.Append(_moEPCD.M300.DT_RECEB.Trim & "|" & Environment.NewLine.ToString)
+            linha.Append(_moEPCD.M300.DT_RECEB.Trim & "|" & Environment.NewLine)
 
             arquivo.Flush()
             arquivo.Write(linha)
@@ -2503,7 +2503,7 @@ Partial Public Class SpedPisCofins
             linha.Append(_moEPCD.M350.VL_EXC_BC.Trim & "|")
             linha.Append(_moEPCD.M350.VL_TOT_BC.Trim & "|")
             linha.Append(_moEPCD.M350.ALIQ_PIS_FOL.Trim & "|")
-            linha.Append(_moEPCD.M350.VL_TOT_CONT_FOL.Trim & "|" & Environment.NewLine.ToString)
+            linha.Append(_moEPCD.M350.VL_TOT_CONT_FOL.Trim & "|" & Environment.NewLine)
 
             arquivo.Flush()
             arquivo.Write(linha)
@@ -2517,7 +2517,7 @@ Partial Public Class SpedPisCofins
             linha.Append(RegM400.CST_PIS.Trim & "|")
             linha.Append(RegM400.VL_TOT_REC.Trim & "|")
             linha.Append(RegM400.COD_CTA.Trim & "|")
-            linha.Append(RegM400.DESC_COMPL.Trim & "|" & Environment.NewLine.ToString)
+            linha.Append(RegM400.DESC_COMPL.Trim & "|" & Environment.NewLine)
 
             arquivo.Flush()
             arquivo.Write(linha)
@@ -2543,7 +2543,7 @@ Partial Public Class SpedPisCofins
                 linha.Append(RegM410.NAT_REC.Trim & "|")
                 linha.Append(RegM410.VL_REC.Trim & "|")
                 linha.Append(RegM410.COD_CTA.Trim & "|")
-                linha.Append(RegM410.DESC_COMPL.Trim & "|" & Environment.NewLine.ToString)
+                linha.Append(RegM410.DESC_COMPL.Trim & "|" & Environment.NewLine)
 
                 arquivo.Flush()
                 arquivo.Write(linha)
@@ -2579,7 +2579,7 @@ Partial Public Class SpedPisCofins
             linha.Append(RegM500.VL_CRED_DISP.Trim & "|")
             linha.Append(RegM500.IND_DESC_CRED.Trim & "|")
             linha.Append(RegM500.VL_CRED_DESC.Trim & "|")
-            linha.Append(RegM500.SLD_CRED.Trim & "|" & Environment.NewLine.ToString)
+            linha.Append(RegM500.SLD_CRED.Trim & "|" & Environment.NewLine)
 
             arquivo.Flush()
             arquivo.Write(linha)
@@ -2610,7 +2610,7 @@ Partial Public Class SpedPisCofins
                 linha.Append(RegM505.VL_BC_COFINS.Trim & "|")
                 linha.Append(RegM505.QUANT_BC_COFINS_TOT.Trim & "|")
                 linha.Append(RegM505.QUANT_BC_COFINS.Trim & "|")
-                linha.Append(RegM505.DESC_CRED.Trim & "|" & Environment.NewLine.ToString)
+                linha.Append(RegM505.DESC_CRED.Trim & "|" & Environment.NewLine)
 
                 arquivo.Flush()
                 arquivo.Write(linha)
@@ -2639,7 +2639,7 @@ Partial Public Class SpedPisCofins
                 linha.Append(RegM510.COD_AJ.Trim & "|")
                 linha.Append(RegM510.NUM_DOC.Trim & "|")
                 linha.Append(RegM510.DESCR_AJ.Trim & "|")
-                linha.Append(RegM510.DT_REF.Trim & "|" & Environment.NewLine.ToString)
+                linha.Append(RegM510.DT_REF.Trim & "|" & Environment.NewLine)
 
                 arquivo.Flush()
                 arquivo.Write(linha)
@@ -2672,7 +2672,7 @@ Partial Public Class SpedPisCofins
             linha.Append(_moEPCD.M610.VL_AJUS_REDUC.Trim & "|")
             linha.Append(_moEPCD.M610.VL_CONT_DIFER.Trim & "|")
             linha.Append(_moEPCD.M610.VL_CONT_DIFER_ANT.Trim & "|")
-            linha.Append(_moEPCD.M610.VL_CONT_PER.Trim & "|" & Environment.NewLine.ToString)
+            linha.Append(_moEPCD.M610.VL_CONT_PER.Trim & "|" & Environment.NewLine)
 
             arquivo.Flush()
             arquivo.Write(linha)
@@ -2688,7 +2688,7 @@ Partial Public Class SpedPisCofins
             linha.Append(_moEPCD.M611.VL_BC_CONT_ANT_EXC_COOP.Trim & "|")
             linha.Append(_moEPCD.M611.VL_EXC_COOP_GER.Trim & "|")
             linha.Append(_moEPCD.M611.VL_EXC_ESP_COOP.Trim & "|")
-            linha.Append(_moEPCD.M611.VL_BC_CONT.Trim & "|" & Environment.NewLine.ToString)
+            linha.Append(_moEPCD.M611.VL_BC_CONT.Trim & "|" & Environment.NewLine)
 
             arquivo.Flush()
             arquivo.Write(linha)
@@ -2705,7 +2705,7 @@ Partial Public Class SpedPisCofins
             linha.Append(_moEPCD.M620.COD_AJ.Trim & "|")
             linha.Append(_moEPCD.M620.NUM_DOC.Trim & "|")
             linha.Append(_moEPCD.M620.DESCR_AJ.Trim & "|")
-            linha.Append(_moEPCD.M620.DT_REF.Trim & "|" & Environment.NewLine.ToString)
+            linha.Append(_moEPCD.M620.DT_REF.Trim & "|" & Environment.NewLine)
 
             arquivo.Flush()
             arquivo.Write(linha)
@@ -2721,7 +2721,7 @@ Partial Public Class SpedPisCofins
             linha.Append(_moEPCD.M630.VL_NAO_RECEB.Trim & "|")
             linha.Append(_moEPCD.M630.VL_CONT_DIF.Trim & "|")
             linha.Append(_moEPCD.M630.VL_CRED_DIF.Trim & "|")
-            linha.Append(_moEPCD.M630.COD_CRED.Trim & "|" & Environment.NewLine.ToString)
+            linha.Append(_moEPCD.M630.COD_CRED.Trim & "|" & Environment.NewLine)
 
             arquivo.Flush()
             arquivo.Write(linha)
@@ -2737,7 +2737,7 @@ Partial Public Class SpedPisCofins
             linha.Append(_moEPCD.M700.VL_CRED_DESC_DIFER.Trim & "|")
             linha.Append(_moEPCD.M700.VL_CONT_DIFER_ANT.Trim & "|")
             linha.Append(_moEPCD.M700.PER_APUR.Trim & "|")
-            linha.Append(_moEPCD.M700.DT_RECEB.Trim & "|" & Environment.NewLine.ToString)
+            linha.Append(_moEPCD.M700.DT_RECEB.Trim & "|" & Environment.NewLine)
 
             arquivo.Flush()
             arquivo.Write(linha)
@@ -2752,7 +2752,7 @@ Partial Public Class SpedPisCofins
             linha.Append(RegM800.CST_COFINS.Trim & "|")
             linha.Append(RegM800.VL_TOT_REC.Trim & "|")
             linha.Append(RegM800.COD_CTA.Trim & "|")
-            linha.Append(RegM800.DESC_COMPL.Trim & "|" & Environment.NewLine.ToString)
+            linha.Append(RegM800.DESC_COMPL.Trim & "|" & Environment.NewLine)
 
             arquivo.Flush()
             arquivo.Write(linha)
@@ -2776,7 +2776,7 @@ Partial Public Class SpedPisCofins
                 linha.Append(RegM810.NAT_REC.Trim & "|")
                 linha.Append(RegM810.VL_REC.Trim & "|")
                 linha.Append(RegM810.COD_CTA.Trim & "|")
-                linha.Append(RegM810.DESC_COMPL.Trim & "|" & Environment.NewLine.ToString)
+                linha.Append(RegM810.DESC_COMPL.Trim & "|" & Environment.NewLine)
 
                 arquivo.Flush()
                 arquivo.Write(linha)
@@ -2801,7 +2801,7 @@ Partial Public Class SpedPisCofins
             ' Adds one for the M990 line itself.
             ContadorRegistroM += 1
             linha.Append("|" & _moEPCD.M990.REG.Trim & "|")
-            linha.Append(ContadorRegistroM.ToString & "|" & Environment.NewLine.ToString)
+            linha.Append(ContadorRegistroM.ToString & "|" & Environment.NewLine)
 
             arquivo.Flush()
             arquivo.Write(linha)
@@ -2821,7 +2821,7 @@ Partial Public Class SpedPisCofins
         'Bloco 1
         If _moEPCD.R1001 IsNot Nothing Then
             linha.Append("|" & _moEPCD.R1001.REG.Trim & "|")
-            linha.Append(_moEPCD.R1001.IND_MOV.Trim & "|" & Environment.NewLine.ToString)
+            linha.Append(_moEPCD.R1001.IND_MOV.Trim & "|" & Environment.NewLine)
 
             arquivo.Flush()
             arquivo.Write(linha)
@@ -2845,7 +2845,7 @@ Partial Public Class SpedPisCofins
                 linha.Append(RegR1010.ID_VARA.Trim & "|")
                 linha.Append(RegR1010.IND_NAT_ACAO.Trim & "|")
                 linha.Append(RegR1010.DESC_DEC_JUD.Trim & "|")
-                linha.Append(RegR1010.DT_SENT_JUD.Trim & "|" & Environment.NewLine.ToString)
+                linha.Append(RegR1010.DT_SENT_JUD.Trim & "|" & Environment.NewLine)
 
                 arquivo.Flush()
                 arquivo.Write(linha)
@@ -2859,7 +2859,7 @@ Partial Public Class SpedPisCofins
             linha.Append("|" & _moEPCD.R1020.REG.Trim & "|")
             linha.Append(_moEPCD.R1020.NUM_PROC.Trim & "|")
             linha.Append(_moEPCD.R1020.IND_NAT_ACAO.Trim & "|")
-            linha.Append(_moEPCD.R1020.DT_DEC_ADM.Trim & "|" & Environment.NewLine.ToString)
+            linha.Append(_moEPCD.R1020.DT_DEC_ADM.Trim & "|" & Environment.NewLine)
 
             arquivo.Flush()
             arquivo.Write(linha)
@@ -2889,7 +2889,7 @@ Partial Public Class SpedPisCofins
             linha.Append(_moEPCD.R1101.COD_CCUS.Trim & "|")
             linha.Append(_moEPCD.R1101.DESC_COMPL.Trim & "|")
             linha.Append(_moEPCD.R1101.PER_ESCRIT.Trim & "|")
-            linha.Append(_moEPCD.R1101.CNPJ.Trim & "|" & Environment.NewLine.ToString)
+            linha.Append(_moEPCD.R1101.CNPJ.Trim & "|" & Environment.NewLine)
 
             arquivo.Flush()
             arquivo.Write(linha)
@@ -2901,7 +2901,7 @@ Partial Public Class SpedPisCofins
             linha.Append("|" & _moEPCD.R1102.REG.Trim & "|")
             linha.Append(_moEPCD.R1102.VL_CRED_PIS_TRIB_MI.Trim & "|")
             linha.Append(_moEPCD.R1102.VL_CRED_PIS_NT_MI.Trim & "|")
-            linha.Append(_moEPCD.R1102.VL_CRED_PIS_EXP.Trim & "|" & Environment.NewLine.ToString)
+            linha.Append(_moEPCD.R1102.VL_CRED_PIS_EXP.Trim & "|" & Environment.NewLine)
 
             arquivo.Flush()
             arquivo.Write(linha)
@@ -2920,7 +2920,7 @@ Partial Public Class SpedPisCofins
             linha.Append(_moEPCD.R1200.VL_CONT_EXT.Trim & "|")
             linha.Append(_moEPCD.R1200.VL_MUL.Trim & "|")
             linha.Append(_moEPCD.R1200.VL_JUR.Trim & "|")
-            linha.Append(_moEPCD.R1200.DT_RECOL.Trim & "|" & Environment.NewLine.ToString)
+            linha.Append(_moEPCD.R1200.DT_RECOL.Trim & "|" & Environment.NewLine)
 
             arquivo.Flush()
             arquivo.Write(linha)
@@ -2940,7 +2940,7 @@ Partial Public Class SpedPisCofins
             linha.Append(_moEPCD.R1210.ALIQ_PIS.Trim & "|")
             linha.Append(_moEPCD.R1210.VL_PIS.Trim & "|")
             linha.Append(_moEPCD.R1210.COD_CTA.Trim & "|")
-            linha.Append(_moEPCD.R1210.DESC_COMPL.Trim & "|" & Environment.NewLine.ToString)
+            linha.Append(_moEPCD.R1210.DESC_COMPL.Trim & "|" & Environment.NewLine)
 
             arquivo.Flush()
             arquivo.Write(linha)
@@ -2954,7 +2954,7 @@ Partial Public Class SpedPisCofins
             linha.Append(_moEPCD.R1220.PER_APU_CRED.Trim & "|")
             linha.Append(_moEPCD.R1220.ORIG_CRED.Trim & "|")
             linha.Append(_moEPCD.R1220.COD_CRED.Trim & "|")
-            linha.Append(_moEPCD.R1220.VL_CRED.Trim & "|" & Environment.NewLine.ToString)
+            linha.Append(_moEPCD.R1220.VL_CRED.Trim & "|" & Environment.NewLine)
 
             arquivo.Flush()
             arquivo.Write(linha)
@@ -2971,7 +2971,7 @@ Partial Public Class SpedPisCofins
             linha.Append(_moEPCD.R1300.VL_RET_DED.Trim & "|")
             linha.Append(_moEPCD.R1300.VL_RET_PER.Trim & "|")
             linha.Append(_moEPCD.R1300.VL_RET_DCOMP.Trim & "|")
-            linha.Append(_moEPCD.R1300.SLD_RET.Trim & "|" & Environment.NewLine.ToString)
+            linha.Append(_moEPCD.R1300.SLD_RET.Trim & "|" & Environment.NewLine)
 
             arquivo.Flush()
             arquivo.Write(linha)
@@ -3002,7 +3002,7 @@ Partial Public Class SpedPisCofins
             linha.Append(_moEPCD.R1501.COD_CCUS.Trim & "|")
             linha.Append(_moEPCD.R1501.DESC_COMPL.Trim & "|")
             linha.Append(_moEPCD.R1501.PER_ESCRIT.Trim & "|")
-            linha.Append(_moEPCD.R1501.CNPJ.Trim & "|" & Environment.NewLine.ToString)
+            linha.Append(_moEPCD.R1501.CNPJ.Trim & "|" & Environment.NewLine)
 
             arquivo.Flush()
             arquivo.Write(linha)
@@ -3016,7 +3016,7 @@ Partial Public Class SpedPisCofins
             linha.Append("|" & _moEPCD.R1502.REG.Trim & "|")
             linha.Append(_moEPCD.R1502.VL_CRED_COFINS_TRIB_MI.Trim & "|")
             linha.Append(_moEPCD.R1502.VL_CRED_COFINS_NT_MI.Trim & "|")
-            linha.Append(_moEPCD.R1502.VL_CRED_COFINS_EXP.Trim & "|" & Environment.NewLine.ToString)
+            linha.Append(_moEPCD.R1502.VL_CRED_COFINS_EXP.Trim & "|" & Environment.NewLine)
             arquivo.Flush()
             arquivo.Write(linha)
             linha.Remove(0, linha.Length)
@@ -3036,7 +3036,7 @@ Partial Public Class SpedPisCofins
             linha.Append(_moEPCD.R1600.VL_CONT_EXT.Trim & "|")
             linha.Append(_moEPCD.R1600.VL_MUL.Trim & "|")
             linha.Append(_moEPCD.R1600.VL_JUR.Trim & "|")
-            linha.Append(_moEPCD.R1600.DT_RECOL.Trim & "|" & Environment.NewLine.ToString)
+            linha.Append(_moEPCD.R1600.DT_RECOL.Trim & "|" & Environment.NewLine)
 
             arquivo.Flush()
             arquivo.Write(linha)
@@ -3056,7 +3056,7 @@ Partial Public Class SpedPisCofins
             linha.Append(_moEPCD.R1610.ALIQ_COFINS.Trim & "|")
             linha.Append(_moEPCD.R1610.VL_COFINS.Trim & "|")
             linha.Append(_moEPCD.R1610.COD_CTA.Trim & "|")
-            linha.Append(_moEPCD.R1610.DESC_COMPL.Trim & "|" & Environment.NewLine.ToString)
+            linha.Append(_moEPCD.R1610.DESC_COMPL.Trim & "|" & Environment.NewLine)
 
             arquivo.Flush()
             arquivo.Write(linha)
@@ -3070,7 +3070,7 @@ Partial Public Class SpedPisCofins
             linha.Append(_moEPCD.R1620.PER_APU_CRED.Trim & "|")
             linha.Append(_moEPCD.R1620.ORIG_CRED.Trim & "|")
             linha.Append(_moEPCD.R1620.COD_CRED.Trim & "|")
-            linha.Append(_moEPCD.R1620.VL_CRED.Trim & "|" & Environment.NewLine.ToString)
+            linha.Append(_moEPCD.R1620.VL_CRED.Trim & "|" & Environment.NewLine)
 
             arquivo.Flush()
             arquivo.Write(linha)
@@ -3087,7 +3087,7 @@ Partial Public Class SpedPisCofins
             linha.Append(_moEPCD.R1700.VL_RET_DED.Trim & "|")
             linha.Append(_moEPCD.R1700.VL_RET_PER.Trim & "|")
             linha.Append(_moEPCD.R1700.VL_RET_DCOMP.Trim & "|")
-            linha.Append(_moEPCD.R1700.SLD_RET.Trim & "|" & Environment.NewLine.ToString)
+            linha.Append(_moEPCD.R1700.SLD_RET.Trim & "|" & Environment.NewLine)
 
             arquivo.Flush()
             arquivo.Write(linha)
@@ -3105,7 +3105,7 @@ Partial Public Class SpedPisCofins
             linha.Append(_moEPCD.R1800.ALIQ_RET.Trim & "|")
             linha.Append(_moEPCD.R1800.VL_REC_UNI.Trim & "|")
             linha.Append(_moEPCD.R1800.DT_REC_UNI.Trim & "|")
-            linha.Append(_moEPCD.R1800.COD_REC.Trim & "|" & Environment.NewLine.ToString)
+            linha.Append(_moEPCD.R1800.COD_REC.Trim & "|" & Environment.NewLine)
 
             arquivo.Flush()
             arquivo.Write(linha)
@@ -3118,7 +3118,7 @@ Partial Public Class SpedPisCofins
         If _moEPCD.R1809 IsNot Nothing Then
             linha.Append("|" & _moEPCD.R1809.REG.Trim & "|")
             linha.Append(_moEPCD.R1809.NUM_PROC.Trim & "|")
-            linha.Append(_moEPCD.R1809.IND_PROC.Trim & "|" & Environment.NewLine.ToString)
+            linha.Append(_moEPCD.R1809.IND_PROC.Trim & "|" & Environment.NewLine)
 
             arquivo.Flush()
             arquivo.Write(linha)
@@ -3130,7 +3130,7 @@ Partial Public Class SpedPisCofins
             ' Adds one for the 1990 line itself.
             ContadorRegistro1 += 1
             linha.Append("|" & _moEPCD.R1990.REG.Trim & "|")
-            linha.Append(ContadorRegistro1.ToString & "|" & Environment.NewLine.ToString)
+            linha.Append(ContadorRegistro1.ToString & "|" & Environment.NewLine)
 
             arquivo.Flush()
             arquivo.Write(linha)
@@ -3152,7 +3152,7 @@ Partial Public Class SpedPisCofins
         ' 9001 is written and counted whether or not FinalArquivo asks for the summary below.
         If _moEPCD.R9001 IsNot Nothing Then
             linha.Append("|" & _moEPCD.R9001.REG.Trim & "|")
-            linha.Append(_moEPCD.R9001.IND_MOV.Trim & "|" & Environment.NewLine.ToString)
+            linha.Append(_moEPCD.R9001.IND_MOV.Trim & "|" & Environment.NewLine)
 
             arquivo.Flush()
             arquivo.Write(linha)
@@ -3209,7 +3209,7 @@ Partial Public Class SpedPisCofins
                 ' The Trim on the Object item is resolved late-bound.
                 linha.Append("|" & RsTemp.Rows(i).Item("REG").Trim & "|")
                 linha.Append(RsTemp.Rows(i).Item("REG_BLC").Trim & "|")
-                linha.Append(RsTemp.Rows(i).Item("QTD_REG_BLC") & "|" & Environment.NewLine.ToString)
+                linha.Append(RsTemp.Rows(i).Item("QTD_REG_BLC") & "|" & Environment.NewLine)
                 arquivo.Flush()
                 arquivo.Write(linha)
                 linha.Remove(0, linha.Length)
@@ -3223,7 +3223,7 @@ Partial Public Class SpedPisCofins
                 ' The counter now includes 9990 itself, and the +1 covers the 9999 line that
                 ' follows. For example, 9001 plus 23 lines of 9900 is 24, 9990 makes 25, and
                 ' the printed value is 26.
-                linha.Append((ContadorRegistro9 + 1).ToString & "|" & Environment.NewLine.ToString)
+                linha.Append((ContadorRegistro9 + 1).ToString & "|" & Environment.NewLine)
 
                 arquivo.Flush()
                 arquivo.Write(linha)
@@ -3236,7 +3236,7 @@ Partial Public Class SpedPisCofins
                 ' This is the line count of the whole file, summed over every block counter
                 ' after 9999 has counted itself. For example, 0 = 15, C = 40, M = 10 and 9 =
                 ' 26, with the rest at 0, gives |9999|91|.
-                linha.Append((ContadorRegistro0 + ContadorRegistroA + ContadorRegistroC + ContadorRegistroD + ContadorRegistroF + ContadorRegistroM + ContadorRegistro1 + ContadorRegistro9).ToString & "|" & Environment.NewLine.ToString)
+                linha.Append((ContadorRegistro0 + ContadorRegistroA + ContadorRegistroC + ContadorRegistroD + ContadorRegistroF + ContadorRegistroM + ContadorRegistro1 + ContadorRegistro9).ToString & "|" & Environment.NewLine)
                 ' Replace acts only on what linha holds now, which is this 9999 line. Lines
                 ' already written keep any "##" they contain.
                 linha.Replace("##", (ContadorRegistro0 + ContadorRegistroA + ContadorRegistroC + ContadorRegistroD + ContadorRegistroF + ContadorRegistroM + ContadorRegistro1 + ContadorRegistro9).ToString)

@@ -48,7 +48,7 @@ Partial Public Class SpedPisCofins
             StrBuilder.Append(_moEPCD.R0000.COD_MUN.Trim & "|")
             StrBuilder.Append(_moEPCD.R0000.SUFRAMA.Trim & "|")
             StrBuilder.Append(_moEPCD.R0000.IND_NAT_PJ.Trim & "|")
-            StrBuilder.Append(_moEPCD.R0000.IND_ATIV.Trim & "|" & Environment.NewLine.ToString)
+            StrBuilder.Append(_moEPCD.R0000.IND_ATIV.Trim & "|" & Environment.NewLine)
             ' Gravar no arquivo texto
             Util.arquivo.Flush()
             Util.arquivo.Write(StrBuilder)
@@ -68,7 +68,7 @@ Partial Public Class SpedPisCofins
         ' ---------------------------------------------------------------------------
         If _moEPCD.R0001 IsNot Nothing Then
             StrBuilder.Append("|" & _moEPCD.R0001.REG.Trim & "|")
-            StrBuilder.Append(_moEPCD.R0001.IND_MOV.Trim & "|" & Environment.NewLine.ToString)
+            StrBuilder.Append(_moEPCD.R0001.IND_MOV.Trim & "|" & Environment.NewLine)
             ' Gravar no arquivo texto
             Util.arquivo.Flush()
             Util.arquivo.Write(StrBuilder)
@@ -97,7 +97,7 @@ Partial Public Class SpedPisCofins
             StrBuilder.Append(_moEPCD.R0100.FONE.Trim & "|")
             StrBuilder.Append(_moEPCD.R0100.FAX.Trim & "|")
             StrBuilder.Append(_moEPCD.R0100.EMAIL.Trim & "|")
-            StrBuilder.Append(_moEPCD.R0100.COD_MUN.Trim & "|" & Environment.NewLine.ToString)
+            StrBuilder.Append(_moEPCD.R0100.COD_MUN.Trim & "|" & Environment.NewLine)
             ' Gravar no arquivo texto
             Util.arquivo.Flush()
             Util.arquivo.Write(StrBuilder)
@@ -119,7 +119,7 @@ Partial Public Class SpedPisCofins
                 StrBuilder.Append(_moEPCD.R0110.COD_INC_TRIB.Trim & "|")
                 StrBuilder.Append(_moEPCD.R0110.IND_APRO_CRED.Trim & "|")
                 StrBuilder.Append(_moEPCD.R0110.COD_TIPO_CONT.Trim & "|")
-                StrBuilder.Append(_moEPCD.R0110.IND_REG_CUM.Trim() & "|" & Environment.NewLine.ToString)
+                StrBuilder.Append(_moEPCD.R0110.IND_REG_CUM.Trim() & "|" & Environment.NewLine)
                 ' Gravar no arquivo texto
                 Util.arquivo.Flush()
                 Util.arquivo.Write(StrBuilder)
@@ -128,7 +128,7 @@ Partial Public Class SpedPisCofins
                 StrBuilder.Append("|" & _moEPCD.R0110.REG.Trim & "|")
                 StrBuilder.Append(_moEPCD.R0110.COD_INC_TRIB.Trim & "|")
                 StrBuilder.Append(_moEPCD.R0110.IND_APRO_CRED.Trim & "|")
-                StrBuilder.Append(_moEPCD.R0110.COD_TIPO_CONT.Trim & "|" & Environment.NewLine.ToString)
+                StrBuilder.Append(_moEPCD.R0110.COD_TIPO_CONT.Trim & "|" & Environment.NewLine)
                 ' Gravar no arquivo texto
                 Util.arquivo.Flush()
                 Util.arquivo.Write(StrBuilder)
@@ -154,7 +154,7 @@ Partial Public Class SpedPisCofins
             StrBuilder.Append(Reg0140.IE.Trim & "|")
             StrBuilder.Append(Reg0140.COD_MUN.Trim & "|")
             StrBuilder.Append(Reg0140.IM.Trim & "|")
-            StrBuilder.Append(Reg0140.SUFRAMA.Trim & "|" & Environment.NewLine.ToString)
+            StrBuilder.Append(Reg0140.SUFRAMA.Trim & "|" & Environment.NewLine)
             ' Gravar no arquivo texto
             Util.arquivo.Flush()
             Util.arquivo.Write(StrBuilder)
@@ -194,7 +194,7 @@ Partial Public Class SpedPisCofins
                 StrBuilder.Append(Reg0150.ENDERECO.Trim & "|")
                 StrBuilder.Append(Reg0150.NUM.Trim & "|")
                 StrBuilder.Append(Reg0150.COMPL.Trim & "|")
-                StrBuilder.Append(Reg0150.BAIRRO.Trim & "|" & Environment.NewLine.ToString)
+                StrBuilder.Append(Reg0150.BAIRRO.Trim & "|" & Environment.NewLine)
                 ' Gravar no arquivo texto
                 Util.arquivo.Flush()
                 Util.arquivo.Write(StrBuilder)
@@ -231,7 +231,7 @@ Partial Public Class SpedPisCofins
         If _moEPCD.R0190 IsNot Nothing Then
             StrBuilder.Append("|" & _moEPCD.R0190.REG.Trim & "|")
             StrBuilder.Append(_moEPCD.R0190.UNID.Trim & "|")
-            StrBuilder.Append(_moEPCD.R0190.DESCR.Trim & "|" & Environment.NewLine.ToString)
+            StrBuilder.Append(_moEPCD.R0190.DESCR.Trim & "|" & Environment.NewLine)
             ' Gravar no arquivo texto
             Util.arquivo.Flush()
             Util.arquivo.Write(StrBuilder)
@@ -266,7 +266,7 @@ Partial Public Class SpedPisCofins
                 StrBuilder.Append(Reg0200.EX_IPI.Trim & "|")
                 StrBuilder.Append(Reg0200.COD_GEN.Trim & "|")
                 StrBuilder.Append(Reg0200.COD_LST.Trim & "|")
-                StrBuilder.Append(Reg0200.ALIQ_ICMS.Trim & "|" & Environment.NewLine.ToString)
+                StrBuilder.Append(Reg0200.ALIQ_ICMS.Trim & "|" & Environment.NewLine)
                 Util.arquivo.Flush()
                 Util.arquivo.Write(StrBuilder)
                 StrBuilder.Remove(0, StrBuilder.Length)
@@ -298,7 +298,7 @@ Partial Public Class SpedPisCofins
             For Each Reg0400 As Registros.Reg0400 In _moEPCD.R0400
                 StrBuilder.Append("|" & Reg0400.REG.Trim & "|")
                 StrBuilder.Append(Reg0400.COD_NAT.Trim & "|")
-                StrBuilder.Append(Reg0400.DESCR_NAT.Trim & "|" & Environment.NewLine.ToString)
+                StrBuilder.Append(Reg0400.DESCR_NAT.Trim & "|" & Environment.NewLine)
                 Util.arquivo.Flush()
                 Util.arquivo.Write(StrBuilder)
                 StrBuilder.Remove(0, StrBuilder.Length)
@@ -329,7 +329,7 @@ Partial Public Class SpedPisCofins
         If _moEPCD.R0450 IsNot Nothing Then
             StrBuilder.Append("|" & _moEPCD.R0450.REG.Trim & "|")
             StrBuilder.Append(_moEPCD.R0450.COD_INF.Trim & "|")
-            StrBuilder.Append(_moEPCD.R0450.TXT.Trim & "|" & Environment.NewLine.ToString)
+            StrBuilder.Append(_moEPCD.R0450.TXT.Trim & "|" & Environment.NewLine)
             Util.arquivo.Flush()
             Util.arquivo.Write(StrBuilder)
             StrBuilder.Remove(0, StrBuilder.Length)
@@ -359,7 +359,7 @@ Partial Public Class SpedPisCofins
                 StrBuilder.Append(Reg0500.COD_CTA.Trim & "|")
                 StrBuilder.Append(Reg0500.NOME_CTA.Trim & "|")
                 StrBuilder.Append(Reg0500.COD_CTA_REF.Trim & "|")
-                StrBuilder.Append(Reg0500.CNPJ_EST.Trim & "|" & Environment.NewLine.ToString)
+                StrBuilder.Append(Reg0500.CNPJ_EST.Trim & "|" & Environment.NewLine)
                 Util.arquivo.Flush()
                 Util.arquivo.Write(StrBuilder)
                 StrBuilder.Remove(0, StrBuilder.Length)
@@ -401,7 +401,7 @@ Partial Public Class SpedPisCofins
             StrBuilder.Append(_moEPCD.R0900.REC_TOTAL_BLOCO_1.Trim & "|")
             StrBuilder.Append(_moEPCD.R0900.REC_NRB_BLOCO_1.Trim & "|")
             StrBuilder.Append(_moEPCD.R0900.REC_TOTAL_PERIODO.Trim & "|")
-            StrBuilder.Append(_moEPCD.R0900.REC_TOTAL_NRB_PERÍODO.Trim & "|" & Environment.NewLine.ToString)
+            StrBuilder.Append(_moEPCD.R0900.REC_TOTAL_NRB_PERÍODO.Trim & "|" & Environment.NewLine)
             Util.arquivo.Flush()
             Util.arquivo.Write(StrBuilder)
             StrBuilder.Remove(0, StrBuilder.Length)
@@ -420,7 +420,7 @@ Partial Public Class SpedPisCofins
             StrBuilder.Append("|" & _moEPCD.R0990.REG.Trim & "|")
             ' Because ContadorRegistro0 is never reset here, a second call on the same instance
             ' would write a total that includes the first call's records.
-            StrBuilder.Append(ContadorRegistro0.ToString & "|" & Environment.NewLine.ToString)
+            StrBuilder.Append(ContadorRegistro0.ToString & "|" & Environment.NewLine)
             ' Gravar no arquivo texto
             Util.arquivo.Flush()
             Util.arquivo.Write(StrBuilder)
@@ -468,7 +468,7 @@ Partial Public Class SpedPisCofins
         ' ---------------------------------------------------------------------------
         If _moEPCD.A001 IsNot Nothing Then
             StrBuilder.Append("|" & _moEPCD.A001.REG.Trim & "|")
-            StrBuilder.Append(_moEPCD.A001.IND_MOV.Trim & "|" & Environment.NewLine.ToString)
+            StrBuilder.Append(_moEPCD.A001.IND_MOV.Trim & "|" & Environment.NewLine)
             ' Gravar no arquivo texto
             Util.arquivo.Flush()
             Util.arquivo.Write(StrBuilder)
@@ -493,7 +493,7 @@ Partial Public Class SpedPisCofins
         ' ---------------------------------------------------------------------------
         If _moEPCD.A010 IsNot Nothing Then
             StrBuilder.Append("|" & _moEPCD.A010.REG.Trim & "|")
-            StrBuilder.Append(_moEPCD.A010.CNPJ.Trim & "|" & Environment.NewLine.ToString)
+            StrBuilder.Append(_moEPCD.A010.CNPJ.Trim & "|" & Environment.NewLine)
             ' Gravar no arquivo texto
             Util.arquivo.Flush()
             Util.arquivo.Write(StrBuilder)
@@ -538,7 +538,7 @@ Partial Public Class SpedPisCofins
             StrBuilder.Append(RegA100.VL_COFINS.Trim & "|")
             StrBuilder.Append(RegA100.VL_PIS_RET.Trim & "|")
             StrBuilder.Append(RegA100.VL_COFINS_RET.Trim & "|")
-            StrBuilder.Append(RegA100.VL_ISS.Trim & "|" & Environment.NewLine.ToString)
+            StrBuilder.Append(RegA100.VL_ISS.Trim & "|" & Environment.NewLine)
             ' Gravar no arquivo texto
             Util.arquivo.Flush()
             Util.arquivo.Write(StrBuilder)
@@ -582,7 +582,7 @@ Partial Public Class SpedPisCofins
                 StrBuilder.Append(RegA170.ALIQ_COFINS.Trim & "|")
                 StrBuilder.Append(RegA170.VL_COFINS.Trim & "|")
                 StrBuilder.Append(RegA170.COD_CTA.Trim & "|")
-                StrBuilder.Append(RegA170.COD_CCUS.Trim & "|" & Environment.NewLine.ToString)
+                StrBuilder.Append(RegA170.COD_CCUS.Trim & "|" & Environment.NewLine)
                 ' Gravar no arquivo texto
                 Util.arquivo.Flush()
                 Util.arquivo.Write(StrBuilder)
@@ -612,7 +612,7 @@ Partial Public Class SpedPisCofins
             ' A001, A010, one A100 and two A170 make 5, and A990 writes 6.
             ContadorRegistroA += 1
             StrBuilder.Append("|" & _moEPCD.A990.REG.Trim & "|")
-            StrBuilder.Append(ContadorRegistroA.ToString & "|" & Environment.NewLine.ToString)
+            StrBuilder.Append(ContadorRegistroA.ToString & "|" & Environment.NewLine)
             ' Gravar no arquivo texto
             Util.arquivo.Flush()
             Util.arquivo.Write(StrBuilder)
