@@ -33,7 +33,6 @@ Partial Public Class SpedPisCofins
                 ' StrLine is reused for every line. Without this Remove, the next Write would send
                 ' all earlier text again along with the new line.
                 StrLine.Remove(0, StrLine.Length)
-                Dim dc As Char = RsTemp.TableName.First
                 ' REG is trimmed both when stored in REG_BLC and when searched, so values with
                 ' padding still map to a single summary row.
                 drow = RsTemp.Select("REG_BLC ='" & .C001.REG.Trim & "'")
@@ -65,10 +64,8 @@ Partial Public Class SpedPisCofins
                 arquivo.Flush()
                 arquivo.Write(StrLine)
                 StrLine.Remove(0, StrLine.Length)
-                Dim dc As Char = RsTemp.TableName.First
                 drow = RsTemp.Select("REG_BLC ='" & RegC010.REG.Trim & "'")
                 If drow.Length = 0 Then
-                    Dim dc1 As Char = RsTemp.TableName.First
                     nRow = RsTemp.NewRow
                     nRow.Item("Reg") = "9900"
                     nRow.Item("REG_BLC") = "C010"
@@ -115,7 +112,6 @@ Partial Public Class SpedPisCofins
                     arquivo.Write(StrLine)
                     StrLine.Remove(0, StrLine.Length)
                     ContadorRegistroC += 1
-                    Dim dcC100 As Char = RsTemp.TableName.First
                     drow = RsTemp.Select("REG_BLC ='" & RegC100.REG.Trim & "'")
                     If drow.Length = 0 Then
                         nRow = RsTemp.NewRow
@@ -140,7 +136,6 @@ Partial Public Class SpedPisCofins
                         arquivo.Flush()
                         arquivo.Write(StrLine)
                         StrLine.Remove(0, StrLine.Length)
-                        Dim dcC110 As Char = RsTemp.TableName.First
                         drow = RsTemp.Select("REG_BLC ='" & Reg110.REG.Trim & "'")
                         If drow.Length = 0 Then
                             nRow = RsTemp.NewRow
@@ -186,7 +181,6 @@ Partial Public Class SpedPisCofins
                             arquivo.Flush()
                             arquivo.Write(StrLine)
                             StrLine.Remove(0, StrLine.Length)
-                            Dim dcC175 As Char = RsTemp.TableName.First
                             drow = RsTemp.Select("REG_BLC ='" & Reg175.REG.Trim & "'")
                             If drow.Length = 0 Then
                                 nRow = RsTemp.NewRow
@@ -246,7 +240,6 @@ Partial Public Class SpedPisCofins
                         arquivo.Write(StrLine)
                         StrLine.Remove(0, StrLine.Length)
 
-                        Dim dcC170 As Char = RsTemp.TableName.First
                         drow = RsTemp.Select("REG_BLC ='" & Reg170.REG.Trim & "'")
                         If drow.Length = 0 Then
                             nRow = RsTemp.NewRow
@@ -541,7 +534,6 @@ Partial Public Class SpedPisCofins
                         arquivo.Flush()
                         arquivo.Write(StrLine)
                         StrLine.Remove(0, StrLine.Length)
-                        Dim dcC400 As Char = RsTemp.TableName.First
                         drow = RsTemp.Select("REG_BLC ='" & RegC400.REG.Trim & "'")
                         If drow.Length = 0 Then
                             nRow = RsTemp.NewRow
@@ -569,7 +561,6 @@ Partial Public Class SpedPisCofins
                             arquivo.Write(StrLine)
                             StrLine.Remove(0, StrLine.Length)
                             _COO_FIM = RegC405.DT_DOC.Trim()
-                            Dim dcC405 As Char = RsTemp.TableName.First
                             drow = RsTemp.Select("REG_BLC ='" & RegC405.REG.Trim & "'")
                             If drow.Length = 0 Then
                                 nRow = RsTemp.NewRow
@@ -595,7 +586,6 @@ Partial Public Class SpedPisCofins
                                 arquivo.Flush()              'manter aqui pois sao arquivos grandes, e dessa forma resolve o problema de estouro de memoria
                                 arquivo.Write(StrLine)
                                 StrLine.Remove(0, StrLine.Length)
-                                Dim dc1 As Char = RsTemp.TableName.First
                                 drow = RsTemp.Select("REG_BLC ='" & RegC481.REG.Trim & "'")
                                 If drow.Length = 0 Then
                                     nRow = RsTemp.NewRow
@@ -622,7 +612,6 @@ Partial Public Class SpedPisCofins
                                 arquivo.Flush()              'manter aqui pois sao arquivos grandes, e dessa forma resolve o problema de estouro de memoria
                                 arquivo.Write(StrLine)
                                 StrLine.Remove(0, StrLine.Length)
-                                Dim dc1 As Char = RsTemp.TableName.First
                                 drow = RsTemp.Select("REG_BLC ='" & RegC485.REG.Trim & "'")
                                 If drow.Length = 0 Then
                                     nRow = RsTemp.NewRow
@@ -748,7 +737,6 @@ Partial Public Class SpedPisCofins
                         arquivo.Flush()              'manter aqui pois sao arquivos grandes, e dessa forma resolve o problema de estouro de memoria
                         arquivo.Write(StrLine)
                         StrLine.Remove(0, StrLine.Length)
-                        Dim dcC500 As Char = RsTemp.TableName.First
                         drow = RsTemp.Select("REG_BLC ='" & ItemRegistroC500.REG.Trim & "'")
                         If drow.Length = 0 Then
                             nRow = RsTemp.NewRow
@@ -775,7 +763,6 @@ Partial Public Class SpedPisCofins
                             arquivo.Flush()              'manter aqui pois sao arquivos grandes, e dessa forma resolve o problema de estouro de memoria
                             arquivo.Write(StrLine)
                             StrLine.Remove(0, StrLine.Length)
-                            Dim dc1 As Char = RsTemp.TableName.First
                             drow = RsTemp.Select("REG_BLC ='" & ItemRegistroC501.REG.Trim & "'")
                             If drow.Length = 0 Then
                                 nRow = RsTemp.NewRow
@@ -803,7 +790,6 @@ Partial Public Class SpedPisCofins
                             arquivo.Flush()              'manter aqui pois sao arquivos grandes, e dessa forma resolve o problema de estouro de memoria
                             arquivo.Write(StrLine)
                             StrLine.Remove(0, StrLine.Length)
-                            Dim dc1 As Char = RsTemp.TableName.First
                             drow = RsTemp.Select("REG_BLC ='" & ItemRegistroC505.REG.Trim & "'")
                             If drow.Length = 0 Then
                                 nRow = RsTemp.NewRow
@@ -839,7 +825,6 @@ Partial Public Class SpedPisCofins
                         arquivo.Flush()              'manter aqui pois sao arquivos grandes, e dessa forma resolve o problema de estouro de memoria
                         arquivo.Write(StrLine)
                         StrLine.Remove(0, StrLine.Length)
-                        Dim dcC500 As Char = RsTemp.TableName.First
                         drow = RsTemp.Select("REG_BLC ='" & ItemRegistroC500.REG.Trim & "'")
                         If drow.Length = 0 Then
                             nRow = RsTemp.NewRow
@@ -866,7 +851,6 @@ Partial Public Class SpedPisCofins
                             arquivo.Flush()              'manter aqui pois sao arquivos grandes, e dessa forma resolve o problema de estouro de memoria
                             arquivo.Write(StrLine)
                             StrLine.Remove(0, StrLine.Length)
-                            Dim dc1 As Char = RsTemp.TableName.First
                             drow = RsTemp.Select("REG_BLC ='" & ItemRegistroC501.REG.Trim & "'")
                             If drow.Length = 0 Then
                                 nRow = RsTemp.NewRow
@@ -894,7 +878,6 @@ Partial Public Class SpedPisCofins
                             arquivo.Flush()              'manter aqui pois sao arquivos grandes, e dessa forma resolve o problema de estouro de memoria
                             arquivo.Write(StrLine)
                             StrLine.Remove(0, StrLine.Length)
-                            Dim dc1 As Char = RsTemp.TableName.First
                             drow = RsTemp.Select("REG_BLC ='" & ItemRegistroC505.REG.Trim & "'")
                             If drow.Length = 0 Then
                                 nRow = RsTemp.NewRow
@@ -1000,7 +983,6 @@ Partial Public Class SpedPisCofins
                 arquivo.Flush()              'manter aqui pois sao arquivos grandes, e dessa forma resolve o problema de estouro de memoria
                 arquivo.Write(StrLine)
                 StrLine.Remove(0, StrLine.Length)
-                Dim dc As Char = RsTemp.TableName.First
                 drow = RsTemp.Select("REG_BLC ='" & RegC860.REG.Trim & "'")
                 If drow.Length = 0 Then
                     nRow = RsTemp.NewRow
@@ -1031,7 +1013,6 @@ Partial Public Class SpedPisCofins
                     arquivo.Flush()              'manter aqui pois sao arquivos grandes, e dessa forma resolve o problema de estouro de memoria
                     arquivo.Write(StrLine)
                     StrLine.Remove(0, StrLine.Length)
-                    Dim dc1 As Char = RsTemp.TableName.First
                     drow = RsTemp.Select("REG_BLC ='" & RegC870.REG.Trim & "'")
                     If drow.Length = 0 Then
                         nRow = RsTemp.NewRow
@@ -1060,7 +1041,6 @@ Partial Public Class SpedPisCofins
                 arquivo.Flush() 'manter aqui pois sao arquivos grandes, e dessa forma resolve o problema de estouro de memoria
                 arquivo.Write(StrLine)
                 StrLine.Remove(0, StrLine.Length)
-                Dim dc As Char = RsTemp.TableName.First
                 drow = RsTemp.Select("REG_BLC ='" & _moEPCD.C990.REG.Trim & "'")
                 If drow.Length = 0 Then
                     nRow = RsTemp.NewRow

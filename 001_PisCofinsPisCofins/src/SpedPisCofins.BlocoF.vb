@@ -20,7 +20,6 @@ Partial Public Class SpedPisCofins
         Dim dr() As DataRow
         Dim drF01 As DataRow
         Dim Texto As New System.Text.StringBuilder
-        Dim RegTemp = ""
         Dim vData As String = ""
         Dim RowControle As DataRow
         Dim CodFilial As Integer
@@ -40,8 +39,6 @@ Partial Public Class SpedPisCofins
             arquivo.Flush()
             arquivo.Write(Texto)
             Texto.Remove(0, Texto.Length)
-
-            RegTemp = RsTemp.TableName.First
 
             ' The record type is pasted between single quotes in the filter expression, so a REG
             ' value must not contain a quote.
@@ -79,15 +76,12 @@ Partial Public Class SpedPisCofins
             ' Clearing the builder after each write keeps it holding only the record being built.
             Texto.Remove(0, Texto.Length)
 
-            RegTemp = RsTemp.TableName.First
-
             ' One line is counted for each F010 branch written.
             ContadorRegistroF += 1
 
             dr = RsTemp.Select("REG_BLC ='" & _rF010.REG.Trim & "'")
 
             If dr.Length = 0 Then
-                RegTemp = RsTemp.TableName.First
                 RowControle = RsTemp.NewRow()
                 RowControle("Reg") = "9900"
                 ' The row is created on the first branch, before the other branches exist in the
@@ -125,10 +119,8 @@ Partial Public Class SpedPisCofins
                 arquivo.Write(Texto)
                 Texto.Remove(0, Texto.Length)
 
-                RegTemp = RsTemp.TableName.First
                 ' Counted once per F100 line actually written.
                 ContadorRegistroF += 1
-                RegTemp = RsTemp.TableName.First
 
                 dr = RsTemp.Select("REG_BLC ='" & _rF100.REG.Trim & "'")
 
@@ -184,9 +176,7 @@ Partial Public Class SpedPisCofins
                 arquivo.Write(Texto)
                 Texto.Remove(0, Texto.Length)
 
-                RegTemp = RsTemp.TableName.First
                 ContadorRegistroF += 1
-                RegTemp = RsTemp.TableName.First
 
                 dr = RsTemp.Select("REG_BLC ='" & _rF120.REG.Trim & "'")
 
@@ -455,8 +445,6 @@ Partial Public Class SpedPisCofins
             arquivo.Flush()
             arquivo.Write(Texto)
             Texto.Remove(0, Texto.Length)
-
-            RegTemp = RsTemp.TableName.First
 
             dr = RsTemp.Select("REG_BLC ='" & _moEPCD.F990.REG.Trim & "'")
 

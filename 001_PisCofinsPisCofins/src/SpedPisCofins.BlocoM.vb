@@ -24,7 +24,6 @@ Partial Public Class SpedPisCofins
         ' one line at a time.
         Dim txt As New StringBuilder
         Dim DT_FIN As String
-        Dim TBL As Char
 
 
         DT_FIN = FRM_PISCOFINS.MSK_DT_FIM.Text
@@ -48,7 +47,6 @@ Partial Public Class SpedPisCofins
             ' next write would repeat every earlier line of the block.
             txt.Remove(0, txt.Length)
             ''''''''''''''''''''''''''''''''''''GERAR REGISTRO 9900'''''''''''''''''''''''''''''''''''''''''''
-            TBL = RsTemp.TableName.First()
             ' The trimmed code sits inside a single-quoted filter literal, so a REG containing a
             ' quote would break the Select expression.
             drsBusca = RsTemp.Select("REG_BLC ='" & _moEPCD.M001.REG.Trim & "'")
@@ -91,7 +89,6 @@ Partial Public Class SpedPisCofins
             txt.Remove(0, txt.Length)
 
             ''''''''''''''''''''''''''''''''''''GERAR REGISTRO 9900'''''''''''''''''''''''''''''''''''''''''''
-            TBL = RsTemp.TableName.First()
             ' The first M100 creates its 9900 row with 1, and each later M100 adds 1, so three
             ' M100 lines give QTD_REG_BLC = 3. RsTemp is not cleared here, so a row left from
             ' before this call is incremented rather than replaced.
@@ -130,7 +127,6 @@ Partial Public Class SpedPisCofins
                 txt.Remove(0, txt.Length)
 
                 ''''''''''''''''''''''''''''''''''''GERAR REGISTRO 9900'''''''''''''''''''''''''''''''''''''''''''
-                TBL = RsTemp.TableName.First()
                 drsBusca = RsTemp.Select("REG_BLC ='" & IM105.REG.Trim & "'")
                 If drsBusca.Length = 0 Then
                     drTemp = RsTemp.NewRow
@@ -165,7 +161,6 @@ Partial Public Class SpedPisCofins
                     txt.Remove(0, txt.Length)
 
                     ''''''''''''''''''''''''''''''''''''GERAR REGISTRO 9900'''''''''''''''''''''''''''''''''''''''''''
-                    TBL = RsTemp.TableName.First()
                     drsBusca = RsTemp.Select("REG_BLC ='" & IM110.REG.Trim & "'")
                     If drsBusca.Length = 0 Then
                         drTemp = RsTemp.NewRow
@@ -207,7 +202,6 @@ Partial Public Class SpedPisCofins
             txt.Remove(0, txt.Length)
 
             ''''''''''''''''''''''''''''''''''''GERAR REGISTRO 9900'''''''''''''''''''''''''''''''''''''''''''
-            TBL = RsTemp.TableName.First()
             drsBusca = RsTemp.Select("REG_BLC ='" & IM200.REG.Trim & "'")
             If drsBusca.Length = 0 Then
                 drTemp = RsTemp.NewRow
@@ -237,7 +231,6 @@ Partial Public Class SpedPisCofins
                     txt.Remove(0, txt.Length)
 
                     ''''''''''''''''''''''''''''''''''''GERAR REGISTRO 9900'''''''''''''''''''''''''''''''''''''''''''
-                    TBL = RsTemp.TableName.First()
                     drsBusca = RsTemp.Select("REG_BLC ='" & IM205.REG.Trim & "'")
                     If drsBusca.Length = 0 Then
                         drTemp = RsTemp.NewRow
@@ -278,7 +271,6 @@ Partial Public Class SpedPisCofins
                     txt.Remove(0, txt.Length)
 
                     ''''''''''''''''''''''''''''''''''''GERAR REGISTRO 9900'''''''''''''''''''''''''''''''''''''''''''
-                    TBL = RsTemp.TableName.First()
                     drsBusca = RsTemp.Select("REG_BLC ='" & IM210.REG.Trim & "'")
                     If drsBusca.Length = 0 Then
                         drTemp = RsTemp.NewRow
@@ -309,7 +301,6 @@ Partial Public Class SpedPisCofins
                     txt.Remove(0, txt.Length)
 
                     ''''''''''''''''''''''''''''''''''''GERAR REGISTRO 9900'''''''''''''''''''''''''''''''''''''''''''
-                    TBL = RsTemp.TableName.First()
                     drsBusca = RsTemp.Select("REG_BLC ='" & IM220.REG.Trim & "'")
                     If drsBusca.Length = 0 Then
                         drTemp = RsTemp.NewRow
@@ -414,7 +405,6 @@ Partial Public Class SpedPisCofins
             txt.Remove(0, txt.Length)
 
             ''''''''''''''''''''''''''''''''''GERAR REGISTRO 9900'''''''''''''''''''''''''''''''''''''''''''
-            TBL = RsTemp.TableName.First()
             drsBusca = RsTemp.Select("REG_BLC ='" & IM400.REG.Trim & "'")
             If drsBusca.Length = 0 Then
                 drTemp = RsTemp.NewRow()
@@ -440,7 +430,6 @@ Partial Public Class SpedPisCofins
 
                 ' M410 uses the same create-or-increment tally as the other repeating records,
                 ' keyed by its trimmed REG.
-                TBL = RsTemp.TableName.First()
                 drsBusca = RsTemp.Select("REG_BLC ='" & IM410.REG.Trim & "'")
                 If drsBusca.Length = 0 Then
                     drTemp = RsTemp.NewRow()
@@ -485,7 +474,6 @@ Partial Public Class SpedPisCofins
             txt.Remove(0, txt.Length)
 
             ''''''''''''''''''''''''''''''''''GERAR REGISTRO 9900'''''''''''''''''''''''''''''''''''''''''''
-            TBL = RsTemp.TableName.First()
             drsBusca = RsTemp.Select("REG_BLC ='" & IM500.REG.Trim & "'")
             If drsBusca.Length = 0 Then
                 drTemp = RsTemp.NewRow()
@@ -518,7 +506,6 @@ Partial Public Class SpedPisCofins
                 txt.Remove(0, txt.Length)
 
                 ''''''''''''''''''''''''''''''''''GERAR REGISTRO 9900'''''''''''''''''''''''''''''''''''''''''''
-                TBL = RsTemp.TableName.First()
                 drsBusca = RsTemp.Select("REG_BLC ='" & IM505.REG.Trim & "'")
                 If drsBusca.Length = 0 Then
                     drTemp = RsTemp.NewRow()
@@ -552,7 +539,6 @@ Partial Public Class SpedPisCofins
                     txt.Remove(0, txt.Length)
 
                     ''''''''''''''''''''''''''''''''''''GERAR REGISTRO 9900'''''''''''''''''''''''''''''''''''''''''''
-                    TBL = RsTemp.TableName.First()
                     drsBusca = RsTemp.Select("REG_BLC ='" & IM510.REG.Trim & "'")
                     If drsBusca.Length = 0 Then
                         drTemp = RsTemp.NewRow()
@@ -594,7 +580,6 @@ Partial Public Class SpedPisCofins
             txt.Remove(0, txt.Length)
 
             ''''''''''''''''''''''''''''''''''GERAR REGISTRO 9900'''''''''''''''''''''''''''''''''''''''''''
-            TBL = RsTemp.TableName.First()
             drsBusca = RsTemp.Select("REG_BLC ='" & IM600.REG.Trim & "'")
             If drsBusca.Length = 0 Then
                 drTemp = RsTemp.NewRow()
@@ -622,7 +607,6 @@ Partial Public Class SpedPisCofins
 
 
                     ''''''''''''''''''''''''''''''''''''GERAR REGISTRO 9900'''''''''''''''''''''''''''''''''''''''''''
-                    TBL = RsTemp.TableName.First()
                     drsBusca = RsTemp.Select("REG_BLC ='" & IM605.REG.Trim & "'")
                     If drsBusca.Length = 0 Then
                         drTemp = RsTemp.NewRow()
@@ -663,7 +647,6 @@ Partial Public Class SpedPisCofins
                     txt.Remove(0, txt.Length)
 
                     ''''''''''''''''''''''''''''''''''''GERAR REGISTRO 9900'''''''''''''''''''''''''''''''''''''''''''
-                    TBL = RsTemp.TableName.First()
                     drsBusca = RsTemp.Select("REG_BLC ='" & IM610.REG.Trim & "'")
                     If drsBusca.Length = 0 Then
                         drTemp = RsTemp.NewRow()
@@ -694,7 +677,6 @@ Partial Public Class SpedPisCofins
                     txt.Remove(0, txt.Length)
 
                     ''''''''''''''''''''''''''''''''''''GERAR REGISTRO 9900'''''''''''''''''''''''''''''''''''''''''''
-                    TBL = RsTemp.TableName.First()
                     drsBusca = RsTemp.Select("REG_BLC ='" & IM620.REG.Trim & "'")
                     If drsBusca.Length = 0 Then
                         drTemp = RsTemp.NewRow()
@@ -803,7 +785,6 @@ Partial Public Class SpedPisCofins
             arquivo.Write(txt)
             txt.Remove(0, txt.Length)
             ''''''''''''''''''''''''''''''''''GERAR REGISTRO 9900'''''''''''''''''''''''''''''''''''''''''''
-            TBL = RsTemp.TableName.First()
             drsBusca = RsTemp.Select("REG_BLC ='" & IM800.REG.Trim & "'")
             If drsBusca.Length = 0 Then
                 drTemp = RsTemp.NewRow()
@@ -827,7 +808,6 @@ Partial Public Class SpedPisCofins
                 arquivo.Write(txt)
                 txt.Remove(0, txt.Length)
 
-                TBL = RsTemp.TableName.First()
                 drsBusca = RsTemp.Select("REG_BLC ='" & IM810.REG.Trim & "'")
                 If drsBusca.Length = 0 Then
                     drTemp = RsTemp.NewRow()
@@ -860,7 +840,6 @@ Partial Public Class SpedPisCofins
             arquivo.Write(txt)
             txt.Remove(0, txt.Length)
             ''''''''''''''''''''''''''''''''''''GERAR REGISTRO 9900'''''''''''''''''''''''''''''''''''''''''''
-            TBL = RsTemp.TableName.First()
             drsBusca = RsTemp.Select("REG_BLC ='" & _moEPCD.M990.REG.Trim & "'")
             ' As with M001, the M990 row is only created when missing. An existing row is not
             ' incremented, so its count stays where it was.

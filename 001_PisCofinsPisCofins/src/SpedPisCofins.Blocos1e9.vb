@@ -35,7 +35,6 @@ Partial Public Class SpedPisCofins
             Util.arquivo.Flush()
             Util.arquivo.Write(linha)
             linha.Remove(0, linha.Length)
-            Dim Col As String = RsTemp.TableName.First
             ' For 1001 an existing row keeps its count. Only 1990 and 9001 add 1 to a row that
             ' is already there.
             rsValor = RsTemp.Select("REG_BLC ='" & _moEPCD.R1001.REG.Trim() & "'")
@@ -83,7 +82,6 @@ Partial Public Class SpedPisCofins
                 Util.arquivo.Flush()
                 Util.arquivo.Write(linha)
                 linha.Remove(0, linha.Length)
-                Dim Col As String = RsTemp.TableName.First
 
                 rsValor = RsTemp.Select("REG_BLC ='" & c1100.REG.Trim() & "'")
 
@@ -149,7 +147,6 @@ Partial Public Class SpedPisCofins
                 Util.arquivo.Flush()
                 Util.arquivo.Write(linha)
                 linha.Remove(0, linha.Length)
-                Dim Col As String = RsTemp.TableName.First
 
                 rsValor = RsTemp.Select("REG_BLC ='" & c1500.REG.Trim() & "'")
                 If QtdeReg1500 > 0 Then
@@ -195,7 +192,6 @@ Partial Public Class SpedPisCofins
             Util.arquivo.Flush()
             Util.arquivo.Write(linha)
             linha.Remove(0, linha.Length)
-            Dim Col As String = RsTemp.TableName.First
             rsValor = RsTemp.Select("REG_BLC ='" & _moEPCD.R1990.REG.Trim() & "'")
 
             If rsValor.Length = 0 Then
@@ -241,7 +237,6 @@ Partial Public Class SpedPisCofins
             'Contadores do Bloco9
             ContadorRegistro9 = ContadorRegistro9 + 1
 
-            Dim Col As String = RsTemp.TableName.First
             rsValor = RsTemp.Select("REG_BLC ='" & _moEPCD.R9001.REG.Trim() & "'")
             If rsValor.Length = 0 Then
                 row_DT_Acumula_Temp = RsTemp.NewRow
@@ -281,7 +276,6 @@ Partial Public Class SpedPisCofins
             row_DT_Acumula_Temp("QTD_REG_BLC") = 1
             RsTemp.Rows.Add(row_DT_Acumula_Temp)
             '**********************************************************************
-            Dim Col As String = RsTemp.TableName.First
 
             Dim K As Integer
             ' Rows are written in the order they were added, so the 9900, 9990 and 9999

@@ -159,7 +159,6 @@ Partial Public Class SpedPisCofins
             Util.arquivo.Flush()
             Util.arquivo.Write(StrBuilder)
             StrBuilder.Remove(0, StrBuilder.Length)
-            Dim tableName = RsTemp.TableName.First
             ' The record type goes into the filter expression between single quotes, so the REG
             ' text must not contain an apostrophe. This filter keeps one 9900 row per type even
             ' though the loop runs once per establishment.
@@ -199,7 +198,6 @@ Partial Public Class SpedPisCofins
                 Util.arquivo.Flush()
                 Util.arquivo.Write(StrBuilder)
                 StrBuilder.Remove(0, StrBuilder.Length)
-                Dim tableName = RsTemp.TableName.First
                 ' The count row is created only when the caller's total is positive. When
                 ' QtdeReg150 is zero, 0150 records are still written and counted in
                 ' ContadorRegistro0, but no 9900 row is added for them.
@@ -236,7 +234,6 @@ Partial Public Class SpedPisCofins
             Util.arquivo.Flush()
             Util.arquivo.Write(StrBuilder)
             StrBuilder.Remove(0, StrBuilder.Length)
-            Dim TbName = RsTemp.TableName.First
             AuxRows = RsTemp.Select("REG_BLC ='" & _moEPCD.R0190.REG.Trim & "'")
             If AuxRows.Length = 0 Then
                 Row = RsTemp.NewRow()
@@ -270,7 +267,6 @@ Partial Public Class SpedPisCofins
                 Util.arquivo.Flush()
                 Util.arquivo.Write(StrBuilder)
                 StrBuilder.Remove(0, StrBuilder.Length)
-                Dim TbName = RsTemp.TableName.First
                 If QtdeReg200 > 0 Then
                     AuxRows = RsTemp.Select("REG_BLC ='" & Reg0200.REG.Trim & "'")
                     If AuxRows.Length = 0 Then
@@ -302,7 +298,6 @@ Partial Public Class SpedPisCofins
                 Util.arquivo.Flush()
                 Util.arquivo.Write(StrBuilder)
                 StrBuilder.Remove(0, StrBuilder.Length)
-                Dim TbName = RsTemp.TableName.First
                 If QtdeReg400 > 0 Then
                     AuxRows = RsTemp.Select("REG_BLC ='" & Reg0400.REG.Trim & "'")
                     If AuxRows.Length = 0 Then
@@ -425,7 +420,6 @@ Partial Public Class SpedPisCofins
             Util.arquivo.Flush()
             Util.arquivo.Write(StrBuilder)
             StrBuilder.Remove(0, StrBuilder.Length)
-            Dim tableName = RsTemp.TableName.First
             AuxRows = RsTemp.Select("REG_BLC ='" & _moEPCD.R0990.REG.Trim & "'")
             ' 0990 is reported once with a count of 1. If a 0990 row already exists, it is left
             ' unchanged.
@@ -473,7 +467,6 @@ Partial Public Class SpedPisCofins
             Util.arquivo.Flush()
             Util.arquivo.Write(StrBuilder)
             StrBuilder.Remove(0, StrBuilder.Length())
-            Dim tableName = RsTemp.TableName.First
             AuxRows = RsTemp.Select("REG_BLC ='" & _moEPCD.A001.REG.Trim & "'")
             If AuxRows.Length = 0 Then
                 Row = RsTemp.NewRow()
@@ -498,10 +491,8 @@ Partial Public Class SpedPisCofins
             Util.arquivo.Flush()
             Util.arquivo.Write(StrBuilder)
             StrBuilder.Remove(0, StrBuilder.Length())
-            Dim TbName = RsTemp.TableName.First()
             AuxRows = RsTemp.Select("REG_BLC ='" & _moEPCD.A010.REG.Trim & "'")
             If AuxRows.Length = 0 Then
-                Dim tableName = RsTemp.TableName.First
                 Row = RsTemp.NewRow()
                 Row("Reg") = "9900"
                 Row("REG_BLC") = "A010"
@@ -546,7 +537,6 @@ Partial Public Class SpedPisCofins
             ' Each A100 record is counted in ContadorRegistroA as soon as it is written, before
             ' any of its A170 items.
             ContadorRegistroA += 1
-            Dim tableName = RsTemp.TableName.First
 
             ' One row per type: the first A100 creates the row with 1, and each later A100 adds 1.
             ' For example, 4 documents give QTD_REG_BLC = 4.
@@ -587,7 +577,6 @@ Partial Public Class SpedPisCofins
                 Util.arquivo.Flush()
                 Util.arquivo.Write(StrBuilder)
                 StrBuilder.Remove(0, StrBuilder.Length)
-                Dim TbName = RsTemp.TableName.First
                 ' A170 counts accumulate across all documents. For example, two documents with 3
                 ' and 2 items give QTD_REG_BLC = 5.
                 AuxRows = RsTemp.Select("REG_BLC ='" & RegA170.REG.Trim & "'")
@@ -617,7 +606,6 @@ Partial Public Class SpedPisCofins
             Util.arquivo.Flush()
             Util.arquivo.Write(StrBuilder)
             StrBuilder.Remove(0, StrBuilder.Length)
-            Dim tableName = RsTemp.TableName.First
             AuxRows = RsTemp.Select("REG_BLC ='" & _moEPCD.A990.REG.Trim & "'")
             ' Unlike 0990, A990 is incremented when its row already exists, so each call that
             ' writes A990 adds 1.
