@@ -32,7 +32,6 @@ Partial Public Class SpedPisCofins
             ' Clears the buffer so the next record starts empty. Without this, each write would
             ' repeat all earlier lines.
             VarLinha.Remove(0, VarLinha.Length)
-            RsTemp.TableName.First()
             Rows = RsTemp.Select("REG_BLC ='" & _moEPCD.D001.REG.Trim & "'")
             If Rows.Length = 0 Then
                 NewRow = RsTemp.NewRow
@@ -63,10 +62,8 @@ Partial Public Class SpedPisCofins
             arquivo.Write(VarLinha)
             VarLinha.Remove(0, VarLinha.Length)
 
-            RsTemp.TableName.First()
             Rows = RsTemp.Select("REG_BLC ='" & reg_D010.REG.Trim & "'")
             If Rows.Length = 0 Then
-                RsTemp.TableName.First()
                 NewRow = RsTemp.NewRow
                 NewRow("Reg") = "9900"
                 NewRow("REG_BLC") = "D010"
@@ -105,7 +102,6 @@ Partial Public Class SpedPisCofins
                 VarLinha.Remove(0, VarLinha.Length)
                 ContadorRegistroD += 1
 
-                RsTemp.TableName.First()
                 Rows = RsTemp.Select("REG_BLC ='" & reg_D100.REG.Trim & "'")
 
                 If Rows.Length = 0 Then
@@ -132,7 +128,6 @@ Partial Public Class SpedPisCofins
                     arquivo.Write(VarLinha)
                     VarLinha.Remove(0, VarLinha.Length)
 
-                    RsTemp.TableName.First()
                     Rows = RsTemp.Select("REG_BLC ='" & reg_D101.REG.Trim & "'")
                     If Rows.Length = 0 Then
                         NewRow = RsTemp.NewRow
@@ -164,7 +159,6 @@ Partial Public Class SpedPisCofins
                     arquivo.Write(VarLinha)
                     VarLinha.Remove(0, VarLinha.Length)
 
-                    RsTemp.TableName.First()
                     Rows = RsTemp.Select("REG_BLC ='" & reg_D105.REG.Trim & "'")
                     If Rows.Length = 0 Then
                         NewRow = RsTemp.NewRow
@@ -209,7 +203,6 @@ Partial Public Class SpedPisCofins
                 arquivo.Write(VarLinha)
                 VarLinha.Remove(0, VarLinha.Length)
 
-                RsTemp.TableName.First()
                 Rows = RsTemp.Select("REG_BLC ='" & reg_D500.REG.Trim & "'")
                 If Rows.Length = 0 Then
                     NewRow = RsTemp.NewRow
@@ -238,7 +231,6 @@ Partial Public Class SpedPisCofins
                     arquivo.Write(VarLinha)
                     VarLinha.Remove(0, VarLinha.Length)
 
-                    RsTemp.TableName.First()
                     Rows = RsTemp.Select("REG_BLC ='" & Reg_D501.REG.Trim & "'")
                     If Rows.Length = 0 Then
                         NewRow = RsTemp.NewRow
@@ -266,7 +258,6 @@ Partial Public Class SpedPisCofins
                     arquivo.Write(VarLinha)
                     VarLinha.Remove(0, VarLinha.Length)
 
-                    RsTemp.TableName.First()
                     Rows = RsTemp.Select("REG_BLC ='" & Reg_D505.REG.Trim & "'")
                     If Rows.Length = 0 Then
                         NewRow = RsTemp.NewRow
@@ -298,7 +289,6 @@ Partial Public Class SpedPisCofins
             arquivo.Write(VarLinha)
             VarLinha.Remove(0, VarLinha.Length)
 
-            RsTemp.TableName.First()
             Rows = RsTemp.Select("REG_BLC ='" & _moEPCD.D990.REG.Trim & "'")
             If Rows.Length = 0 Then
                 NewRow = RsTemp.NewRow

@@ -177,10 +177,6 @@ Partial Public Class SpedPisCofins
             arquivo.Flush()
             arquivo.Write(linha)
             linha.Remove(0, linha.Length)
-            ' Enumerable.First over TableName's characters throws InvalidOperationException
-            ' when TableName is empty, so RsTemp must have a non-empty name before this point.
-            ' The result is not used.
-            RsTemp.TableName.First()
 
             ' The row is looked up by register code. When a row already exists, this record's
             ' count stays as first set.
@@ -214,7 +210,6 @@ Partial Public Class SpedPisCofins
             arquivo.Flush()
             arquivo.Write(linha)
             linha.Remove(0, linha.Length)
-            RsTemp.TableName.First()
             ' When QtdeReg150 is 0, the 0150 lines are still written and counted in block 0,
             ' but no 9900 row is made for them.
             If QtdeReg150 > 0 Then
@@ -239,7 +234,6 @@ Partial Public Class SpedPisCofins
             arquivo.Flush()
             arquivo.Write(linha)
             linha.Remove(0, linha.Length)
-            RsTemp.TableName.First()
 
             ' The lookup uses REG.Trim, but the row stores the literal "0190", so the two
             ' match only while REG is exactly "0190".
@@ -272,7 +266,6 @@ Partial Public Class SpedPisCofins
             arquivo.Flush()
             arquivo.Write(linha)
             linha.Remove(0, linha.Length)
-            RsTemp.TableName.First()
             ' QtdeReg200 only decides whether a row is made. The count written is R0200.Count:
             ' with 3 items, the first iteration adds a row of 3 and the next two find it and
             ' leave it unchanged.
@@ -333,7 +326,6 @@ Partial Public Class SpedPisCofins
             arquivo.Flush()
             arquivo.Write(linha)
             linha.Remove(0, linha.Length)
-            RsTemp.TableName.First()
             ' Same rule as 0200: QtdeReg400 gates the row, and R0400.Count supplies its value.
             If QtdeReg400 > 0 Then
                 VrRows = RsTemp.Select("REG_BLC ='" & Reg0400.REG.Trim & "'")
@@ -396,7 +388,6 @@ Partial Public Class SpedPisCofins
             arquivo.Flush()
             arquivo.Write(linha)
             linha.Remove(0, linha.Length)
-            RsTemp.TableName.First()
 
             VrRows = RsTemp.Select("REG_BLC ='" & _moEPCD.R0990.REG.Trim & "'")
             If VrRows.Length = 0 Then
@@ -416,7 +407,6 @@ Partial Public Class SpedPisCofins
             arquivo.Flush()
             arquivo.Write(linha)
             linha.Remove(0, linha.Length)
-            RsTemp.TableName.First()
             VrRows = RsTemp.Select("REG_BLC ='" & _moEPCD.A001.REG.Trim & "'")
             If VrRows.Length = 0 Then
                 LinDados = RsTemp.NewRow
@@ -436,13 +426,11 @@ Partial Public Class SpedPisCofins
             arquivo.Flush()
             arquivo.Write(linha)
             linha.Remove(0, linha.Length)
-            RsTemp.TableName.First()
 
             ' The lookup uses REG.Trim, while a new row stores the literal "A010". A REG other
             ' than exactly "A010" would never find that row.
             VrRows = RsTemp.Select("REG_BLC ='" & _moEPCD.A010.REG.Trim & "'")
             If VrRows.Length = 0 Then
-                RsTemp.TableName.First()
                 LinDados = RsTemp.NewRow
                 LinDados.Item("Reg") = "9900"
                 LinDados.Item("REG_BLC") = "A010"
@@ -489,7 +477,6 @@ Partial Public Class SpedPisCofins
             ' The counter is raised before the 9900 lookup. Both steps happen once per A100
             ' line, so their order does not affect the totals.
             ContadorRegistroA += 1
-            RsTemp.TableName.First()
             VrRows = RsTemp.Select("REG_BLC ='" & RegA100.REG.Trim & "'")
             If VrRows.Length = 0 Then
                 LinDados = RsTemp.NewRow
@@ -570,7 +557,6 @@ Partial Public Class SpedPisCofins
                 arquivo.Flush()
                 arquivo.Write(linha)
                 linha.Remove(0, linha.Length)
-                RsTemp.TableName.First()
                 VrRows = RsTemp.Select("REG_BLC ='" & RegA170.REG.Trim & "'")
                 If VrRows.Length = 0 Then
                     LinDados = RsTemp.NewRow
@@ -596,7 +582,6 @@ Partial Public Class SpedPisCofins
             arquivo.Flush()
             arquivo.Write(linha)
             linha.Remove(0, linha.Length)
-            RsTemp.TableName.First()
 
             VrRows = RsTemp.Select("REG_BLC ='" & _moEPCD.A990.REG.Trim & "'")
             If VrRows.Length = 0 Then
@@ -622,7 +607,6 @@ Partial Public Class SpedPisCofins
             arquivo.Flush()
             arquivo.Write(linha)
             linha.Remove(0, linha.Length)
-            RsTemp.TableName.First()
 
             VrRows = RsTemp.Select("REG_BLC ='" & _moEPCD.C001.REG.Trim & "'")
             If VrRows.Length = 0 Then
@@ -649,11 +633,8 @@ Partial Public Class SpedPisCofins
             arquivo.Write(linha)
             linha.Remove(0, linha.Length)
 
-            RsTemp.TableName.First()
-
             VrRows = RsTemp.Select("REG_BLC ='" & Reg010.REG.Trim & "'")
             If VrRows.Length = 0 Then
-                RsTemp.TableName.First()
                 LinDados = RsTemp.NewRow
                 LinDados.Item("Reg") = "9900"
                 LinDados.Item("REG_BLC") = "C010"
@@ -704,8 +685,6 @@ Partial Public Class SpedPisCofins
                 linha.Remove(0, linha.Length)
                 ContadorRegistroC += 1
 
-                RsTemp.TableName.First()
-
                 VrRows = RsTemp.Select("REG_BLC ='" & RegC100.REG.Trim & "'")
                 If VrRows.Length = 0 Then
                     LinDados = RsTemp.NewRow
@@ -734,7 +713,6 @@ Partial Public Class SpedPisCofins
                     arquivo.Flush()
                     arquivo.Write(linha)
                     linha.Remove(0, linha.Length)
-                    RsTemp.TableName.First()
                     VrRows = RsTemp.Select("REG_BLC ='" & _moEPCD.C110.REG.Trim & "'")
                     If VrRows.Length = 0 Then
                         LinDados = RsTemp.NewRow
@@ -756,7 +734,6 @@ Partial Public Class SpedPisCofins
                     arquivo.Flush()
                     arquivo.Write(linha)
                     linha.Remove(0, linha.Length)
-                    RsTemp.TableName.First()
                     VrRows = RsTemp.Select("REG_BLC ='" & _moEPCD.C111.REG.Trim & "'")
                     If VrRows.Length = 0 Then
                         LinDados = RsTemp.NewRow
@@ -780,7 +757,6 @@ Partial Public Class SpedPisCofins
                     arquivo.Flush()
                     arquivo.Write(linha)
                     linha.Remove(0, linha.Length)
-                    RsTemp.TableName.First()
                     VrRows = RsTemp.Select("REG_BLC ='" & _moEPCD.C120.REG.Trim & "'")
                     If VrRows.Length = 0 Then
                         LinDados = RsTemp.NewRow
@@ -838,7 +814,6 @@ Partial Public Class SpedPisCofins
                     arquivo.Flush()
                     arquivo.Write(linha)
                     linha.Remove(0, linha.Length)
-                    RsTemp.TableName.First()
 
                     VrRows = RsTemp.Select("REG_BLC ='" & RegC170.REG.Trim & "'")
                     If VrRows.Length = 0 Then
@@ -1009,7 +984,6 @@ Partial Public Class SpedPisCofins
                     arquivo.Flush()
                     arquivo.Write(linha)
                     linha.Remove(0, linha.Length)
-                    RsTemp.TableName.First()
 
                     VrRows = RsTemp.Select("REG_BLC ='" & RegC400.REG.Trim & "'")
                     If VrRows.Length = 0 Then
@@ -1040,8 +1014,6 @@ Partial Public Class SpedPisCofins
                         linha.Remove(0, linha.Length)
                         t_DT_FIM = RegC405.DT_DOC.Trim
 
-                        RsTemp.TableName.First()
-
                         VrRows = RsTemp.Select("REG_BLC ='" & RegC405.REG.Trim & "'")
 
                         If VrRows.Length = 0 Then
@@ -1071,8 +1043,6 @@ Partial Public Class SpedPisCofins
                             arquivo.Write(linha)
                             linha.Remove(0, linha.Length)
 
-                            RsTemp.TableName.First()
-
                             VrRows = RsTemp.Select("REG_BLC ='" & RegC481.REG.Trim & "'")
                             If VrRows.Length = 0 Then
                                 LinDados = RsTemp.NewRow
@@ -1101,8 +1071,6 @@ Partial Public Class SpedPisCofins
                             arquivo.Flush()
                             arquivo.Write(linha)
                             linha.Remove(0, linha.Length)
-
-                            RsTemp.TableName.First()
 
                             VrRows = RsTemp.Select("REG_BLC ='" & RegC485.REG.Trim & "'")
                             If VrRows.Length = 0 Then
@@ -1185,7 +1153,6 @@ Partial Public Class SpedPisCofins
                 arquivo.Write(linha)
                 linha.Remove(0, linha.Length)
 
-                RsTemp.TableName.First()
                 VrRows = RsTemp.Select("REG_BLC ='" & RegC500.REG.Trim & "'")
                 If VrRows.Length = 0 Then
                     LinDados = RsTemp.NewRow
@@ -1213,7 +1180,6 @@ Partial Public Class SpedPisCofins
                     arquivo.Write(linha)
                     linha.Remove(0, linha.Length)
 
-                    RsTemp.TableName.First()
                     VrRows = RsTemp.Select("REG_BLC ='" & RegC501.REG.Trim & "'")
                     If VrRows.Length = 0 Then
                         LinDados = RsTemp.NewRow
@@ -1241,7 +1207,6 @@ Partial Public Class SpedPisCofins
                     arquivo.Flush()
                     arquivo.Write(linha)
                     linha.Remove(0, linha.Length)
-                    RsTemp.TableName.First()
 
                     VrRows = RsTemp.Select("REG_BLC ='" & RegC505.REG.Trim & "'")
                     If VrRows.Length = 0 Then
@@ -1361,7 +1326,6 @@ Partial Public Class SpedPisCofins
             arquivo.Flush()
             arquivo.Write(linha)
             linha.Remove(0, linha.Length)
-            RsTemp.TableName.First()
 
             VrRows = RsTemp.Select("REG_BLC ='" & _moEPCD.C990.REG.Trim & "'")
             If VrRows.Length = 0 Then
@@ -1384,7 +1348,6 @@ Partial Public Class SpedPisCofins
             arquivo.Flush()
             arquivo.Write(linha)
             linha.Remove(0, linha.Length)
-            RsTemp.TableName.First()
 
             VrRows = RsTemp.Select("REG_BLC ='" & _moEPCD.D001.REG.Trim & "'")
             If VrRows.Length = 0 Then
@@ -1409,8 +1372,6 @@ Partial Public Class SpedPisCofins
                 arquivo.Flush()
                 arquivo.Write(linha)
                 linha.Remove(0, linha.Length)
-
-                RsTemp.TableName.First()
 
                 VrRows = RsTemp.Select("REG_BLC ='" & RegD010.REG.Trim & "'")
                 If VrRows.Length = 0 Then
@@ -1457,7 +1418,6 @@ Partial Public Class SpedPisCofins
                     arquivo.Write(linha)
                     linha.Remove(0, linha.Length)
 
-                    RsTemp.TableName.First()
                     VrRows = RsTemp.Select("REG_BLC ='" & RegD100.REG.Trim & "'")
                     If VrRows.Length = 0 Then
                         LinDados = RsTemp.NewRow
@@ -1485,7 +1445,6 @@ Partial Public Class SpedPisCofins
                         arquivo.Flush()
                         arquivo.Write(linha)
                         linha.Remove(0, linha.Length)
-                        RsTemp.TableName.First()
 
                         VrRows = RsTemp.Select("REG_BLC ='" & RegD101.REG.Trim & "'")
                         If VrRows.Length = 0 Then
@@ -1516,7 +1475,6 @@ Partial Public Class SpedPisCofins
                         arquivo.Flush()
                         arquivo.Write(linha)
                         linha.Remove(0, linha.Length)
-                        RsTemp.TableName.First()
 
                         VrRows = RsTemp.Select("REG_BLC ='" & RegD105.REG.Trim & "'")
                         If VrRows.Length = 0 Then
@@ -1564,7 +1522,6 @@ Partial Public Class SpedPisCofins
                     arquivo.Flush()
                     arquivo.Write(linha)
                     linha.Remove(0, linha.Length)
-                    RsTemp.TableName.First()
 
                     VrRows = RsTemp.Select("REG_BLC ='" & _moEPCD.D200.REG.Trim & "'")
                     If VrRows.Length = 0 Then
@@ -1745,8 +1702,6 @@ Partial Public Class SpedPisCofins
                     arquivo.Write(linha)
                     linha.Remove(0, linha.Length)
 
-                    RsTemp.TableName.First()
-
                     VrRows = RsTemp.Select("REG_BLC ='" & RegD500.REG.Trim & "'")
                     If VrRows.Length = 0 Then
                         LinDados = RsTemp.NewRow
@@ -1774,8 +1729,6 @@ Partial Public Class SpedPisCofins
                         arquivo.Flush()
                         arquivo.Write(linha)
                         linha.Remove(0, linha.Length)
-
-                        RsTemp.TableName.First()
 
                         VrRows = RsTemp.Select("REG_BLC ='" & RegD501.REG.Trim & "'")
                         If VrRows.Length = 0 Then
@@ -1805,7 +1758,6 @@ Partial Public Class SpedPisCofins
                         arquivo.Flush()
                         arquivo.Write(linha)
                         linha.Remove(0, linha.Length)
-                        RsTemp.TableName.First()
 
                         VrRows = RsTemp.Select("REG_BLC ='" & RegD505.REG.Trim & "'")
                         If VrRows.Length = 0 Then
@@ -1930,7 +1882,6 @@ Partial Public Class SpedPisCofins
             arquivo.Flush()
             arquivo.Write(linha)
             linha.Remove(0, linha.Length)
-            RsTemp.TableName.First()
 
             VrRows = RsTemp.Select("REG_BLC ='" & _moEPCD.D990.REG.Trim & "'")
             If VrRows.Length = 0 Then
@@ -1952,7 +1903,6 @@ Partial Public Class SpedPisCofins
             arquivo.Flush()
             arquivo.Write(linha)
             linha.Remove(0, linha.Length)
-            RsTemp.TableName.First()
 
             VrRows = RsTemp.Select("REG_BLC ='" & _moEPCD.F001.REG.Trim & "'")
             If VrRows.Length = 0 Then
@@ -2245,7 +2195,6 @@ Partial Public Class SpedPisCofins
             arquivo.Flush()
             arquivo.Write(linha)
             linha.Remove(0, linha.Length)
-            RsTemp.TableName.First()
 
             VrRows = RsTemp.Select("REG_BLC ='" & _moEPCD.F990.REG.Trim & "'")
             If VrRows.Length = 0 Then
@@ -2266,7 +2215,6 @@ Partial Public Class SpedPisCofins
             arquivo.Flush()
             arquivo.Write(linha)
             linha.Remove(0, linha.Length)
-            RsTemp.TableName.First()
 
             VrRows = RsTemp.Select("REG_BLC ='" & _moEPCD.M001.REG.Trim & "'")
             If VrRows.Length = 0 Then
@@ -2299,7 +2247,6 @@ Partial Public Class SpedPisCofins
             arquivo.Flush()
             arquivo.Write(linha)
             linha.Remove(0, linha.Length)
-            RsTemp.TableName.First()
 
             VrRows = RsTemp.Select("REG_BLC ='" & RegM100.REG.Trim & "'")
             If VrRows.Length = 0 Then
@@ -2329,7 +2276,6 @@ Partial Public Class SpedPisCofins
                 arquivo.Flush()
                 arquivo.Write(linha)
                 linha.Remove(0, linha.Length)
-                RsTemp.TableName.First()
 
                 VrRows = RsTemp.Select("REG_BLC ='" & RegM105.REG.Trim & "'")
                 If VrRows.Length = 0 Then
@@ -2360,7 +2306,6 @@ Partial Public Class SpedPisCofins
                 arquivo.Flush()
                 arquivo.Write(linha)
                 linha.Remove(0, linha.Length)
-                RsTemp.TableName.First()
 
                 VrRows = RsTemp.Select("REG_BLC ='" & RegM110.REG.Trim & "'")
                 If VrRows.Length = 0 Then
@@ -2415,7 +2360,6 @@ Partial Public Class SpedPisCofins
                 arquivo.Flush()
                 arquivo.Write(linha)
                 linha.Remove(0, linha.Length)
-                RsTemp.TableName.First()
 
                 VrRows = RsTemp.Select("REG_BLC ='" & RegM210.REG.Trim & "'")
                 If VrRows.Length = 0 Then
@@ -2523,8 +2467,6 @@ Partial Public Class SpedPisCofins
             arquivo.Write(linha)
             linha.Remove(0, linha.Length)
 
-            RsTemp.TableName.First()
-
             VrRows = RsTemp.Select("REG_BLC ='" & RegM400.REG.Trim & "'")
             If VrRows.Length = 0 Then
                 LinDados = RsTemp.NewRow
@@ -2548,7 +2490,6 @@ Partial Public Class SpedPisCofins
                 arquivo.Flush()
                 arquivo.Write(linha)
                 linha.Remove(0, linha.Length)
-                RsTemp.TableName.First()
 
                 VrRows = RsTemp.Select("REG_BLC ='" & RegM410.REG.Trim & "'")
                 If VrRows.Length = 0 Then
@@ -2585,8 +2526,6 @@ Partial Public Class SpedPisCofins
             arquivo.Write(linha)
             linha.Remove(0, linha.Length)
 
-            RsTemp.TableName.First()
-
             VrRows = RsTemp.Select("REG_BLC ='" & RegM500.REG.Trim & "'")
             If VrRows.Length = 0 Then
                 LinDados = RsTemp.NewRow
@@ -2615,7 +2554,6 @@ Partial Public Class SpedPisCofins
                 arquivo.Flush()
                 arquivo.Write(linha)
                 linha.Remove(0, linha.Length)
-                RsTemp.TableName.First()
 
                 VrRows = RsTemp.Select("REG_BLC ='" & RegM505.REG.Trim & "'")
                 If VrRows.Length = 0 Then
@@ -2644,7 +2582,6 @@ Partial Public Class SpedPisCofins
                 arquivo.Flush()
                 arquivo.Write(linha)
                 linha.Remove(0, linha.Length)
-                RsTemp.TableName.First()
 
                 VrRows = RsTemp.Select("REG_BLC ='" & RegM510.REG.Trim & "'")
                 If VrRows.Length = 0 Then
@@ -2757,7 +2694,6 @@ Partial Public Class SpedPisCofins
             arquivo.Flush()
             arquivo.Write(linha)
             linha.Remove(0, linha.Length)
-            RsTemp.TableName.First()
 
             VrRows = RsTemp.Select("REG_BLC ='" & RegM800.REG.Trim & "'")
             If VrRows.Length = 0 Then
@@ -2781,7 +2717,6 @@ Partial Public Class SpedPisCofins
                 arquivo.Flush()
                 arquivo.Write(linha)
                 linha.Remove(0, linha.Length)
-                RsTemp.TableName.First()
 
                 VrRows = RsTemp.Select("REG_BLC ='" & RegM810.REG.Trim & "'")
                 If VrRows.Length = 0 Then
@@ -2806,7 +2741,6 @@ Partial Public Class SpedPisCofins
             arquivo.Flush()
             arquivo.Write(linha)
             linha.Remove(0, linha.Length)
-            RsTemp.TableName.First()
 
             VrRows = RsTemp.Select("REG_BLC ='" & _moEPCD.M990.REG.Trim & "'")
             If VrRows.Length = 0 Then
@@ -2826,7 +2760,6 @@ Partial Public Class SpedPisCofins
             arquivo.Flush()
             arquivo.Write(linha)
             linha.Remove(0, linha.Length)
-            RsTemp.TableName.First()
             VrRows = RsTemp.Select("REG_BLC ='" & _moEPCD.R1001.REG.Trim & "'")
             If VrRows.Length = 0 Then
                 LinDados = RsTemp.NewRow
@@ -3135,7 +3068,6 @@ Partial Public Class SpedPisCofins
             arquivo.Flush()
             arquivo.Write(linha)
             linha.Remove(0, linha.Length)
-            RsTemp.TableName.First()
 
             VrRows = RsTemp.Select("REG_BLC ='" & _moEPCD.R1990.REG.Trim & "'")
             If VrRows.Length = 0 Then
@@ -3158,7 +3090,6 @@ Partial Public Class SpedPisCofins
             arquivo.Write(linha)
             linha.Remove(0, linha.Length)
             ContadorRegistro9 += 1
-            RsTemp.TableName.First()
 
             VrRows = RsTemp.Select("REG_BLC ='" & _moEPCD.R9001.REG.Trim & "'")
             If VrRows.Length = 0 Then
@@ -3197,7 +3128,6 @@ Partial Public Class SpedPisCofins
             RsTemp.Rows.Add(LinDados)
 
 
-            RsTemp.TableName.First()
             ' This is the last index for the inclusive For, so 23 rows loop from 0 to 22.
             Dim Totlinhas = RsTemp.Rows.Count - 1
 
