@@ -12,9 +12,7 @@ Partial Public Class SpedPisCofins
     ''' </summary>
     Sub GerarArquivoTexto_Bloco_D(_moEPCD As Escrituracao_PisCofins_Digital, Optional StrFilial As String = "", Optional FinalArquivo As Integer = 0, Optional QtdeFiliais_D As Integer = 0, Optional QtdeReg150 As Long = 0, Optional QtdeReg200 As Long = 0, Optional QtdeReg400 As Long = 0, Optional QtdeFiliais_A As Integer = 0)
         Dim VarLinha As New StringBuilder
-        Dim ContadorReg As Integer
         Dim VarPeriodo As String = ""
-        Dim VarReg As String
         VarPeriodo = FRM_PISCOFINS.MSK_DT_FIM.Text
         Dim varcodfil As Integer
         Dim Rows As DataRow()

@@ -18,7 +18,6 @@ Partial Public Class SpedPisCofins
                            Optional ByVal QtdeReg400 As Long = 0, Optional ByVal QtdeFiliais_A As Integer = 0)
 
         Dim dr() As DataRow
-        Dim drF01 As DataRow
         Dim Texto As New System.Text.StringBuilder
         Dim vData As String = ""
         Dim RowControle As DataRow

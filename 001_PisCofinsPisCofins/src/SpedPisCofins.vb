@@ -14,12 +14,9 @@ Partial Public Class SpedPisCofins
     ''' non-Nothing, or the call throws before that record is written.
     ''' </summary>
     Sub GerarArquivoTexto_Bloco_0(ByVal _moEPCD As Escrituracao_PisCofins_Digital, Optional ByVal StrFilial As String = "", Optional ByVal FinalArquivo As Integer = 0, Optional ByVal QtdeFiliais_C As Integer = 0, Optional ByVal QtdeReg150 As Long = 0, Optional ByVal QtdeReg200 As Long = 0, Optional ByVal QtdeReg400 As Long = 0, Optional ByVal QtdeReg500 As Long = 0, Optional ByVal QtdeFiliais_A As Integer = 0)
-        Dim Sql As String
         Dim Row As DataRow
         Dim AuxRows() As DataRow
         Dim StrBuilder As New Text.StringBuilder
-
-        Sql = ""
 
         Dim Data_Fim As String
 
@@ -442,12 +439,9 @@ Partial Public Class SpedPisCofins
     ''' empty collections.
     ''' </summary>
     Sub GerarArquivoTexto_Bloco_A(ByVal _moEPCD As Escrituracao_PisCofins_Digital, Optional ByVal StrFilial As String = "", Optional ByVal FinalArquivo As Integer = 0, Optional ByVal QtdeFiliais_C As Integer = 0, Optional ByVal QtdeReg150 As Long = 0, Optional ByVal QtdeReg200 As Long = 0, Optional ByVal QtdeReg400 As Long = 0, Optional ByVal QtdeFiliais_A As Integer = 0)
-        Dim Sql As String
         Dim Row As DataRow
         Dim AuxRows() As DataRow
         Dim StrBuilder As New Text.StringBuilder
-
-        Sql = ""
 
         Dim Data_Fim As String
 
