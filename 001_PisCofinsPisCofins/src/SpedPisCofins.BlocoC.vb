@@ -21,7 +21,6 @@ Partial Public Class SpedPisCofins
         Dim _COO_FIM As String = ""
 
         _COO_FIM = FRM_PISCOFINS.MSK_DT_FIM.Text
-        nRow = RsTemp.NewRow
         If Not (_moEPCD.C001 Is Nothing) Then
             With _moEPCD
                 ' Each line opens with "|" and every field, the last included, is followed by "|".
@@ -124,7 +123,6 @@ Partial Public Class SpedPisCofins
                     Else
                         drow(0).Item("QTD_REG_BLC") += 1
                     End If
-                    FilterC.CodNf = 0
                     ' CodNf must be set to this invoice's value before the C110, C175 and C170
                     ' loops begin. Their filters are evaluated during enumeration, not when Where
                     ' is called.
@@ -560,7 +558,6 @@ Partial Public Class SpedPisCofins
                             arquivo.Flush()
                             arquivo.Write(StrLine)
                             StrLine.Remove(0, StrLine.Length)
-                            _COO_FIM = RegC405.DT_DOC.Trim()
                             drow = RsTemp.Select("REG_BLC ='" & RegC405.REG.Trim & "'")
                             If drow.Length = 0 Then
                                 nRow = RsTemp.NewRow

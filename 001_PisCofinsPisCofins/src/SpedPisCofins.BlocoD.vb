@@ -17,7 +17,6 @@ Partial Public Class SpedPisCofins
         Dim varcodfil As Integer
         Dim Rows As DataRow()
         Dim NewRow As DataRow
-        NewRow = RsTemp.NewRow
 
 
         If _moEPCD.D001 IsNot Nothing Then

@@ -25,8 +25,6 @@ Partial Public Class SpedPisCofins
 
         vData = FRM_PISCOFINS.MSK_DT_FIM.Text
 
-        RowControle = RsTemp.NewRow()
-
         'F001
         If _moEPCD.F001 IsNot Nothing Then
             '-------------------------------------------------

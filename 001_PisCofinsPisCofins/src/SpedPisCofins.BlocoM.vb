@@ -27,7 +27,6 @@ Partial Public Class SpedPisCofins
 
 
         DT_FIN = FRM_PISCOFINS.MSK_DT_FIM.Text
-        drTemp = RsTemp.NewRow
         ' M001 is optional; when it is Nothing, no opening line is written and the counter is not
         ' raised. Each line is "|" + code + "|", then each field followed by "|", then a line
         ' break. REG "M001" with IND_MOV "0" gives "|M001|0|". Every field is trimmed, so each

@@ -24,7 +24,6 @@ Partial Public Class SpedPisCofins
         datafim = FRM_PISCOFINS.MSK_DT_FIM.Text
 
         Dim row_DT_Acumula_Temp As DataRow
-        row_DT_Acumula_Temp = RsTemp.NewRow
 
         If _moEPCD.R1001 IsNot Nothing Then
 
@@ -82,8 +81,6 @@ Partial Public Class SpedPisCofins
                 Util.arquivo.Flush()
                 Util.arquivo.Write(linha)
                 linha.Remove(0, linha.Length)
-
-                rsValor = RsTemp.Select("REG_BLC ='" & c1100.REG.Trim() & "'")
 
                 If QtdeReg1100 > 0 Then
 
@@ -148,7 +145,6 @@ Partial Public Class SpedPisCofins
                 Util.arquivo.Write(linha)
                 linha.Remove(0, linha.Length)
 
-                rsValor = RsTemp.Select("REG_BLC ='" & c1500.REG.Trim() & "'")
                 If QtdeReg1500 > 0 Then
 
 
@@ -223,7 +219,6 @@ Partial Public Class SpedPisCofins
         datafim = FRM_PISCOFINS.MSK_DT_FIM.Text
 
         Dim row_DT_Acumula_Temp As DataRow
-        row_DT_Acumula_Temp = RsTemp.NewRow
 
         If _moEPCD.R9001 IsNot Nothing Then
             linha.Append("|" + _moEPCD.R9001.REG.Trim + "|")

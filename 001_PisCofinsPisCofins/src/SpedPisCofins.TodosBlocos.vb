@@ -697,7 +697,6 @@ Partial Public Class SpedPisCofins
                     RsTemp.Rows.Add(LinDados)
                 End If
 
-                _Reg100.CodNfTemp = 0
                 ' CodNfTemp must be assigned before the C170 Where below is enumerated. Its
                 ' filter runs lazily inside that For Each and sees whatever value _Reg100
                 ' holds at that moment.
@@ -1012,7 +1011,6 @@ Partial Public Class SpedPisCofins
                         arquivo.Flush()
                         arquivo.Write(linha)
                         linha.Remove(0, linha.Length)
-                        t_DT_FIM = RegC405.DT_DOC.Trim
 
                         VrRows = RsTemp.Select("REG_BLC ='" & RegC405.REG.Trim & "'")
 

@@ -447,10 +447,6 @@ Partial Public Class SpedPisCofins
 
         Data_Fim = FRM_PISCOFINS.MSK_DT_FIM.Text
 
-        ' This row is only a starting value. Every branch below creates its own row with NewRow
-        ' before adding one.
-        Row = RsTemp.NewRow
-
         ' ---------------------------------------------------------------------------
         ' REGISTRO A001 : ABERTURA DO BLOCO A (PRESTADORES DE SERVIÇO)
         ' ---------------------------------------------------------------------------
