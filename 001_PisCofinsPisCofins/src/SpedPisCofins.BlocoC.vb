@@ -18,9 +18,9 @@ Partial Public Class SpedPisCofins
         ' A single builder holds one line at a time. It is filled, written, then emptied before
         ' the next record.
         Dim StrLine As New StringBuilder
-        Dim _COO_FIM As String = ""
+        Dim Data_Fim As String = ""
 
-        _COO_FIM = FRM_PISCOFINS.MSK_DT_FIM.Text
+        Data_Fim = FRM_PISCOFINS.MSK_DT_FIM.Text
         If Not (_moEPCD.C001 Is Nothing) Then
             With _moEPCD
                 ' Each line opens with "|" and every field, the last included, is followed by "|".

@@ -36,16 +36,16 @@ Partial Public Class SpedPisCofins
     Private Sub SalvarArquivo(ByVal Texto As String)
 
         Dim Arquivo As System.IO.StreamWriter
-        Dim DtInicio As String = ""
+        Dim DtFim As String = ""
 
-        DtInicio = FRM_PISCOFINS.MSK_DT_FIM.Text
+        DtFim = FRM_PISCOFINS.MSK_DT_FIM.Text
 
         If System.IO.Directory.Exists("c:" & "\SpedPisCofins") = False Then
             System.IO.Directory.CreateDirectory("c:" & "\SpedPisCofins")
         End If
         Dim CaminhoLocal As String = "C:" & "\SpedPisCofins\SpedPisCofins "
         ' Month is padded to two digits and year to four, so month 3 yields "03".
-        Dim Arquivo_teste As String = CaminhoLocal & DateTime.Parse(DtInicio).Month.ToString("00") & DateTime.Parse(DtInicio).Year.ToString("0000") & ".txt"
+        Dim Arquivo_teste As String = CaminhoLocal & DateTime.Parse(DtFim).Month.ToString("00") & DateTime.Parse(DtFim).Year.ToString("0000") & ".txt"
 
         ' Deleted first because the writer below appends, so the file holds only this text.
         If Microsoft.VisualBasic.FileSystem.Dir(Arquivo_teste, FileAttribute.Archive) <> "" Then
