@@ -1385,8 +1385,8 @@ Partial Public Class SpedPisCofins
                 End If
 
                 ContadorRegistroD += 1
-                ' D100 is the whole collection, not one tied to this D010, so each D010
-                ' repeats every D100 line and its D101 and D105 children.
+                ' Only the D100 of this D010's branch (same COD_FILIAL) are written here, each
+                ' with its D101 and D105 children.
                 For Each RegD100 As RegD100 In _moEPCD.D100.Where(Function(a) a.COD_FILIAL = RegD010.COD_FILIAL)
                     linha.Append("|" & RegD100.REG.Trim & "|")
                     linha.Append(RegD100.IND_OPER.Trim & "|")
