@@ -18,22 +18,20 @@ Partial Public Class SpedPisCofins
         ' A single builder holds one line at a time. It is filled, written, then emptied before
         ' the next record.
         Dim StrLine As New StringBuilder
-        Dim _COO_FIM As String = ""
+        Dim Data_Fim As String = ""
 
-        _COO_FIM = FRM_PISCOFINS.MSK_DT_FIM.Text
-        nRow = RsTemp.NewRow
+        Data_Fim = FRM_PISCOFINS.MSK_DT_FIM.Text
         If Not (_moEPCD.C001 Is Nothing) Then
             With _moEPCD
                 ' Each line opens with "|" and every field, the last included, is followed by "|".
                 ' With REG C001 and IND_MOV "0" the line is |C001|0| plus a newline.
                 StrLine.Append("|" & .C001.REG.Trim & "|")
-                StrLine.Append(.C001.IND_MOV & "|" & System.Environment.NewLine.ToString)
+                StrLine.Append(.C001.IND_MOV & "|" & System.Environment.NewLine)
                 arquivo.Flush()
                 arquivo.Write(StrLine)
                 ' StrLine is reused for every line. Without this Remove, the next Write would send
                 ' all earlier text again along with the new line.
                 StrLine.Remove(0, StrLine.Length)
-                Dim dc As Char = RsTemp.TableName.First
                 ' REG is trimmed both when stored in REG_BLC and when searched, so values with
                 ' padding still map to a single summary row.
                 drow = RsTemp.Select("REG_BLC ='" & .C001.REG.Trim & "'")
@@ -61,14 +59,12 @@ Partial Public Class SpedPisCofins
                 FilterC.IDFILIAL = RegC010.COD_FILIAL
                 StrLine.Append("|" & RegC010.REG.Trim & "|")
                 StrLine.Append(RegC010.CNPJ.Trim & "|")
-                StrLine.Append(RegC010.IND_ESCRI & "|" & System.Environment.NewLine.ToString)
+                StrLine.Append(RegC010.IND_ESCRI & "|" & System.Environment.NewLine)
                 arquivo.Flush()
                 arquivo.Write(StrLine)
                 StrLine.Remove(0, StrLine.Length)
-                Dim dc As Char = RsTemp.TableName.First
                 drow = RsTemp.Select("REG_BLC ='" & RegC010.REG.Trim & "'")
                 If drow.Length = 0 Then
-                    Dim dc1 As Char = RsTemp.TableName.First
                     nRow = RsTemp.NewRow
                     nRow.Item("Reg") = "9900"
                     nRow.Item("REG_BLC") = "C010"
@@ -110,12 +106,11 @@ Partial Public Class SpedPisCofins
                     StrLine.Append(RegC100.VL_PIS.Trim & "|")
                     StrLine.Append(RegC100.VL_COFINS.Trim & "|")
                     StrLine.Append(RegC100.VL_PIS_ST.Trim & "|")
-                    StrLine.Append(RegC100.VL_COFINS_ST & "|" & System.Environment.NewLine.ToString)
+                    StrLine.Append(RegC100.VL_COFINS_ST & "|" & System.Environment.NewLine)
                     arquivo.Flush()
                     arquivo.Write(StrLine)
                     StrLine.Remove(0, StrLine.Length)
                     ContadorRegistroC += 1
-                    Dim dcC100 As Char = RsTemp.TableName.First
                     drow = RsTemp.Select("REG_BLC ='" & RegC100.REG.Trim & "'")
                     If drow.Length = 0 Then
                         nRow = RsTemp.NewRow
@@ -128,7 +123,6 @@ Partial Public Class SpedPisCofins
                     Else
                         drow(0).Item("QTD_REG_BLC") += 1
                     End If
-                    FilterC.CodNf = 0
                     ' CodNf must be set to this invoice's value before the C110, C175 and C170
                     ' loops begin. Their filters are evaluated during enumeration, not when Where
                     ' is called.
@@ -136,11 +130,10 @@ Partial Public Class SpedPisCofins
                     For Each Reg110 In RegC100.C110.Where(AddressOf FilterC.VerificaNota)
                         StrLine.Append("|" & Reg110.REG.Trim & "|")
                         StrLine.Append(Reg110.COD_INF.Trim & "|")
-                        StrLine.Append(Reg110.TXT_COMPL & "|" & System.Environment.NewLine.ToString)
+                        StrLine.Append(Reg110.TXT_COMPL & "|" & System.Environment.NewLine)
                         arquivo.Flush()
                         arquivo.Write(StrLine)
                         StrLine.Remove(0, StrLine.Length)
-                        Dim dcC110 As Char = RsTemp.TableName.First
                         drow = RsTemp.Select("REG_BLC ='" & Reg110.REG.Trim & "'")
                         If drow.Length = 0 Then
                             nRow = RsTemp.NewRow
@@ -182,11 +175,10 @@ Partial Public Class SpedPisCofins
                             StrLine.Append(Reg175.VL_COFINS.Trim & "|")
 
                             StrLine.Append(Reg175.COD_CTA.Trim & "|")
-                            StrLine.Append(Reg175.INFO_COMPL.Trim & "|" & System.Environment.NewLine.ToString)
+                            StrLine.Append(Reg175.INFO_COMPL.Trim & "|" & System.Environment.NewLine)
                             arquivo.Flush()
                             arquivo.Write(StrLine)
                             StrLine.Remove(0, StrLine.Length)
-                            Dim dcC175 As Char = RsTemp.TableName.First
                             drow = RsTemp.Select("REG_BLC ='" & Reg175.REG.Trim & "'")
                             If drow.Length = 0 Then
                                 nRow = RsTemp.NewRow
@@ -241,12 +233,11 @@ Partial Public Class SpedPisCofins
                         StrLine.Append(Reg170.ALIQ_COFINS_QUANT.Trim & "|")
                         StrLine.Append(Reg170.VL_COFINS.Trim & "|")
 
-                        StrLine.Append(Reg170.COD_CTA & "|" & System.Environment.NewLine.ToString)
+                        StrLine.Append(Reg170.COD_CTA & "|" & System.Environment.NewLine)
                         arquivo.Flush()
                         arquivo.Write(StrLine)
                         StrLine.Remove(0, StrLine.Length)
 
-                        Dim dcC170 As Char = RsTemp.TableName.First
                         drow = RsTemp.Select("REG_BLC ='" & Reg170.REG.Trim & "'")
                         If drow.Length = 0 Then
                             nRow = RsTemp.NewRow
@@ -275,7 +266,7 @@ Partial Public Class SpedPisCofins
                         StrLine.Append(Reg180.COD_ITEM.Trim & "|")
                         StrLine.Append(Reg180.COD_NCM.Trim & "|")
                         StrLine.Append(Reg180.EX_IPI.Trim & "|")
-                        StrLine.Append(Reg180.TotItem & "|" & System.Environment.NewLine.ToString)
+                        StrLine.Append(Reg180.TotItem & "|" & System.Environment.NewLine)
                         arquivo.Flush()
                         arquivo.Write(StrLine)
                         StrLine.Remove(0, StrLine.Length)
@@ -303,7 +294,7 @@ Partial Public Class SpedPisCofins
                             StrLine.Append(Reg181.QUANT_BC_PIS.Trim & "|")
                             StrLine.Append(Reg181.ALIQ_PIS_QUANT.Trim & "|")
                             StrLine.Append(Reg181.VL_PIS.Trim & "|")
-                            StrLine.Append(Reg181.COD_CTA.Trim & "|" & System.Environment.NewLine.ToString)
+                            StrLine.Append(Reg181.COD_CTA.Trim & "|" & System.Environment.NewLine)
                             arquivo.Flush()
                             arquivo.Write(StrLine)
                             StrLine.Remove(0, StrLine.Length)
@@ -330,7 +321,7 @@ Partial Public Class SpedPisCofins
                             StrLine.Append(Reg185.QUANT_BC_COFINS.Trim & "|")
                             StrLine.Append(Reg185.ALIQ_COFINS_QUANT.Trim & "|")
                             StrLine.Append(Reg185.VL_COFINS.Trim & "|")
-                            StrLine.Append(Reg185.COD_CTA.Trim & "|" & System.Environment.NewLine.ToString)
+                            StrLine.Append(Reg185.COD_CTA.Trim & "|" & System.Environment.NewLine)
                             arquivo.Flush()
                             arquivo.Write(StrLine)
                             StrLine.Remove(0, StrLine.Length)
@@ -357,7 +348,7 @@ Partial Public Class SpedPisCofins
                         StrLine.Append(Reg190.COD_ITEM.Trim & "|")
                         StrLine.Append(Reg190.COD_NCM.Trim & "|")
                         StrLine.Append(Reg190.EX_IPI.Trim & "|")
-                        StrLine.Append(Reg190.TotItem & "|" & System.Environment.NewLine.ToString)
+                        StrLine.Append(Reg190.TotItem & "|" & System.Environment.NewLine)
                         arquivo.Flush()
                         arquivo.Write(StrLine)
                         StrLine.Remove(0, StrLine.Length)
@@ -386,7 +377,7 @@ Partial Public Class SpedPisCofins
                             StrLine.Append(Reg191.QUANT_BC_PIS.Trim & "|")
                             StrLine.Append(Reg191.ALIQ_PIS_QUANT.Trim & "|")
                             StrLine.Append(Reg191.VL_PIS.Trim & "|")
-                            StrLine.Append(Reg191.COD_CTA.Trim & "|" & System.Environment.NewLine.ToString)
+                            StrLine.Append(Reg191.COD_CTA.Trim & "|" & System.Environment.NewLine)
                             arquivo.Flush()
                             arquivo.Write(StrLine)
                             StrLine.Remove(0, StrLine.Length)
@@ -414,7 +405,7 @@ Partial Public Class SpedPisCofins
                             StrLine.Append(Reg195.QUANT_BC_COFINS.Trim & "|")
                             StrLine.Append(Reg195.ALIQ_COFINS_QUANT.Trim & "|")
                             StrLine.Append(Reg195.VL_COFINS.Trim & "|")
-                            StrLine.Append(Reg195.COD_CTA.Trim & "|" & System.Environment.NewLine.ToString)
+                            StrLine.Append(Reg195.COD_CTA.Trim & "|" & System.Environment.NewLine)
                             arquivo.Flush()
                             arquivo.Write(StrLine)
                             StrLine.Remove(0, StrLine.Length)
@@ -443,7 +434,7 @@ Partial Public Class SpedPisCofins
                     StrLine.Append(_moEPCD.C380.NUM_DOC_INI.Trim & "|")
                     StrLine.Append(_moEPCD.C380.NUM_DOC_FIN.Trim & "|")
                     StrLine.Append(_moEPCD.C380.VL_DOC.Trim & "|")
-                    StrLine.Append(_moEPCD.C380.VL_DOC_CANC & "|" & System.Environment.NewLine.ToString)
+                    StrLine.Append(_moEPCD.C380.VL_DOC_CANC & "|" & System.Environment.NewLine)
                     arquivo.Flush()              'manter aqui pois sao arquivos grandes, e dessa forma resolve o problema de estouro de memoria
                     arquivo.Write(StrLine)
                     StrLine.Remove(0, StrLine.Length)
@@ -463,7 +454,7 @@ Partial Public Class SpedPisCofins
                     StrLine.Append(_moEPCD.C381.QUANT_BC_PIS.Trim & "|")
                     StrLine.Append(_moEPCD.C381.ALIQ_PIS_QUANT.Trim & "|")
                     StrLine.Append(_moEPCD.C381.VL_PIS.Trim & "|")
-                    StrLine.Append(_moEPCD.C381.COD_CTA & "|" & System.Environment.NewLine.ToString)
+                    StrLine.Append(_moEPCD.C381.COD_CTA & "|" & System.Environment.NewLine)
                     arquivo.Flush()              'manter aqui pois sao arquivos grandes, e dessa forma resolve o problema de estouro de memoria
                     arquivo.Write(StrLine)
                     StrLine.Remove(0, StrLine.Length)
@@ -481,7 +472,7 @@ Partial Public Class SpedPisCofins
                     StrLine.Append(_moEPCD.C385.QUANT_BC_COFINS.Trim & "|")
                     StrLine.Append(_moEPCD.C385.ALIQ_COFINS_QUANT.Trim & "|")
                     StrLine.Append(_moEPCD.C385.VL_COFINS.Trim & "|")
-                    StrLine.Append(_moEPCD.C385.COD_CTA & "|" & System.Environment.NewLine.ToString)
+                    StrLine.Append(_moEPCD.C385.COD_CTA & "|" & System.Environment.NewLine)
                     arquivo.Flush()              'manter aqui pois sao arquivos grandes, e dessa forma resolve o problema de estouro de memoria
                     arquivo.Write(StrLine)
                     StrLine.Remove(0, StrLine.Length)
@@ -497,7 +488,7 @@ Partial Public Class SpedPisCofins
                     StrLine.Append(_moEPCD.C395.SUB_SER.Trim & "|")
                     StrLine.Append(_moEPCD.C395.NUM_DOC.Trim & "|")
                     StrLine.Append(_moEPCD.C395.DT_DOC.Trim & "|")
-                    StrLine.Append(_moEPCD.C395.VL_DOC & "|" & System.Environment.NewLine.ToString)
+                    StrLine.Append(_moEPCD.C395.VL_DOC & "|" & System.Environment.NewLine)
                     arquivo.Flush()              'manter aqui pois sao arquivos grandes, e dessa forma resolve o problema de estouro de memoria
                     arquivo.Write(StrLine)
                     StrLine.Remove(0, StrLine.Length)
@@ -520,7 +511,7 @@ Partial Public Class SpedPisCofins
                     StrLine.Append(_moEPCD.C396.VL_BC_COFINS.Trim & "|")
                     StrLine.Append(_moEPCD.C396.ALIQ_COFINS.Trim & "|")
                     StrLine.Append(_moEPCD.C396.VL_COFINS.Trim & "|")
-                    StrLine.Append(_moEPCD.C396.COD_CTA & "|" & System.Environment.NewLine.ToString)
+                    StrLine.Append(_moEPCD.C396.COD_CTA & "|" & System.Environment.NewLine)
                     arquivo.Flush()              'manter aqui pois sao arquivos grandes, e dessa forma resolve o problema de estouro de memoria
                     arquivo.Write(StrLine)
                     StrLine.Remove(0, StrLine.Length)
@@ -537,11 +528,10 @@ Partial Public Class SpedPisCofins
                         StrLine.Append(RegC400.COD_MOD.Trim & "|")
                         StrLine.Append(RegC400.ECF_MOD.Trim & "|")
                         StrLine.Append(RegC400.ECF_FAB.Trim & "|")
-                        StrLine.Append(RegC400.ECF_CX & "|" & System.Environment.NewLine.ToString)
+                        StrLine.Append(RegC400.ECF_CX & "|" & System.Environment.NewLine)
                         arquivo.Flush()
                         arquivo.Write(StrLine)
                         StrLine.Remove(0, StrLine.Length)
-                        Dim dcC400 As Char = RsTemp.TableName.First
                         drow = RsTemp.Select("REG_BLC ='" & RegC400.REG.Trim & "'")
                         If drow.Length = 0 Then
                             nRow = RsTemp.NewRow
@@ -564,12 +554,10 @@ Partial Public Class SpedPisCofins
                             StrLine.Append(RegC405.CRZ.Trim & "|")
                             StrLine.Append(RegC405.NUM_COO_FIN.Trim & "|")
                             StrLine.Append(RegC405.GT_FIN.Trim & "|")
-                            StrLine.Append(RegC405.VL_BRT & "|" & System.Environment.NewLine.ToString)
+                            StrLine.Append(RegC405.VL_BRT & "|" & System.Environment.NewLine)
                             arquivo.Flush()
                             arquivo.Write(StrLine)
                             StrLine.Remove(0, StrLine.Length)
-                            _COO_FIM = RegC405.DT_DOC.Trim()
-                            Dim dcC405 As Char = RsTemp.TableName.First
                             drow = RsTemp.Select("REG_BLC ='" & RegC405.REG.Trim & "'")
                             If drow.Length = 0 Then
                                 nRow = RsTemp.NewRow
@@ -591,11 +579,10 @@ Partial Public Class SpedPisCofins
                                 StrLine.Append(RegC481.ALIQ_PIS_QUANT.Trim & "|")
                                 StrLine.Append(RegC481.VL_PIS.Trim & "|")
                                 StrLine.Append(RegC481.COD_ITEM.Trim & "|")
-                                StrLine.Append(RegC481.COD_CTA & "|" & System.Environment.NewLine.ToString)
+                                StrLine.Append(RegC481.COD_CTA & "|" & System.Environment.NewLine)
                                 arquivo.Flush()              'manter aqui pois sao arquivos grandes, e dessa forma resolve o problema de estouro de memoria
                                 arquivo.Write(StrLine)
                                 StrLine.Remove(0, StrLine.Length)
-                                Dim dc1 As Char = RsTemp.TableName.First
                                 drow = RsTemp.Select("REG_BLC ='" & RegC481.REG.Trim & "'")
                                 If drow.Length = 0 Then
                                     nRow = RsTemp.NewRow
@@ -618,11 +605,10 @@ Partial Public Class SpedPisCofins
                                 StrLine.Append(RegC485.ALIQ_COFINS_QUANT.Trim & "|")
                                 StrLine.Append(RegC485.VL_COFINS.Trim & "|")
                                 StrLine.Append(RegC485.COD_ITEM.Trim & "|")
-                                StrLine.Append(RegC485.COD_CTA & "|" & System.Environment.NewLine.ToString)
+                                StrLine.Append(RegC485.COD_CTA & "|" & System.Environment.NewLine)
                                 arquivo.Flush()              'manter aqui pois sao arquivos grandes, e dessa forma resolve o problema de estouro de memoria
                                 arquivo.Write(StrLine)
                                 StrLine.Remove(0, StrLine.Length)
-                                Dim dc1 As Char = RsTemp.TableName.First
                                 drow = RsTemp.Select("REG_BLC ='" & RegC485.REG.Trim & "'")
                                 If drow.Length = 0 Then
                                     nRow = RsTemp.NewRow
@@ -642,7 +628,7 @@ Partial Public Class SpedPisCofins
                     StrLine.Append("|" & _moEPCD.C490.REG.Trim & "|")
                     StrLine.Append(_moEPCD.C490.DT_DOC_INI.Trim & "|")
                     StrLine.Append(_moEPCD.C490.DT_DOC_FIN.Trim & "|")
-                    StrLine.Append(_moEPCD.C490.COD_MOD & "|" & System.Environment.NewLine.ToString)
+                    StrLine.Append(_moEPCD.C490.COD_MOD & "|" & System.Environment.NewLine)
                     arquivo.Flush()              'manter aqui pois sao arquivos grandes, e dessa forma resolve o problema de estouro de memoria
                     arquivo.Write(StrLine)
                     StrLine.Remove(0, StrLine.Length)
@@ -669,7 +655,7 @@ Partial Public Class SpedPisCofins
                         StrLine.Append(RegC491.QUANT_BC_PIS.Trim & "|")
                         StrLine.Append(RegC491.ALIQ_PIS_QUANT.Trim & "|")
                         StrLine.Append(RegC491.VL_PIS.Trim & "|")
-                        StrLine.Append(RegC491.COD_CTA & "|" & System.Environment.NewLine.ToString)
+                        StrLine.Append(RegC491.COD_CTA & "|" & System.Environment.NewLine)
                         arquivo.Flush()              'manter aqui pois sao arquivos grandes, e dessa forma resolve o problema de estouro de memoria
                         arquivo.Write(StrLine)
                         StrLine.Remove(0, StrLine.Length)
@@ -702,7 +688,7 @@ Partial Public Class SpedPisCofins
                         StrLine.Append(RegC495.QUANT_BC_COFINS.Trim & "|")
                         StrLine.Append(RegC495.ALIQ_COFINS_QUANT.Trim & "|")
                         StrLine.Append(RegC495.VL_COFINS.Trim & "|")
-                        StrLine.Append(RegC495.COD_CTA & "|" & System.Environment.NewLine.ToString)
+                        StrLine.Append(RegC495.COD_CTA & "|" & System.Environment.NewLine)
                         arquivo.Flush()              'manter aqui pois sao arquivos grandes, e dessa forma resolve o problema de estouro de memoria
                         arquivo.Write(StrLine)
                         StrLine.Remove(0, StrLine.Length)
@@ -743,12 +729,11 @@ Partial Public Class SpedPisCofins
                         StrLine.Append(ItemRegistroC500.COD_INF.Trim & "|")
                         StrLine.Append(ItemRegistroC500.VL_PIS.Trim & "|")
                         StrLine.Append(ItemRegistroC500.VL_COFINS.Trim & "|")
-                        StrLine.Append(ItemRegistroC500.CHV_DOCe & "|" & System.Environment.NewLine.ToString)
+                        StrLine.Append(ItemRegistroC500.CHV_DOCe & "|" & System.Environment.NewLine)
 
                         arquivo.Flush()              'manter aqui pois sao arquivos grandes, e dessa forma resolve o problema de estouro de memoria
                         arquivo.Write(StrLine)
                         StrLine.Remove(0, StrLine.Length)
-                        Dim dcC500 As Char = RsTemp.TableName.First
                         drow = RsTemp.Select("REG_BLC ='" & ItemRegistroC500.REG.Trim & "'")
                         If drow.Length = 0 Then
                             nRow = RsTemp.NewRow
@@ -770,12 +755,11 @@ Partial Public Class SpedPisCofins
                             StrLine.Append(ItemRegistroC501.VL_BC_PIS.Trim & "|")
                             StrLine.Append(ItemRegistroC501.ALIQ_PIS.Trim & "|")
                             StrLine.Append(ItemRegistroC501.VL_PIS.Trim & "|")
-                            StrLine.Append(ItemRegistroC501.COD_CTA & "|" & System.Environment.NewLine.ToString)
+                            StrLine.Append(ItemRegistroC501.COD_CTA & "|" & System.Environment.NewLine)
 
                             arquivo.Flush()              'manter aqui pois sao arquivos grandes, e dessa forma resolve o problema de estouro de memoria
                             arquivo.Write(StrLine)
                             StrLine.Remove(0, StrLine.Length)
-                            Dim dc1 As Char = RsTemp.TableName.First
                             drow = RsTemp.Select("REG_BLC ='" & ItemRegistroC501.REG.Trim & "'")
                             If drow.Length = 0 Then
                                 nRow = RsTemp.NewRow
@@ -798,12 +782,11 @@ Partial Public Class SpedPisCofins
                             StrLine.Append(ItemRegistroC505.VL_BC_COFINS.Trim & "|")
                             StrLine.Append(ItemRegistroC505.ALIQ_COFINS.Trim & "|")
                             StrLine.Append(ItemRegistroC505.VL_COFINS.Trim & "|")
-                            StrLine.Append(ItemRegistroC505.COD_CTA & "|" & System.Environment.NewLine.ToString)
+                            StrLine.Append(ItemRegistroC505.COD_CTA & "|" & System.Environment.NewLine)
 
                             arquivo.Flush()              'manter aqui pois sao arquivos grandes, e dessa forma resolve o problema de estouro de memoria
                             arquivo.Write(StrLine)
                             StrLine.Remove(0, StrLine.Length)
-                            Dim dc1 As Char = RsTemp.TableName.First
                             drow = RsTemp.Select("REG_BLC ='" & ItemRegistroC505.REG.Trim & "'")
                             If drow.Length = 0 Then
                                 nRow = RsTemp.NewRow
@@ -835,11 +818,10 @@ Partial Public Class SpedPisCofins
                         StrLine.Append(ItemRegistroC500.VL_ICMS.Trim & "|")
                         StrLine.Append(ItemRegistroC500.COD_INF.Trim & "|")
                         StrLine.Append(ItemRegistroC500.VL_PIS.Trim & "|")
-                        StrLine.Append(ItemRegistroC500.VL_COFINS & "|" & System.Environment.NewLine.ToString)
+                        StrLine.Append(ItemRegistroC500.VL_COFINS & "|" & System.Environment.NewLine)
                         arquivo.Flush()              'manter aqui pois sao arquivos grandes, e dessa forma resolve o problema de estouro de memoria
                         arquivo.Write(StrLine)
                         StrLine.Remove(0, StrLine.Length)
-                        Dim dcC500 As Char = RsTemp.TableName.First
                         drow = RsTemp.Select("REG_BLC ='" & ItemRegistroC500.REG.Trim & "'")
                         If drow.Length = 0 Then
                             nRow = RsTemp.NewRow
@@ -861,12 +843,11 @@ Partial Public Class SpedPisCofins
                             StrLine.Append(ItemRegistroC501.VL_BC_PIS.Trim & "|")
                             StrLine.Append(ItemRegistroC501.ALIQ_PIS.Trim & "|")
                             StrLine.Append(ItemRegistroC501.VL_PIS.Trim & "|")
-                            StrLine.Append(ItemRegistroC501.COD_CTA & "|" & System.Environment.NewLine.ToString)
+                            StrLine.Append(ItemRegistroC501.COD_CTA & "|" & System.Environment.NewLine)
 
                             arquivo.Flush()              'manter aqui pois sao arquivos grandes, e dessa forma resolve o problema de estouro de memoria
                             arquivo.Write(StrLine)
                             StrLine.Remove(0, StrLine.Length)
-                            Dim dc1 As Char = RsTemp.TableName.First
                             drow = RsTemp.Select("REG_BLC ='" & ItemRegistroC501.REG.Trim & "'")
                             If drow.Length = 0 Then
                                 nRow = RsTemp.NewRow
@@ -889,12 +870,11 @@ Partial Public Class SpedPisCofins
                             StrLine.Append(ItemRegistroC505.VL_BC_COFINS.Trim & "|")
                             StrLine.Append(ItemRegistroC505.ALIQ_COFINS.Trim & "|")
                             StrLine.Append(ItemRegistroC505.VL_COFINS.Trim & "|")
-                            StrLine.Append(ItemRegistroC505.COD_CTA & "|" & System.Environment.NewLine.ToString)
+                            StrLine.Append(ItemRegistroC505.COD_CTA & "|" & System.Environment.NewLine)
 
                             arquivo.Flush()              'manter aqui pois sao arquivos grandes, e dessa forma resolve o problema de estouro de memoria
                             arquivo.Write(StrLine)
                             StrLine.Remove(0, StrLine.Length)
-                            Dim dc1 As Char = RsTemp.TableName.First
                             drow = RsTemp.Select("REG_BLC ='" & ItemRegistroC505.REG.Trim & "'")
                             If drow.Length = 0 Then
                                 nRow = RsTemp.NewRow
@@ -932,7 +912,7 @@ Partial Public Class SpedPisCofins
                     StrLine.Append(_moEPCD.C600.VL_BC_ICMS_ST.Trim & "|")
                     StrLine.Append(_moEPCD.C600.VL_ICMS_ST.Trim & "|")
                     StrLine.Append(_moEPCD.C600.VL_PIS.Trim & "|")
-                    StrLine.Append(_moEPCD.C600.VL_COFINS & "|" & System.Environment.NewLine.ToString)
+                    StrLine.Append(_moEPCD.C600.VL_COFINS & "|" & System.Environment.NewLine)
                     arquivo.Flush()              'manter aqui pois sao arquivos grandes, e dessa forma resolve o problema de estouro de memoria
                     arquivo.Write(StrLine)
                     StrLine.Remove(0, StrLine.Length)
@@ -947,7 +927,7 @@ Partial Public Class SpedPisCofins
                     StrLine.Append(_moEPCD.C601.VL_BC_PIS.Trim & "|")
                     StrLine.Append(_moEPCD.C601.ALIQ_PIS.Trim & "|")
                     StrLine.Append(_moEPCD.C601.VL_PIS.Trim & "|")
-                    StrLine.Append(_moEPCD.C601.COD_CTA & "|" & System.Environment.NewLine.ToString)
+                    StrLine.Append(_moEPCD.C601.COD_CTA & "|" & System.Environment.NewLine)
                     arquivo.Flush()              'manter aqui pois sao arquivos grandes, e dessa forma resolve o problema de estouro de memoria
                     arquivo.Write(StrLine)
                     StrLine.Remove(0, StrLine.Length)
@@ -962,7 +942,7 @@ Partial Public Class SpedPisCofins
                     StrLine.Append(_moEPCD.C605.VL_BC_COFINS.Trim & "|")
                     StrLine.Append(_moEPCD.C605.ALIQ_COFINS.Trim & "|")
                     StrLine.Append(_moEPCD.C605.VL_COFINS.Trim & "|")
-                    StrLine.Append(_moEPCD.C605.COD_CTA & "|" & System.Environment.NewLine.ToString)
+                    StrLine.Append(_moEPCD.C605.COD_CTA & "|" & System.Environment.NewLine)
                     arquivo.Flush()
                     arquivo.Write(StrLine)
                     StrLine.Remove(0, StrLine.Length)
@@ -973,7 +953,7 @@ Partial Public Class SpedPisCofins
                 If Not (_moEPCD.C609 Is Nothing) Then
                     StrLine.Append("|" & _moEPCD.C609.REG.Trim & "|")
                     StrLine.Append(_moEPCD.C609.NUM_PROC.Trim & "|")
-                    StrLine.Append(_moEPCD.C609.IND_PROC & "|" & System.Environment.NewLine.ToString)
+                    StrLine.Append(_moEPCD.C609.IND_PROC & "|" & System.Environment.NewLine)
                     arquivo.Flush()
                     arquivo.Write(StrLine)
                     StrLine.Remove(0, StrLine.Length)
@@ -996,11 +976,10 @@ Partial Public Class SpedPisCofins
                 StrLine.Append(RegC860.NR_SAT.Trim & "|")
                 StrLine.Append(RegC860.DT_DOC.Trim & "|")
                 StrLine.Append(RegC860.DOC_INI.Trim & "|")
-                StrLine.Append(RegC860.DOC_FIM & "|" & System.Environment.NewLine.ToString)
+                StrLine.Append(RegC860.DOC_FIM & "|" & System.Environment.NewLine)
                 arquivo.Flush()              'manter aqui pois sao arquivos grandes, e dessa forma resolve o problema de estouro de memoria
                 arquivo.Write(StrLine)
                 StrLine.Remove(0, StrLine.Length)
-                Dim dc As Char = RsTemp.TableName.First
                 drow = RsTemp.Select("REG_BLC ='" & RegC860.REG.Trim & "'")
                 If drow.Length = 0 Then
                     nRow = RsTemp.NewRow
@@ -1027,11 +1006,10 @@ Partial Public Class SpedPisCofins
                     StrLine.Append(RegC870.VL_BC_COFINS.Trim & "|")
                     StrLine.Append(RegC870.ALIQ_COFINS.Trim & "|")
                     StrLine.Append(RegC870.VL_COFINS.Trim & "|")
-                    StrLine.Append(RegC870.COD_CTA & "|" & System.Environment.NewLine.ToString)
+                    StrLine.Append(RegC870.COD_CTA & "|" & System.Environment.NewLine)
                     arquivo.Flush()              'manter aqui pois sao arquivos grandes, e dessa forma resolve o problema de estouro de memoria
                     arquivo.Write(StrLine)
                     StrLine.Remove(0, StrLine.Length)
-                    Dim dc1 As Char = RsTemp.TableName.First
                     drow = RsTemp.Select("REG_BLC ='" & RegC870.REG.Trim & "'")
                     If drow.Length = 0 Then
                         nRow = RsTemp.NewRow
@@ -1056,11 +1034,10 @@ Partial Public Class SpedPisCofins
                 ' ContadorRegistroC is not declared in this method, and this method only adds to
                 ' it. The value written here is whatever it held on entry plus every line counted
                 ' above.
-                StrLine.Append(ContadorRegistroC.ToString & "|" & System.Environment.NewLine.ToString)
+                StrLine.Append(ContadorRegistroC.ToString & "|" & System.Environment.NewLine)
                 arquivo.Flush() 'manter aqui pois sao arquivos grandes, e dessa forma resolve o problema de estouro de memoria
                 arquivo.Write(StrLine)
                 StrLine.Remove(0, StrLine.Length)
-                Dim dc As Char = RsTemp.TableName.First
                 drow = RsTemp.Select("REG_BLC ='" & _moEPCD.C990.REG.Trim & "'")
                 If drow.Length = 0 Then
                     nRow = RsTemp.NewRow

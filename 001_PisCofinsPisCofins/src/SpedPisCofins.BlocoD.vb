@@ -12,27 +12,23 @@ Partial Public Class SpedPisCofins
     ''' </summary>
     Sub GerarArquivoTexto_Bloco_D(_moEPCD As Escrituracao_PisCofins_Digital, Optional StrFilial As String = "", Optional FinalArquivo As Integer = 0, Optional QtdeFiliais_D As Integer = 0, Optional QtdeReg150 As Long = 0, Optional QtdeReg200 As Long = 0, Optional QtdeReg400 As Long = 0, Optional QtdeFiliais_A As Integer = 0)
         Dim VarLinha As New StringBuilder
-        Dim ContadorReg As Integer
         Dim VarPeriodo As String = ""
-        Dim VarReg As String
         VarPeriodo = FRM_PISCOFINS.MSK_DT_FIM.Text
         Dim varcodfil As Integer
         Dim Rows As DataRow()
         Dim NewRow As DataRow
-        NewRow = RsTemp.NewRow
 
 
         If _moEPCD.D001 IsNot Nothing Then
             ' Every line has the form "|REG|field|...|" followed by a newline. A Nothing field
             ' makes Trim throw, while an empty string gives an empty field ("||").
             VarLinha.Append("|" & _moEPCD.D001.REG.Trim & "|")
-            VarLinha.Append(_moEPCD.D001.IND_MOV.Trim & "|" & Environment.NewLine.ToString)
+            VarLinha.Append(_moEPCD.D001.IND_MOV.Trim & "|" & Environment.NewLine)
             arquivo.Flush()
             arquivo.Write(VarLinha)
             ' Clears the buffer so the next record starts empty. Without this, each write would
             ' repeat all earlier lines.
             VarLinha.Remove(0, VarLinha.Length)
-            RsTemp.TableName.First()
             Rows = RsTemp.Select("REG_BLC ='" & _moEPCD.D001.REG.Trim & "'")
             If Rows.Length = 0 Then
                 NewRow = RsTemp.NewRow
@@ -55,7 +51,7 @@ Partial Public Class SpedPisCofins
 
             varcodfil = reg_D010.COD_FILIAL
             VarLinha.Append("|" & reg_D010.REG.Trim & "|")
-            VarLinha.Append(reg_D010.CNPJ.Trim & "|" & Environment.NewLine.ToString)
+            VarLinha.Append(reg_D010.CNPJ.Trim & "|" & Environment.NewLine)
 
             ContadorRegistroD += 1
 
@@ -63,10 +59,8 @@ Partial Public Class SpedPisCofins
             arquivo.Write(VarLinha)
             VarLinha.Remove(0, VarLinha.Length)
 
-            RsTemp.TableName.First()
             Rows = RsTemp.Select("REG_BLC ='" & reg_D010.REG.Trim & "'")
             If Rows.Length = 0 Then
-                RsTemp.TableName.First()
                 NewRow = RsTemp.NewRow
                 NewRow("Reg") = "9900"
                 NewRow("REG_BLC") = "D010"
@@ -99,13 +93,12 @@ Partial Public Class SpedPisCofins
                 VarLinha.Append(reg_D100.VL_ICMS.Trim & "|")
                 VarLinha.Append(reg_D100.VL_NT.Trim & "|")
                 VarLinha.Append(reg_D100.COD_INF.Trim & "|")
-                VarLinha.Append(reg_D100.COD_CTA.Trim & "|" & Environment.NewLine.ToString)
+                VarLinha.Append(reg_D100.COD_CTA.Trim & "|" & Environment.NewLine)
                 arquivo.Flush()
                 arquivo.Write(VarLinha)
                 VarLinha.Remove(0, VarLinha.Length)
                 ContadorRegistroD += 1
 
-                RsTemp.TableName.First()
                 Rows = RsTemp.Select("REG_BLC ='" & reg_D100.REG.Trim & "'")
 
                 If Rows.Length = 0 Then
@@ -127,12 +120,11 @@ Partial Public Class SpedPisCofins
                     VarLinha.Append(reg_D101.VL_BC_PIS.Trim & "|")
                     VarLinha.Append(reg_D101.ALIQ_PIS.Trim & "|")
                     VarLinha.Append(reg_D101.VL_PIS.Trim & "|")
-                    VarLinha.Append(reg_D101.COD_CTA.Trim & "|" & Environment.NewLine.ToString)
+                    VarLinha.Append(reg_D101.COD_CTA.Trim & "|" & Environment.NewLine)
                     arquivo.Flush()
                     arquivo.Write(VarLinha)
                     VarLinha.Remove(0, VarLinha.Length)
 
-                    RsTemp.TableName.First()
                     Rows = RsTemp.Select("REG_BLC ='" & reg_D101.REG.Trim & "'")
                     If Rows.Length = 0 Then
                         NewRow = RsTemp.NewRow
@@ -159,12 +151,11 @@ Partial Public Class SpedPisCofins
                     VarLinha.Append(reg_D105.VL_BC_COFINS.Trim & "|")
                     VarLinha.Append(reg_D105.ALIQ_COFINS.Trim & "|")
                     VarLinha.Append(reg_D105.VL_COFINS.Trim & "|")
-                    VarLinha.Append(reg_D105.COD_CTA.Trim & "|" & Environment.NewLine.ToString)
+                    VarLinha.Append(reg_D105.COD_CTA.Trim & "|" & Environment.NewLine)
                     arquivo.Flush()
                     arquivo.Write(VarLinha)
                     VarLinha.Remove(0, VarLinha.Length)
 
-                    RsTemp.TableName.First()
                     Rows = RsTemp.Select("REG_BLC ='" & reg_D105.REG.Trim & "'")
                     If Rows.Length = 0 Then
                         NewRow = RsTemp.NewRow
@@ -204,12 +195,11 @@ Partial Public Class SpedPisCofins
                 VarLinha.Append(reg_D500.COD_INF.Trim & "|")
                 VarLinha.Append(reg_D500.VL_PIS.Trim & "|")
                 VarLinha.Append(reg_D500.VL_COFINS.Trim & "|")
-                VarLinha.Append(reg_D500.CHV_NFE.Trim & "|" & Environment.NewLine.ToString)
+                VarLinha.Append(reg_D500.CHV_NFE.Trim & "|" & Environment.NewLine)
                 arquivo.Flush()
                 arquivo.Write(VarLinha)
                 VarLinha.Remove(0, VarLinha.Length)
 
-                RsTemp.TableName.First()
                 Rows = RsTemp.Select("REG_BLC ='" & reg_D500.REG.Trim & "'")
                 If Rows.Length = 0 Then
                     NewRow = RsTemp.NewRow
@@ -233,12 +223,11 @@ Partial Public Class SpedPisCofins
                     VarLinha.Append(Reg_D501.VL_BC_PIS.Trim & "|")
                     VarLinha.Append(Reg_D501.ALIQ_PIS.Trim & "|")
                     VarLinha.Append(Reg_D501.VL_PIS.Trim & "|")
-                    VarLinha.Append(Reg_D501.COD_CTA.Trim & "|" & Environment.NewLine.ToString)
+                    VarLinha.Append(Reg_D501.COD_CTA.Trim & "|" & Environment.NewLine)
                     arquivo.Flush()
                     arquivo.Write(VarLinha)
                     VarLinha.Remove(0, VarLinha.Length)
 
-                    RsTemp.TableName.First()
                     Rows = RsTemp.Select("REG_BLC ='" & Reg_D501.REG.Trim & "'")
                     If Rows.Length = 0 Then
                         NewRow = RsTemp.NewRow
@@ -261,12 +250,11 @@ Partial Public Class SpedPisCofins
                     VarLinha.Append(Reg_D505.VL_BC_COFINS.Trim & "|")
                     VarLinha.Append(Reg_D505.ALIQ_COFINS.Trim & "|")
                     VarLinha.Append(Reg_D505.VL_COFINS.Trim & "|")
-                    VarLinha.Append(Reg_D505.COD_CTA.Trim & "|" & Environment.NewLine.ToString)
+                    VarLinha.Append(Reg_D505.COD_CTA.Trim & "|" & Environment.NewLine)
                     arquivo.Flush()
                     arquivo.Write(VarLinha)
                     VarLinha.Remove(0, VarLinha.Length)
 
-                    RsTemp.TableName.First()
                     Rows = RsTemp.Select("REG_BLC ='" & Reg_D505.REG.Trim & "'")
                     If Rows.Length = 0 Then
                         NewRow = RsTemp.NewRow
@@ -293,12 +281,11 @@ Partial Public Class SpedPisCofins
             ' example, D001, one D010, one D100 with one D101 and one D105, plus D990, gives 6.
             ContadorRegistroD += 1
             VarLinha.Append("|" & _moEPCD.D990.REG.Trim & "|")
-            VarLinha.Append(ContadorRegistroD.ToString & "|" & Environment.NewLine.ToString)
+            VarLinha.Append(ContadorRegistroD.ToString & "|" & Environment.NewLine)
             arquivo.Flush()
             arquivo.Write(VarLinha)
             VarLinha.Remove(0, VarLinha.Length)
 
-            RsTemp.TableName.First()
             Rows = RsTemp.Select("REG_BLC ='" & _moEPCD.D990.REG.Trim & "'")
             If Rows.Length = 0 Then
                 NewRow = RsTemp.NewRow

@@ -24,11 +24,9 @@ Partial Public Class SpedPisCofins
         ' one line at a time.
         Dim txt As New StringBuilder
         Dim DT_FIN As String
-        Dim TBL As Char
 
 
         DT_FIN = FRM_PISCOFINS.MSK_DT_FIM.Text
-        drTemp = RsTemp.NewRow
         ' M001 is optional; when it is Nothing, no opening line is written and the counter is not
         ' raised. Each line is "|" + code + "|", then each field followed by "|", then a line
         ' break. REG "M001" with IND_MOV "0" gives "|M001|0|". Every field is trimmed, so each
@@ -37,7 +35,7 @@ Partial Public Class SpedPisCofins
         If Not _moEPCD.M001 Is Nothing Then
             ''''''''''''''''''''''''''''''''''REGISTRO ""M001" ABERTURA DO BLOCO""""""""""''''''''''''''''''''
             txt.Append("|" & _moEPCD.M001.REG.Trim & "|")
-            txt.Append(_moEPCD.M001.IND_MOV.Trim & "|" & Environment.NewLine.ToString)
+            txt.Append(_moEPCD.M001.IND_MOV.Trim & "|" & Environment.NewLine)
 
             ' Flush runs before Write, so each line is only pushed out by the next record's flush.
             ' arquivo is never closed here, so flushing or closing after the last line is left to
@@ -48,7 +46,6 @@ Partial Public Class SpedPisCofins
             ' next write would repeat every earlier line of the block.
             txt.Remove(0, txt.Length)
             ''''''''''''''''''''''''''''''''''''GERAR REGISTRO 9900'''''''''''''''''''''''''''''''''''''''''''
-            TBL = RsTemp.TableName.First()
             ' The trimmed code sits inside a single-quoted filter literal, so a REG containing a
             ' quote would break the Select expression.
             drsBusca = RsTemp.Select("REG_BLC ='" & _moEPCD.M001.REG.Trim & "'")
@@ -84,14 +81,13 @@ Partial Public Class SpedPisCofins
             txt.Append(IM100.VL_CRED_DISP.Trim & "|")
             txt.Append(IM100.IND_DESC_CRED.Trim & "|")
             txt.Append(IM100.VL_CRED_DESC.Trim & "|")
-            txt.Append(IM100.SLD_CRED.Trim & "|" & Environment.NewLine.ToString)
+            txt.Append(IM100.SLD_CRED.Trim & "|" & Environment.NewLine)
 
             arquivo.Flush()
             arquivo.Write(txt)
             txt.Remove(0, txt.Length)
 
             ''''''''''''''''''''''''''''''''''''GERAR REGISTRO 9900'''''''''''''''''''''''''''''''''''''''''''
-            TBL = RsTemp.TableName.First()
             ' The first M100 creates its 9900 row with 1, and each later M100 adds 1, so three
             ' M100 lines give QTD_REG_BLC = 3. RsTemp is not cleared here, so a row left from
             ' before this call is incremented rather than replaced.
@@ -123,14 +119,13 @@ Partial Public Class SpedPisCofins
                 txt.Append(IM105.VL_BC_PIS.Trim & "|")
                 txt.Append(IM105.QUANT_BC_PIS_TOT.Trim & "|")
                 txt.Append(IM105.QUANT_BC_PIS.Trim & "|")
-                txt.Append(IM105.DESC_CRED.Trim & "|" & Environment.NewLine.ToString)
+                txt.Append(IM105.DESC_CRED.Trim & "|" & Environment.NewLine)
 
                 arquivo.Flush()
                 arquivo.Write(txt)
                 txt.Remove(0, txt.Length)
 
                 ''''''''''''''''''''''''''''''''''''GERAR REGISTRO 9900'''''''''''''''''''''''''''''''''''''''''''
-                TBL = RsTemp.TableName.First()
                 drsBusca = RsTemp.Select("REG_BLC ='" & IM105.REG.Trim & "'")
                 If drsBusca.Length = 0 Then
                     drTemp = RsTemp.NewRow
@@ -158,14 +153,13 @@ Partial Public Class SpedPisCofins
                     txt.Append(IM110.COD_AJ.Trim & "|")
                     txt.Append(IM110.NUM_DOC.Trim & "|")
                     txt.Append(IM110.DESCR_AJ.Trim & "|")
-                    txt.Append(IM110.DT_REF.Trim & "|" & Environment.NewLine.ToString)
+                    txt.Append(IM110.DT_REF.Trim & "|" & Environment.NewLine)
 
                     arquivo.Flush()
                     arquivo.Write(txt)
                     txt.Remove(0, txt.Length)
 
                     ''''''''''''''''''''''''''''''''''''GERAR REGISTRO 9900'''''''''''''''''''''''''''''''''''''''''''
-                    TBL = RsTemp.TableName.First()
                     drsBusca = RsTemp.Select("REG_BLC ='" & IM110.REG.Trim & "'")
                     If drsBusca.Length = 0 Then
                         drTemp = RsTemp.NewRow
@@ -200,14 +194,13 @@ Partial Public Class SpedPisCofins
             txt.Append(IM200.VL_RET_CUM.Trim & "|")
             txt.Append(IM200.VL_OUT_DED_CUM.Trim & "|")
             txt.Append(IM200.VL_CONT_CUM_REC.Trim & "|")
-            txt.Append(IM200.VL_TOT_CONT_REC.Trim & "|" & Environment.NewLine.ToString)
+            txt.Append(IM200.VL_TOT_CONT_REC.Trim & "|" & Environment.NewLine)
 
             arquivo.Flush()
             arquivo.Write(txt)
             txt.Remove(0, txt.Length)
 
             ''''''''''''''''''''''''''''''''''''GERAR REGISTRO 9900'''''''''''''''''''''''''''''''''''''''''''
-            TBL = RsTemp.TableName.First()
             drsBusca = RsTemp.Select("REG_BLC ='" & IM200.REG.Trim & "'")
             If drsBusca.Length = 0 Then
                 drTemp = RsTemp.NewRow
@@ -230,14 +223,13 @@ Partial Public Class SpedPisCofins
                     txt.Append("|" & IM205.REG.Trim & "|")
                     txt.Append(IM205.NUM_CAMPO.Trim & "|")
                     txt.Append(IM205.COD_REC.Trim & "|")
-                    txt.Append(IM205.VL_DEBITO.Trim & "|" & Environment.NewLine.ToString)
+                    txt.Append(IM205.VL_DEBITO.Trim & "|" & Environment.NewLine)
 
                     arquivo.Flush()
                     arquivo.Write(txt)
                     txt.Remove(0, txt.Length)
 
                     ''''''''''''''''''''''''''''''''''''GERAR REGISTRO 9900'''''''''''''''''''''''''''''''''''''''''''
-                    TBL = RsTemp.TableName.First()
                     drsBusca = RsTemp.Select("REG_BLC ='" & IM205.REG.Trim & "'")
                     If drsBusca.Length = 0 Then
                         drTemp = RsTemp.NewRow
@@ -271,14 +263,13 @@ Partial Public Class SpedPisCofins
                     txt.Append(IM210.VL_AJUS_REDUC.Trim & "|")
                     txt.Append(IM210.VL_CONT_DIFER.Trim & "|")
                     txt.Append(IM210.VL_CONT_DIFER_ANT.Trim & "|")
-                    txt.Append(IM210.VL_CONT_PER.Trim & "|" & Environment.NewLine.ToString)
+                    txt.Append(IM210.VL_CONT_PER.Trim & "|" & Environment.NewLine)
 
                     arquivo.Flush()
                     arquivo.Write(txt)
                     txt.Remove(0, txt.Length)
 
                     ''''''''''''''''''''''''''''''''''''GERAR REGISTRO 9900'''''''''''''''''''''''''''''''''''''''''''
-                    TBL = RsTemp.TableName.First()
                     drsBusca = RsTemp.Select("REG_BLC ='" & IM210.REG.Trim & "'")
                     If drsBusca.Length = 0 Then
                         drTemp = RsTemp.NewRow
@@ -302,14 +293,13 @@ Partial Public Class SpedPisCofins
                     txt.Append(IM220.COD_AJ.Trim & "|")
                     txt.Append(IM220.NUM_DOC.Trim & "|")
                     txt.Append(IM220.DESCR_AJ.Trim & "|")
-                    txt.Append(IM220.DT_REF.Trim & "|" & Environment.NewLine.ToString)
+                    txt.Append(IM220.DT_REF.Trim & "|" & Environment.NewLine)
 
                     arquivo.Flush()
                     arquivo.Write(txt)
                     txt.Remove(0, txt.Length)
 
                     ''''''''''''''''''''''''''''''''''''GERAR REGISTRO 9900'''''''''''''''''''''''''''''''''''''''''''
-                    TBL = RsTemp.TableName.First()
                     drsBusca = RsTemp.Select("REG_BLC ='" & IM220.REG.Trim & "'")
                     If drsBusca.Length = 0 Then
                         drTemp = RsTemp.NewRow
@@ -337,7 +327,7 @@ Partial Public Class SpedPisCofins
             txt.Append(_moEPCD.M211.VL_BC_CONT_ANT_EXC_COOP.Trim & "|")
             txt.Append(_moEPCD.M211.VL_EXC_COOP_GER.Trim & "|")
             txt.Append(_moEPCD.M211.VL_EXC_ESP_COOP.Trim & "|")
-            txt.Append(_moEPCD.M211.VL_BC_CONT.Trim & "|" & Environment.NewLine.ToString)
+            txt.Append(_moEPCD.M211.VL_BC_CONT.Trim & "|" & Environment.NewLine)
 
             arquivo.Flush()
             arquivo.Write(txt)
@@ -356,7 +346,7 @@ Partial Public Class SpedPisCofins
             txt.Append(_moEPCD.M230.VL_NAO_RECEB.Trim & "|")
             txt.Append(_moEPCD.M230.VL_CONT_DIF.Trim & "|")
             txt.Append(_moEPCD.M230.VL_CRED_DIF.Trim & "|")
-            txt.Append(_moEPCD.M230.COD_CRED.Trim & "|" & Environment.NewLine.ToString)
+            txt.Append(_moEPCD.M230.COD_CRED.Trim & "|" & Environment.NewLine)
 
             arquivo.Flush()
             arquivo.Write(txt)
@@ -375,7 +365,7 @@ Partial Public Class SpedPisCofins
             txt.Append(_moEPCD.M300.VL_CRED_DESC_DIFER.Trim & "|")
             txt.Append(_moEPCD.M300.VL_CONT_DIFER_ANT.Trim & "|")
             txt.Append(_moEPCD.M300.PER_APUR.Trim & "|")
-            txt.Append(_moEPCD.M300.DT_RECEB.Trim & "|" & Environment.NewLine.ToString)
+            txt.Append(_moEPCD.M300.DT_RECEB.Trim & "|" & Environment.NewLine)
 
             arquivo.Flush()
             arquivo.Write(txt)
@@ -390,7 +380,7 @@ Partial Public Class SpedPisCofins
             txt.Append(_moEPCD.M350.VL_EXC_BC.Trim & "|")
             txt.Append(_moEPCD.M350.VL_TOT_BC.Trim & "|")
             txt.Append(_moEPCD.M350.ALIQ_PIS_FOL.Trim & "|")
-            txt.Append(_moEPCD.M350.VL_TOT_CONT_FOL.Trim & "|" & Environment.NewLine.ToString)
+            txt.Append(_moEPCD.M350.VL_TOT_CONT_FOL.Trim & "|" & Environment.NewLine)
 
             arquivo.Flush()
             arquivo.Write(txt)
@@ -407,14 +397,13 @@ Partial Public Class SpedPisCofins
             txt.Append(IM400.CST_PIS.Trim & "|")
             txt.Append(IM400.VL_TOT_REC.Trim & "|")
             txt.Append(IM400.COD_CTA.Trim & "|")
-            txt.Append(IM400.DESC_COMPL.Trim & "|" & Environment.NewLine.ToString)
+            txt.Append(IM400.DESC_COMPL.Trim & "|" & Environment.NewLine)
 
             arquivo.Flush()
             arquivo.Write(txt)
             txt.Remove(0, txt.Length)
 
             ''''''''''''''''''''''''''''''''''GERAR REGISTRO 9900'''''''''''''''''''''''''''''''''''''''''''
-            TBL = RsTemp.TableName.First()
             drsBusca = RsTemp.Select("REG_BLC ='" & IM400.REG.Trim & "'")
             If drsBusca.Length = 0 Then
                 drTemp = RsTemp.NewRow()
@@ -432,7 +421,7 @@ Partial Public Class SpedPisCofins
                 txt.Append(IM410.NAT_REC.Trim & "|")
                 txt.Append(IM410.VL_REC.Trim & "|")
                 txt.Append(IM410.COD_CTA.Trim & "|")
-                txt.Append(IM410.DESC_COMPL.Trim & "|" & Environment.NewLine.ToString)
+                txt.Append(IM410.DESC_COMPL.Trim & "|" & Environment.NewLine)
 
                 arquivo.Flush()
                 arquivo.Write(txt)
@@ -440,7 +429,6 @@ Partial Public Class SpedPisCofins
 
                 ' M410 uses the same create-or-increment tally as the other repeating records,
                 ' keyed by its trimmed REG.
-                TBL = RsTemp.TableName.First()
                 drsBusca = RsTemp.Select("REG_BLC ='" & IM410.REG.Trim & "'")
                 If drsBusca.Length = 0 Then
                     drTemp = RsTemp.NewRow()
@@ -478,14 +466,13 @@ Partial Public Class SpedPisCofins
             txt.Append(IM500.IND_DESC_CRED.Trim & "|")
 
             txt.Append(IM500.VL_CRED_DESC.Trim & "|")
-            txt.Append(IM500.SLD_CRED.Trim & "|" & Environment.NewLine.ToString)
+            txt.Append(IM500.SLD_CRED.Trim & "|" & Environment.NewLine)
 
             arquivo.Flush()
             arquivo.Write(txt)
             txt.Remove(0, txt.Length)
 
             ''''''''''''''''''''''''''''''''''GERAR REGISTRO 9900'''''''''''''''''''''''''''''''''''''''''''
-            TBL = RsTemp.TableName.First()
             drsBusca = RsTemp.Select("REG_BLC ='" & IM500.REG.Trim & "'")
             If drsBusca.Length = 0 Then
                 drTemp = RsTemp.NewRow()
@@ -511,14 +498,13 @@ Partial Public Class SpedPisCofins
                 txt.Append(IM505.VL_BC_COFINS.Trim & "|")
                 txt.Append(IM505.QUANT_BC_COFINS_TOT.Trim & "|")
                 txt.Append(IM505.QUANT_BC_COFINS.Trim & "|")
-                txt.Append(IM505.DESC_CRED.Trim & "|" & Environment.NewLine.ToString)
+                txt.Append(IM505.DESC_CRED.Trim & "|" & Environment.NewLine)
 
                 arquivo.Flush()
                 arquivo.Write(txt)
                 txt.Remove(0, txt.Length)
 
                 ''''''''''''''''''''''''''''''''''GERAR REGISTRO 9900'''''''''''''''''''''''''''''''''''''''''''
-                TBL = RsTemp.TableName.First()
                 drsBusca = RsTemp.Select("REG_BLC ='" & IM505.REG.Trim & "'")
                 If drsBusca.Length = 0 Then
                     drTemp = RsTemp.NewRow()
@@ -545,14 +531,13 @@ Partial Public Class SpedPisCofins
                     txt.Append(IM510.COD_AJ.Trim & "|")
                     txt.Append(IM510.NUM_DOC.Trim & "|")
                     txt.Append(IM510.DESCR_AJ.Trim & "|")
-                    txt.Append(IM510.DT_REF.Trim & "|" & Environment.NewLine.ToString)
+                    txt.Append(IM510.DT_REF.Trim & "|" & Environment.NewLine)
 
                     arquivo.Flush()
                     arquivo.Write(txt)
                     txt.Remove(0, txt.Length)
 
                     ''''''''''''''''''''''''''''''''''''GERAR REGISTRO 9900'''''''''''''''''''''''''''''''''''''''''''
-                    TBL = RsTemp.TableName.First()
                     drsBusca = RsTemp.Select("REG_BLC ='" & IM510.REG.Trim & "'")
                     If drsBusca.Length = 0 Then
                         drTemp = RsTemp.NewRow()
@@ -587,14 +572,13 @@ Partial Public Class SpedPisCofins
             txt.Append(IM600.VL_RET_CUM.Trim & "|")
             txt.Append(IM600.VL_OUT_DED_CUM.Trim & "|")
             txt.Append(IM600.VL_CONT_CUM_REC.Trim & "|")
-            txt.Append(IM600.VL_TOT_CONT_REC.Trim & "|" & Environment.NewLine.ToString)
+            txt.Append(IM600.VL_TOT_CONT_REC.Trim & "|" & Environment.NewLine)
 
             arquivo.Flush()
             arquivo.Write(txt)
             txt.Remove(0, txt.Length)
 
             ''''''''''''''''''''''''''''''''''GERAR REGISTRO 9900'''''''''''''''''''''''''''''''''''''''''''
-            TBL = RsTemp.TableName.First()
             drsBusca = RsTemp.Select("REG_BLC ='" & IM600.REG.Trim & "'")
             If drsBusca.Length = 0 Then
                 drTemp = RsTemp.NewRow()
@@ -614,7 +598,7 @@ Partial Public Class SpedPisCofins
                     txt.Append("|" & IM605.REG.Trim & "|")
                     txt.Append(IM605.NUM_CAMPO.Trim & "|")
                     txt.Append(IM605.COD_REC.Trim & "|")
-                    txt.Append(IM605.VL_DEBITO.Trim & "|" & Environment.NewLine.ToString)
+                    txt.Append(IM605.VL_DEBITO.Trim & "|" & Environment.NewLine)
 
                     arquivo.Flush()
                     arquivo.Write(txt)
@@ -622,7 +606,6 @@ Partial Public Class SpedPisCofins
 
 
                     ''''''''''''''''''''''''''''''''''''GERAR REGISTRO 9900'''''''''''''''''''''''''''''''''''''''''''
-                    TBL = RsTemp.TableName.First()
                     drsBusca = RsTemp.Select("REG_BLC ='" & IM605.REG.Trim & "'")
                     If drsBusca.Length = 0 Then
                         drTemp = RsTemp.NewRow()
@@ -656,14 +639,13 @@ Partial Public Class SpedPisCofins
                     txt.Append(IM610.VL_AJUS_REDUC.Trim & "|")
                     txt.Append(IM610.VL_CONT_DIFER.Trim & "|")
                     txt.Append(IM610.VL_CONT_DIFER_ANT.Trim & "|")
-                    txt.Append(IM610.VL_CONT_PER.Trim & "|" & Environment.NewLine.ToString)
+                    txt.Append(IM610.VL_CONT_PER.Trim & "|" & Environment.NewLine)
 
                     arquivo.Flush()
                     arquivo.Write(txt)
                     txt.Remove(0, txt.Length)
 
                     ''''''''''''''''''''''''''''''''''''GERAR REGISTRO 9900'''''''''''''''''''''''''''''''''''''''''''
-                    TBL = RsTemp.TableName.First()
                     drsBusca = RsTemp.Select("REG_BLC ='" & IM610.REG.Trim & "'")
                     If drsBusca.Length = 0 Then
                         drTemp = RsTemp.NewRow()
@@ -687,14 +669,13 @@ Partial Public Class SpedPisCofins
                     txt.Append(IM620.COD_AJ.Trim & "|")
                     txt.Append(IM620.NUM_DOC.Trim & "|")
                     txt.Append(IM620.DESCR_AJ.Trim & "|")
-                    txt.Append(IM620.DT_REF.Trim & "|" & Environment.NewLine.ToString)
+                    txt.Append(IM620.DT_REF.Trim & "|" & Environment.NewLine)
 
                     arquivo.Flush()
                     arquivo.Write(txt)
                     txt.Remove(0, txt.Length)
 
                     ''''''''''''''''''''''''''''''''''''GERAR REGISTRO 9900'''''''''''''''''''''''''''''''''''''''''''
-                    TBL = RsTemp.TableName.First()
                     drsBusca = RsTemp.Select("REG_BLC ='" & IM620.REG.Trim & "'")
                     If drsBusca.Length = 0 Then
                         drTemp = RsTemp.NewRow()
@@ -722,7 +703,7 @@ Partial Public Class SpedPisCofins
             txt.Append(_moEPCD.M611.VL_BC_CONT_ANT_EXC_COOP.Trim & "|")
             txt.Append(_moEPCD.M611.VL_EXC_COOP_GER.Trim & "|")
             txt.Append(_moEPCD.M611.VL_EXC_ESP_COOP.Trim & "|")
-            txt.Append(_moEPCD.M611.VL_BC_CONT.Trim & "|" & Environment.NewLine.ToString)
+            txt.Append(_moEPCD.M611.VL_BC_CONT.Trim & "|" & Environment.NewLine)
 
             arquivo.Flush()
             arquivo.Write(txt)
@@ -742,7 +723,7 @@ Partial Public Class SpedPisCofins
             txt.Append(_moEPCD.M620.COD_AJ.Trim & "|")
             txt.Append(_moEPCD.M620.NUM_DOC.Trim & "|")
             txt.Append(_moEPCD.M620.DESCR_AJ.Trim & "|")
-            txt.Append(_moEPCD.M620.DT_REF.Trim & "|" & Environment.NewLine.ToString)
+            txt.Append(_moEPCD.M620.DT_REF.Trim & "|" & Environment.NewLine)
 
             arquivo.Flush()
             arquivo.Write(txt)
@@ -760,7 +741,7 @@ Partial Public Class SpedPisCofins
             txt.Append(_moEPCD.M630.VL_NAO_RECEB.Trim & "|")
             txt.Append(_moEPCD.M630.VL_CONT_DIF.Trim & "|")
             txt.Append(_moEPCD.M630.VL_CRED_DIF.Trim & "|")
-            txt.Append(_moEPCD.M630.COD_CRED.Trim & "|" & Environment.NewLine.ToString)
+            txt.Append(_moEPCD.M630.COD_CRED.Trim & "|" & Environment.NewLine)
 
             arquivo.Flush()
             arquivo.Write(txt)
@@ -778,7 +759,7 @@ Partial Public Class SpedPisCofins
             txt.Append(_moEPCD.M700.VL_CRED_DESC_DIFER.Trim & "|")
             txt.Append(_moEPCD.M700.VL_CONT_DIFER_ANT.Trim & "|")
             txt.Append(_moEPCD.M700.PER_APUR.Trim & "|")
-            txt.Append(_moEPCD.M700.DT_RECEB.Trim & "|" & Environment.NewLine.ToString)
+            txt.Append(_moEPCD.M700.DT_RECEB.Trim & "|" & Environment.NewLine)
 
             arquivo.Flush()
             arquivo.Write(txt)
@@ -797,13 +778,12 @@ Partial Public Class SpedPisCofins
             txt.Append(IM800.CST_COFINS.Trim & "|")
             txt.Append(IM800.VL_TOT_REC.Trim & "|")
             txt.Append(IM800.COD_CTA.Trim & "|")
-            txt.Append(IM800.DESC_COMPL.Trim & "|" & Environment.NewLine.ToString)
+            txt.Append(IM800.DESC_COMPL.Trim & "|" & Environment.NewLine)
 
             arquivo.Flush()
             arquivo.Write(txt)
             txt.Remove(0, txt.Length)
             ''''''''''''''''''''''''''''''''''GERAR REGISTRO 9900'''''''''''''''''''''''''''''''''''''''''''
-            TBL = RsTemp.TableName.First()
             drsBusca = RsTemp.Select("REG_BLC ='" & IM800.REG.Trim & "'")
             If drsBusca.Length = 0 Then
                 drTemp = RsTemp.NewRow()
@@ -821,13 +801,12 @@ Partial Public Class SpedPisCofins
                 txt.Append(IM810.NAT_REC.Trim & "|")
                 txt.Append(IM810.VL_REC.Trim & "|")
                 txt.Append(IM810.COD_CTA.Trim & "|")
-                txt.Append(IM810.DESC_COMPL.Trim & "|" & Environment.NewLine.ToString)
+                txt.Append(IM810.DESC_COMPL.Trim & "|" & Environment.NewLine)
 
                 arquivo.Flush()
                 arquivo.Write(txt)
                 txt.Remove(0, txt.Length)
 
-                TBL = RsTemp.TableName.First()
                 drsBusca = RsTemp.Select("REG_BLC ='" & IM810.REG.Trim & "'")
                 If drsBusca.Length = 0 Then
                     drTemp = RsTemp.NewRow()
@@ -854,13 +833,12 @@ Partial Public Class SpedPisCofins
             txt.Append("|" & _moEPCD.M990.REG.Trim & "|")
             ' Integer.ToString gives plain digits with no group separators, so the count fits the
             ' pipe layout unchanged.
-            txt.Append(ContadorRegistroM.ToString & "|" & Environment.NewLine.ToString)
+            txt.Append(ContadorRegistroM.ToString & "|" & Environment.NewLine)
 
             arquivo.Flush()
             arquivo.Write(txt)
             txt.Remove(0, txt.Length)
             ''''''''''''''''''''''''''''''''''''GERAR REGISTRO 9900'''''''''''''''''''''''''''''''''''''''''''
-            TBL = RsTemp.TableName.First()
             drsBusca = RsTemp.Select("REG_BLC ='" & _moEPCD.M990.REG.Trim & "'")
             ' As with M001, the M990 row is only created when missing. An existing row is not
             ' incremented, so its count stays where it was.

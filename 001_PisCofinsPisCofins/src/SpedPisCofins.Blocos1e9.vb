@@ -24,18 +24,16 @@ Partial Public Class SpedPisCofins
         datafim = FRM_PISCOFINS.MSK_DT_FIM.Text
 
         Dim row_DT_Acumula_Temp As DataRow
-        row_DT_Acumula_Temp = RsTemp.NewRow
 
         If _moEPCD.R1001 IsNot Nothing Then
 
             linha.Append("|" + _moEPCD.R1001.REG.Trim + "|")
-            linha.Append(_moEPCD.R1001.IND_MOV.Trim() + "|" + Environment.NewLine.ToString)
+            linha.Append(_moEPCD.R1001.IND_MOV.Trim() + "|" + Environment.NewLine)
 
             'gravação do registro
             Util.arquivo.Flush()
             Util.arquivo.Write(linha)
             linha.Remove(0, linha.Length)
-            Dim Col As String = RsTemp.TableName.First
             ' For 1001 an existing row keeps its count. Only 1990 and 9001 add 1 to a row that
             ' is already there.
             rsValor = RsTemp.Select("REG_BLC ='" & _moEPCD.R1001.REG.Trim() & "'")
@@ -75,7 +73,7 @@ Partial Public Class SpedPisCofins
                 linha.Append(c1100.VL_CRED_DCOMP_EFD.Trim() + "|")
                 linha.Append(c1100.VL_CRED_TRANS.Trim() + "|")
                 linha.Append(c1100.VL_CRED_OUT.Trim() + "|")
-                linha.Append(c1100.SLD_CRED_FIM.Trim + "|" + Environment.NewLine.ToString)
+                linha.Append(c1100.SLD_CRED_FIM.Trim + "|" + Environment.NewLine)
 
 
 
@@ -83,9 +81,6 @@ Partial Public Class SpedPisCofins
                 Util.arquivo.Flush()
                 Util.arquivo.Write(linha)
                 linha.Remove(0, linha.Length)
-                Dim Col As String = RsTemp.TableName.First
-
-                rsValor = RsTemp.Select("REG_BLC ='" & c1100.REG.Trim() & "'")
 
                 If QtdeReg1100 > 0 Then
 
@@ -143,15 +138,13 @@ Partial Public Class SpedPisCofins
                 linha.Append(c1500.VL_CRED_DCOMP_EFD.Trim() + "|")
                 linha.Append(c1500.VL_CRED_TRANS.Trim() + "|")
                 linha.Append(c1500.VL_CRED_OUT.Trim() + "|")
-                linha.Append(c1500.SLD_CRED_FIM.Trim + "|" + Environment.NewLine.ToString)
+                linha.Append(c1500.SLD_CRED_FIM.Trim + "|" + Environment.NewLine)
 
                 'gravação do registro
                 Util.arquivo.Flush()
                 Util.arquivo.Write(linha)
                 linha.Remove(0, linha.Length)
-                Dim Col As String = RsTemp.TableName.First
 
-                rsValor = RsTemp.Select("REG_BLC ='" & c1500.REG.Trim() & "'")
                 If QtdeReg1500 > 0 Then
 
 
@@ -189,13 +182,12 @@ Partial Public Class SpedPisCofins
             ContadorRegistro1 = ContadorRegistro1 + 1
 
             linha.Append("|" + _moEPCD.R1990.REG.Trim + "|")
-            linha.Append(ContadorRegistro1.ToString() + "|" + Environment.NewLine.ToString)
+            linha.Append(ContadorRegistro1.ToString() + "|" + Environment.NewLine)
 
             'gravação do registro
             Util.arquivo.Flush()
             Util.arquivo.Write(linha)
             linha.Remove(0, linha.Length)
-            Dim Col As String = RsTemp.TableName.First
             rsValor = RsTemp.Select("REG_BLC ='" & _moEPCD.R1990.REG.Trim() & "'")
 
             If rsValor.Length = 0 Then
@@ -227,11 +219,10 @@ Partial Public Class SpedPisCofins
         datafim = FRM_PISCOFINS.MSK_DT_FIM.Text
 
         Dim row_DT_Acumula_Temp As DataRow
-        row_DT_Acumula_Temp = RsTemp.NewRow
 
         If _moEPCD.R9001 IsNot Nothing Then
             linha.Append("|" + _moEPCD.R9001.REG.Trim + "|")
-            linha.Append(_moEPCD.R9001.IND_MOV.Trim() + "|" + Environment.NewLine.ToString)
+            linha.Append(_moEPCD.R9001.IND_MOV.Trim() + "|" + Environment.NewLine)
 
             'gravação do registro
             Util.arquivo.Flush()
@@ -241,7 +232,6 @@ Partial Public Class SpedPisCofins
             'Contadores do Bloco9
             ContadorRegistro9 = ContadorRegistro9 + 1
 
-            Dim Col As String = RsTemp.TableName.First
             rsValor = RsTemp.Select("REG_BLC ='" & _moEPCD.R9001.REG.Trim() & "'")
             If rsValor.Length = 0 Then
                 row_DT_Acumula_Temp = RsTemp.NewRow
@@ -281,7 +271,6 @@ Partial Public Class SpedPisCofins
             row_DT_Acumula_Temp("QTD_REG_BLC") = 1
             RsTemp.Rows.Add(row_DT_Acumula_Temp)
             '**********************************************************************
-            Dim Col As String = RsTemp.TableName.First
 
             Dim K As Integer
             ' Rows are written in the order they were added, so the 9900, 9990 and 9999
@@ -289,7 +278,7 @@ Partial Public Class SpedPisCofins
             For K = 0 To RsTemp.Rows.Count - 1
                 linha.Append("|" & RsTemp.Rows(K)("REG").Trim & "|")
                 linha.Append(RsTemp.Rows(K)("REG_BLC").Trim & "|")
-                linha.Append(RsTemp.Rows(K)("QTD_REG_BLC") & "|" & Environment.NewLine.ToString)
+                linha.Append(RsTemp.Rows(K)("QTD_REG_BLC") & "|" & Environment.NewLine)
 
                 'gravação do registro
                 Util.arquivo.Flush()
@@ -307,7 +296,7 @@ Partial Public Class SpedPisCofins
                 ' ContadorRegistro9 already counts 9001, every 9900 line and this 9990 line.
                 ' The extra 1 counts the 9999 line written next: 1 + 23 + 1 = 25, so 26 is
                 ' written.
-                linha.Append((ContadorRegistro9 + 1).ToString + "|" + Environment.NewLine.ToString)
+                linha.Append((ContadorRegistro9 + 1).ToString + "|" + Environment.NewLine)
 
 
                 'gravação do registro
@@ -322,7 +311,7 @@ Partial Public Class SpedPisCofins
                 linha.Append("|" + _moEPCD.R9999.REG.Trim + "|")
                 ' The file total is the sum of all block counters. ContadorRegistro9 was
                 ' raised just above, so the 9999 line counts itself.
-                linha.Append((ContadorRegistro0 + ContadorRegistroA + ContadorRegistroC + ContadorRegistroD + ContadorRegistroF + ContadorRegistroM + ContadorRegistro1 + ContadorRegistro9).ToString + "|" + Environment.NewLine.ToString)
+                linha.Append((ContadorRegistro0 + ContadorRegistroA + ContadorRegistroC + ContadorRegistroD + ContadorRegistroF + ContadorRegistroM + ContadorRegistro1 + ContadorRegistro9).ToString + "|" + Environment.NewLine)
                 linha.Replace("##", (ContadorRegistro0 + ContadorRegistroA + ContadorRegistroC + ContadorRegistroD + ContadorRegistroF + ContadorRegistroM + ContadorRegistro1 + ContadorRegistro9).ToString)
 
                 'gravação do registro

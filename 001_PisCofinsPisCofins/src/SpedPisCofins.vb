@@ -14,12 +14,9 @@ Partial Public Class SpedPisCofins
     ''' non-Nothing, or the call throws before that record is written.
     ''' </summary>
     Sub GerarArquivoTexto_Bloco_0(ByVal _moEPCD As Escrituracao_PisCofins_Digital, Optional ByVal StrFilial As String = "", Optional ByVal FinalArquivo As Integer = 0, Optional ByVal QtdeFiliais_C As Integer = 0, Optional ByVal QtdeReg150 As Long = 0, Optional ByVal QtdeReg200 As Long = 0, Optional ByVal QtdeReg400 As Long = 0, Optional ByVal QtdeReg500 As Long = 0, Optional ByVal QtdeFiliais_A As Integer = 0)
-        Dim Sql As String
         Dim Row As DataRow
         Dim AuxRows() As DataRow
         Dim StrBuilder As New Text.StringBuilder
-
-        Sql = ""
 
         Dim Data_Fim As String
 
@@ -48,7 +45,7 @@ Partial Public Class SpedPisCofins
             StrBuilder.Append(_moEPCD.R0000.COD_MUN.Trim & "|")
             StrBuilder.Append(_moEPCD.R0000.SUFRAMA.Trim & "|")
             StrBuilder.Append(_moEPCD.R0000.IND_NAT_PJ.Trim & "|")
-            StrBuilder.Append(_moEPCD.R0000.IND_ATIV.Trim & "|" & Environment.NewLine.ToString)
+            StrBuilder.Append(_moEPCD.R0000.IND_ATIV.Trim & "|" & Environment.NewLine)
             ' Gravar no arquivo texto
             Util.arquivo.Flush()
             Util.arquivo.Write(StrBuilder)
@@ -68,7 +65,7 @@ Partial Public Class SpedPisCofins
         ' ---------------------------------------------------------------------------
         If _moEPCD.R0001 IsNot Nothing Then
             StrBuilder.Append("|" & _moEPCD.R0001.REG.Trim & "|")
-            StrBuilder.Append(_moEPCD.R0001.IND_MOV.Trim & "|" & Environment.NewLine.ToString)
+            StrBuilder.Append(_moEPCD.R0001.IND_MOV.Trim & "|" & Environment.NewLine)
             ' Gravar no arquivo texto
             Util.arquivo.Flush()
             Util.arquivo.Write(StrBuilder)
@@ -97,7 +94,7 @@ Partial Public Class SpedPisCofins
             StrBuilder.Append(_moEPCD.R0100.FONE.Trim & "|")
             StrBuilder.Append(_moEPCD.R0100.FAX.Trim & "|")
             StrBuilder.Append(_moEPCD.R0100.EMAIL.Trim & "|")
-            StrBuilder.Append(_moEPCD.R0100.COD_MUN.Trim & "|" & Environment.NewLine.ToString)
+            StrBuilder.Append(_moEPCD.R0100.COD_MUN.Trim & "|" & Environment.NewLine)
             ' Gravar no arquivo texto
             Util.arquivo.Flush()
             Util.arquivo.Write(StrBuilder)
@@ -119,7 +116,7 @@ Partial Public Class SpedPisCofins
                 StrBuilder.Append(_moEPCD.R0110.COD_INC_TRIB.Trim & "|")
                 StrBuilder.Append(_moEPCD.R0110.IND_APRO_CRED.Trim & "|")
                 StrBuilder.Append(_moEPCD.R0110.COD_TIPO_CONT.Trim & "|")
-                StrBuilder.Append(_moEPCD.R0110.IND_REG_CUM.Trim() & "|" & Environment.NewLine.ToString)
+                StrBuilder.Append(_moEPCD.R0110.IND_REG_CUM.Trim() & "|" & Environment.NewLine)
                 ' Gravar no arquivo texto
                 Util.arquivo.Flush()
                 Util.arquivo.Write(StrBuilder)
@@ -128,7 +125,7 @@ Partial Public Class SpedPisCofins
                 StrBuilder.Append("|" & _moEPCD.R0110.REG.Trim & "|")
                 StrBuilder.Append(_moEPCD.R0110.COD_INC_TRIB.Trim & "|")
                 StrBuilder.Append(_moEPCD.R0110.IND_APRO_CRED.Trim & "|")
-                StrBuilder.Append(_moEPCD.R0110.COD_TIPO_CONT.Trim & "|" & Environment.NewLine.ToString)
+                StrBuilder.Append(_moEPCD.R0110.COD_TIPO_CONT.Trim & "|" & Environment.NewLine)
                 ' Gravar no arquivo texto
                 Util.arquivo.Flush()
                 Util.arquivo.Write(StrBuilder)
@@ -154,12 +151,11 @@ Partial Public Class SpedPisCofins
             StrBuilder.Append(Reg0140.IE.Trim & "|")
             StrBuilder.Append(Reg0140.COD_MUN.Trim & "|")
             StrBuilder.Append(Reg0140.IM.Trim & "|")
-            StrBuilder.Append(Reg0140.SUFRAMA.Trim & "|" & Environment.NewLine.ToString)
+            StrBuilder.Append(Reg0140.SUFRAMA.Trim & "|" & Environment.NewLine)
             ' Gravar no arquivo texto
             Util.arquivo.Flush()
             Util.arquivo.Write(StrBuilder)
             StrBuilder.Remove(0, StrBuilder.Length)
-            Dim tableName = RsTemp.TableName.First
             ' The record type goes into the filter expression between single quotes, so the REG
             ' text must not contain an apostrophe. This filter keeps one 9900 row per type even
             ' though the loop runs once per establishment.
@@ -194,12 +190,11 @@ Partial Public Class SpedPisCofins
                 StrBuilder.Append(Reg0150.ENDERECO.Trim & "|")
                 StrBuilder.Append(Reg0150.NUM.Trim & "|")
                 StrBuilder.Append(Reg0150.COMPL.Trim & "|")
-                StrBuilder.Append(Reg0150.BAIRRO.Trim & "|" & Environment.NewLine.ToString)
+                StrBuilder.Append(Reg0150.BAIRRO.Trim & "|" & Environment.NewLine)
                 ' Gravar no arquivo texto
                 Util.arquivo.Flush()
                 Util.arquivo.Write(StrBuilder)
                 StrBuilder.Remove(0, StrBuilder.Length)
-                Dim tableName = RsTemp.TableName.First
                 ' The count row is created only when the caller's total is positive. When
                 ' QtdeReg150 is zero, 0150 records are still written and counted in
                 ' ContadorRegistro0, but no 9900 row is added for them.
@@ -231,12 +226,11 @@ Partial Public Class SpedPisCofins
         If _moEPCD.R0190 IsNot Nothing Then
             StrBuilder.Append("|" & _moEPCD.R0190.REG.Trim & "|")
             StrBuilder.Append(_moEPCD.R0190.UNID.Trim & "|")
-            StrBuilder.Append(_moEPCD.R0190.DESCR.Trim & "|" & Environment.NewLine.ToString)
+            StrBuilder.Append(_moEPCD.R0190.DESCR.Trim & "|" & Environment.NewLine)
             ' Gravar no arquivo texto
             Util.arquivo.Flush()
             Util.arquivo.Write(StrBuilder)
             StrBuilder.Remove(0, StrBuilder.Length)
-            Dim TbName = RsTemp.TableName.First
             AuxRows = RsTemp.Select("REG_BLC ='" & _moEPCD.R0190.REG.Trim & "'")
             If AuxRows.Length = 0 Then
                 Row = RsTemp.NewRow()
@@ -266,11 +260,10 @@ Partial Public Class SpedPisCofins
                 StrBuilder.Append(Reg0200.EX_IPI.Trim & "|")
                 StrBuilder.Append(Reg0200.COD_GEN.Trim & "|")
                 StrBuilder.Append(Reg0200.COD_LST.Trim & "|")
-                StrBuilder.Append(Reg0200.ALIQ_ICMS.Trim & "|" & Environment.NewLine.ToString)
+                StrBuilder.Append(Reg0200.ALIQ_ICMS.Trim & "|" & Environment.NewLine)
                 Util.arquivo.Flush()
                 Util.arquivo.Write(StrBuilder)
                 StrBuilder.Remove(0, StrBuilder.Length)
-                Dim TbName = RsTemp.TableName.First
                 If QtdeReg200 > 0 Then
                     AuxRows = RsTemp.Select("REG_BLC ='" & Reg0200.REG.Trim & "'")
                     If AuxRows.Length = 0 Then
@@ -298,11 +291,10 @@ Partial Public Class SpedPisCofins
             For Each Reg0400 As Registros.Reg0400 In _moEPCD.R0400
                 StrBuilder.Append("|" & Reg0400.REG.Trim & "|")
                 StrBuilder.Append(Reg0400.COD_NAT.Trim & "|")
-                StrBuilder.Append(Reg0400.DESCR_NAT.Trim & "|" & Environment.NewLine.ToString)
+                StrBuilder.Append(Reg0400.DESCR_NAT.Trim & "|" & Environment.NewLine)
                 Util.arquivo.Flush()
                 Util.arquivo.Write(StrBuilder)
                 StrBuilder.Remove(0, StrBuilder.Length)
-                Dim TbName = RsTemp.TableName.First
                 If QtdeReg400 > 0 Then
                     AuxRows = RsTemp.Select("REG_BLC ='" & Reg0400.REG.Trim & "'")
                     If AuxRows.Length = 0 Then
@@ -329,7 +321,7 @@ Partial Public Class SpedPisCofins
         If _moEPCD.R0450 IsNot Nothing Then
             StrBuilder.Append("|" & _moEPCD.R0450.REG.Trim & "|")
             StrBuilder.Append(_moEPCD.R0450.COD_INF.Trim & "|")
-            StrBuilder.Append(_moEPCD.R0450.TXT.Trim & "|" & Environment.NewLine.ToString)
+            StrBuilder.Append(_moEPCD.R0450.TXT.Trim & "|" & Environment.NewLine)
             Util.arquivo.Flush()
             Util.arquivo.Write(StrBuilder)
             StrBuilder.Remove(0, StrBuilder.Length)
@@ -359,7 +351,7 @@ Partial Public Class SpedPisCofins
                 StrBuilder.Append(Reg0500.COD_CTA.Trim & "|")
                 StrBuilder.Append(Reg0500.NOME_CTA.Trim & "|")
                 StrBuilder.Append(Reg0500.COD_CTA_REF.Trim & "|")
-                StrBuilder.Append(Reg0500.CNPJ_EST.Trim & "|" & Environment.NewLine.ToString)
+                StrBuilder.Append(Reg0500.CNPJ_EST.Trim & "|" & Environment.NewLine)
                 Util.arquivo.Flush()
                 Util.arquivo.Write(StrBuilder)
                 StrBuilder.Remove(0, StrBuilder.Length)
@@ -401,7 +393,7 @@ Partial Public Class SpedPisCofins
             StrBuilder.Append(_moEPCD.R0900.REC_TOTAL_BLOCO_1.Trim & "|")
             StrBuilder.Append(_moEPCD.R0900.REC_NRB_BLOCO_1.Trim & "|")
             StrBuilder.Append(_moEPCD.R0900.REC_TOTAL_PERIODO.Trim & "|")
-            StrBuilder.Append(_moEPCD.R0900.REC_TOTAL_NRB_PERÍODO.Trim & "|" & Environment.NewLine.ToString)
+            StrBuilder.Append(_moEPCD.R0900.REC_TOTAL_NRB_PERÍODO.Trim & "|" & Environment.NewLine)
             Util.arquivo.Flush()
             Util.arquivo.Write(StrBuilder)
             StrBuilder.Remove(0, StrBuilder.Length)
@@ -420,12 +412,11 @@ Partial Public Class SpedPisCofins
             StrBuilder.Append("|" & _moEPCD.R0990.REG.Trim & "|")
             ' Because ContadorRegistro0 is never reset here, a second call on the same instance
             ' would write a total that includes the first call's records.
-            StrBuilder.Append(ContadorRegistro0.ToString & "|" & Environment.NewLine.ToString)
+            StrBuilder.Append(ContadorRegistro0.ToString & "|" & Environment.NewLine)
             ' Gravar no arquivo texto
             Util.arquivo.Flush()
             Util.arquivo.Write(StrBuilder)
             StrBuilder.Remove(0, StrBuilder.Length)
-            Dim tableName = RsTemp.TableName.First
             AuxRows = RsTemp.Select("REG_BLC ='" & _moEPCD.R0990.REG.Trim & "'")
             ' 0990 is reported once with a count of 1. If a 0990 row already exists, it is left
             ' unchanged.
@@ -448,32 +439,24 @@ Partial Public Class SpedPisCofins
     ''' empty collections.
     ''' </summary>
     Sub GerarArquivoTexto_Bloco_A(ByVal _moEPCD As Escrituracao_PisCofins_Digital, Optional ByVal StrFilial As String = "", Optional ByVal FinalArquivo As Integer = 0, Optional ByVal QtdeFiliais_C As Integer = 0, Optional ByVal QtdeReg150 As Long = 0, Optional ByVal QtdeReg200 As Long = 0, Optional ByVal QtdeReg400 As Long = 0, Optional ByVal QtdeFiliais_A As Integer = 0)
-        Dim Sql As String
         Dim Row As DataRow
         Dim AuxRows() As DataRow
         Dim StrBuilder As New Text.StringBuilder
 
-        Sql = ""
-
         Dim Data_Fim As String
 
         Data_Fim = FRM_PISCOFINS.MSK_DT_FIM.Text
-
-        ' This row is only a starting value. Every branch below creates its own row with NewRow
-        ' before adding one.
-        Row = RsTemp.NewRow
 
         ' ---------------------------------------------------------------------------
         ' REGISTRO A001 : ABERTURA DO BLOCO A (PRESTADORES DE SERVIÇO)
         ' ---------------------------------------------------------------------------
         If _moEPCD.A001 IsNot Nothing Then
             StrBuilder.Append("|" & _moEPCD.A001.REG.Trim & "|")
-            StrBuilder.Append(_moEPCD.A001.IND_MOV.Trim & "|" & Environment.NewLine.ToString)
+            StrBuilder.Append(_moEPCD.A001.IND_MOV.Trim & "|" & Environment.NewLine)
             ' Gravar no arquivo texto
             Util.arquivo.Flush()
             Util.arquivo.Write(StrBuilder)
             StrBuilder.Remove(0, StrBuilder.Length())
-            Dim tableName = RsTemp.TableName.First
             AuxRows = RsTemp.Select("REG_BLC ='" & _moEPCD.A001.REG.Trim & "'")
             If AuxRows.Length = 0 Then
                 Row = RsTemp.NewRow()
@@ -493,15 +476,13 @@ Partial Public Class SpedPisCofins
         ' ---------------------------------------------------------------------------
         If _moEPCD.A010 IsNot Nothing Then
             StrBuilder.Append("|" & _moEPCD.A010.REG.Trim & "|")
-            StrBuilder.Append(_moEPCD.A010.CNPJ.Trim & "|" & Environment.NewLine.ToString)
+            StrBuilder.Append(_moEPCD.A010.CNPJ.Trim & "|" & Environment.NewLine)
             ' Gravar no arquivo texto
             Util.arquivo.Flush()
             Util.arquivo.Write(StrBuilder)
             StrBuilder.Remove(0, StrBuilder.Length())
-            Dim TbName = RsTemp.TableName.First()
             AuxRows = RsTemp.Select("REG_BLC ='" & _moEPCD.A010.REG.Trim & "'")
             If AuxRows.Length = 0 Then
-                Dim tableName = RsTemp.TableName.First
                 Row = RsTemp.NewRow()
                 Row("Reg") = "9900"
                 Row("REG_BLC") = "A010"
@@ -538,7 +519,7 @@ Partial Public Class SpedPisCofins
             StrBuilder.Append(RegA100.VL_COFINS.Trim & "|")
             StrBuilder.Append(RegA100.VL_PIS_RET.Trim & "|")
             StrBuilder.Append(RegA100.VL_COFINS_RET.Trim & "|")
-            StrBuilder.Append(RegA100.VL_ISS.Trim & "|" & Environment.NewLine.ToString)
+            StrBuilder.Append(RegA100.VL_ISS.Trim & "|" & Environment.NewLine)
             ' Gravar no arquivo texto
             Util.arquivo.Flush()
             Util.arquivo.Write(StrBuilder)
@@ -546,7 +527,6 @@ Partial Public Class SpedPisCofins
             ' Each A100 record is counted in ContadorRegistroA as soon as it is written, before
             ' any of its A170 items.
             ContadorRegistroA += 1
-            Dim tableName = RsTemp.TableName.First
 
             ' One row per type: the first A100 creates the row with 1, and each later A100 adds 1.
             ' For example, 4 documents give QTD_REG_BLC = 4.
@@ -582,12 +562,11 @@ Partial Public Class SpedPisCofins
                 StrBuilder.Append(RegA170.ALIQ_COFINS.Trim & "|")
                 StrBuilder.Append(RegA170.VL_COFINS.Trim & "|")
                 StrBuilder.Append(RegA170.COD_CTA.Trim & "|")
-                StrBuilder.Append(RegA170.COD_CCUS.Trim & "|" & Environment.NewLine.ToString)
+                StrBuilder.Append(RegA170.COD_CCUS.Trim & "|" & Environment.NewLine)
                 ' Gravar no arquivo texto
                 Util.arquivo.Flush()
                 Util.arquivo.Write(StrBuilder)
                 StrBuilder.Remove(0, StrBuilder.Length)
-                Dim TbName = RsTemp.TableName.First
                 ' A170 counts accumulate across all documents. For example, two documents with 3
                 ' and 2 items give QTD_REG_BLC = 5.
                 AuxRows = RsTemp.Select("REG_BLC ='" & RegA170.REG.Trim & "'")
@@ -612,12 +591,11 @@ Partial Public Class SpedPisCofins
             ' A001, A010, one A100 and two A170 make 5, and A990 writes 6.
             ContadorRegistroA += 1
             StrBuilder.Append("|" & _moEPCD.A990.REG.Trim & "|")
-            StrBuilder.Append(ContadorRegistroA.ToString & "|" & Environment.NewLine.ToString)
+            StrBuilder.Append(ContadorRegistroA.ToString & "|" & Environment.NewLine)
             ' Gravar no arquivo texto
             Util.arquivo.Flush()
             Util.arquivo.Write(StrBuilder)
             StrBuilder.Remove(0, StrBuilder.Length)
-            Dim tableName = RsTemp.TableName.First
             AuxRows = RsTemp.Select("REG_BLC ='" & _moEPCD.A990.REG.Trim & "'")
             ' Unlike 0990, A990 is incremented when its row already exists, so each call that
             ' writes A990 adds 1.
